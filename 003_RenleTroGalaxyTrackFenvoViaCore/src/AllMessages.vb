@@ -44,7 +44,11 @@ Public MustInherit Class CoreMessage
         ErrCode = Msg.ErrCode
         ErrMsg = Msg.ErrMsg
     End Sub
+    Public Sub SetError(ByVal ErrCode As ErrorCode)
+        SetError(ErrCode, ErrCode.ToString)
+    End Sub
     Public Sub SetError(ByVal ErrCode As ErrorCode, ByVal ErrMsg As String)
+
         Me.ErrCode = ErrCode
         Me.ErrMsg = ErrMsg
     End Sub

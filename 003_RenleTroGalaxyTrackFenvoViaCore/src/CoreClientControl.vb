@@ -61,6 +61,18 @@ Public Class CoreClientControl
     Public Event ConnectionStatusChanged As ConnectionStatusChangedDelegate
     Public Event AuthenticationChanged As AuthenticationChangedDelegate
 
+    ''' <summary>
+    ''' Starts signed out: the events and state that Restart and the worker thread use.
+    ''' </summary>
+    Public Sub New()
+        mAuth = New CoreAuthResponse(ErrorCode.NotAuthorized, My.Resources.ERR_NOT_AUTHED)
+        mStationStatus = New StationStatus()
+        mAuthInfoEvent = New ManualResetEvent(False)
+        mConnectEvent = New ManualResetEvent(False)
+        mStationStatusEvent = New ManualResetEvent(False)
+    End Sub
+
+
 #Region "Authentication Access"
 
     Private Function AdjB64(s As String) As String

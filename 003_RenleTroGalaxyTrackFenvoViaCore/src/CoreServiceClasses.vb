@@ -36,6 +36,7 @@ Public Class EmailAlertObservation
         ShipmentError = 1
         BackOrderItemReceived = 2
         BackOrderItemReadyToPick = 3
+        WebServiceNotice = 4
     End Enum
 
     ''' <summary>
@@ -485,15 +486,15 @@ Namespace IMS
         '******************************************************************************************
 
         'Modifications Diciembre 16/2016 ********************************
-        Public Function UpdateSlotLocation(ByVal AuthToken As String, ByVal Slot As RenleTro.GalaxyTrack.FenvoVia.Core.IMS.SlotLocation) As RenleTro.GalaxyTrack.FenvoVia.Core.IMS.CoreResponse Implements ICoreIMSService.UpdateSlotLocation
+        Public Function UpdateSlotLocation(ByVal AuthToken As String, ByVal Slot As RenleTro.GalaxyTrack.FenvoVia.Core.IMS.SlotLocation) As CoreResponse Implements ICoreIMSService.UpdateSlotLocation
             Return Me.Channel.UpdateSlotLocation(AuthToken, Slot)
         End Function
 
-        Public Function UpdateItemData(ByVal AuthToken As String, ByVal Item As RenleTro.GalaxyTrack.FenvoVia.Core.IMS.ProductItem) As RenleTro.GalaxyTrack.FenvoVia.Core.IMS.CoreResponse Implements ICoreIMSService.UpdateItemData
+        Public Function UpdateItemData(ByVal AuthToken As String, ByVal Item As RenleTro.GalaxyTrack.FenvoVia.Core.IMS.ProductItem) As CoreResponse Implements ICoreIMSService.UpdateItemData
             Return Me.Channel.UpdateItemData(AuthToken, Item)
         End Function
 
-        Public Function UpdatePalletReceipt(ByVal AuthToken As String, ByVal Pallet As RenleTro.GalaxyTrack.FenvoVia.Core.IMS.PalletReceipt) As RenleTro.GalaxyTrack.FenvoVia.Core.IMS.CoreResponse Implements ICoreIMSService.UpdatePalletReceipt
+        Public Function UpdatePalletReceipt(ByVal AuthToken As String, ByVal Pallet As RenleTro.GalaxyTrack.FenvoVia.Core.IMS.PalletReceipt) As CoreResponse Implements ICoreIMSService.UpdatePalletReceipt
             Return Me.Channel.UpdatePalletReceipt(AuthToken, Pallet)
         End Function
 

@@ -7,6 +7,20 @@ Imports System.Runtime.Serialization
 <DataContract()>
 Public Class CustomerEmailRecord
 
+    ''' <summary>
+    ''' The table of these records and its column names, which are also the SQL parameter names.
+    ''' </summary>
+    Public Const TABLE_NAME As String = "CustomerEmail"
+    Public Const PROP_CUST_ID As String = "CustID"
+    Public Const PROP_CUST_NAME As String = "CustName"
+    Public Const PROP_EMAIL_ADDRESSES As String = "EmailAddresses"
+    Public Const PROP_CC_EMAIL_ADDRESSES As String = "CCEmailAddresses"
+    Public Const PROP_REPLY_TO_EMAIL_ADDRESS As String = "ReplyToEmailAddress"
+    Public Const PROP_SUBJECT As String = "Subject"
+    Public Const PROP_TEXT_BODY As String = "TextBody"
+    Public Const PROP_CREATED_DATE As String = "CreatedDate"
+    Public Const PROP_LAST_PROCESSED As String = "LastProcessed"
+
 
     ''' <summary>
     ''' The customer number

@@ -96,6 +96,21 @@ Partial Public Class GalaxySalesOrder
         Me.New(0)
     End Sub
 
+    Public Sub New(SOKey As Integer)
+        Me.SOKey = SOKey
+        ExtComments = New List(Of String)
+    End Sub
+
+    ''' <summary>
+    ''' A new local order for an accounting order: its key, fetched now, with the Sage fields merged.
+    ''' </summary>
+    Public Sub New(SSO As SageSalesOrder)
+        Me.New(SSO.SOKey)
+        FetchDate = Date.Now
+        MergeSageSalesOrder(SSO)
+    End Sub
+
+
     <DataMember> Public Property TranNo As String
         Get
             Return _TranNo

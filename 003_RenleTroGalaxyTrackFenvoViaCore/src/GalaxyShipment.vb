@@ -54,7 +54,7 @@ Public Class GalaxyShipment
         ' added. CreateDate is then replaced by the stored value.
         Me.New()
         ShipKey = DBGS.ShipKey
-        SOKey = DBGS.ShipKey
+        SOKey = DBGS.SOKey
         CreateDate = DBGS.CreateDate
         Status = DBGS.Status
         Closed = DBGS.Closed

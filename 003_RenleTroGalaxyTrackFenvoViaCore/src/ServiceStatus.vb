@@ -12,6 +12,9 @@ Public Class ServiceStatus
         [Unknown]
         [Open]
         [Closed]
+        Running
+        Connected
+        NotConnected
     End Enum
 
     <DataMember>
@@ -24,6 +27,10 @@ Public Class ServiceStatus
     Public ErrMsg As String
 
     Public Sub New()
+    End Sub
+
+    Public Sub New(ServiceName As String)
+        Me.ServiceName = ServiceName
     End Sub
 
     Public Sub New(ServiceName As String, State As ServiceState, ErrMsg As String)

@@ -213,6 +213,7 @@ Public Class UserActivity
         UserLogin = 1
         UserLogout = 2
         UserLoginFailed = 3
+        LogIn = 4
 
         PickOpenSO = 100
         PickCancelSO = 101
@@ -233,7 +234,9 @@ Public Class UserActivity
         PackReprintPackSlip = 204
         PackScanCart = 205
         PackPackSlipPrinted = 206
+        BillandShip = 207
         AdminDeleteSalesOrder = 300
+        SalesOrderDeleted = 301
         IMSBackOrderSetToPick = 401
         IMSPalletMovedToPick = 402
         IMSInventoryRemovedFromPallet = 403

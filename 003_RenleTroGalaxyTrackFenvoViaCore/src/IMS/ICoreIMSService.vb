@@ -6,19 +6,30 @@ Namespace IMS
 ''' The four sign-in members below repeat those of ICoreService. They belong to a separate contract
 ''' and are not inherited, so a change in one is not carried to the other.
 ''' </summary>
+''' <summary>
+''' The station sign-in of the IMS contract.
+''' </summary>
 <ServiceContract()>
-Public Interface ICoreIMSService
-
-#Region "ICoreService"
-
-    <OperationContract()>
-    Function GetVersion() As String
+Public Interface IAuthBase
 
     ''' <summary>
     ''' UsrRecord is ByRef, so WCF returns the value as the service left it to the caller.
     ''' </summary>
     <OperationContract()>
     Function AuthenticateStation(ByVal ActivationKey As String, ByRef UsrRecord As UserRecord) As CoreAuthResponse
+
+End Interface
+
+<ServiceContract()>
+Public Interface ICoreIMSService
+    Inherits IAuthBase
+
+
+#Region "ICoreService"
+
+    <OperationContract()>
+    Function GetVersion() As String
+
 
     <OperationContract()>
     Sub StationLogOff(ByVal AuthToken As String)

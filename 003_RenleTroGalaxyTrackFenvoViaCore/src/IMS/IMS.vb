@@ -254,12 +254,17 @@ Namespace IMS
 
         End Sub
 
+        Public Sub New(ErrCode As ErrorCode)
+            MyBase.New(ErrCode, ErrCode.ToString)
+        End Sub
+
         Public Sub New(ErrCode As ErrorCode, ErrMsg As String)
             MyBase.New(ErrCode, ErrMsg)
         End Sub
 
         ''' <summary>
         ''' Stores the reference as given, and Nothing is accepted.
+
         ''' </summary>
         Public Sub New(value As SlotLocation)
             SlotLoc = value

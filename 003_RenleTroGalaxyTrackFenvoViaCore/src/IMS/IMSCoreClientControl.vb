@@ -64,8 +64,20 @@ Namespace IMS
         ' Authentication Status
         Public Event AuthenticationChanged As AuthenticationChangedDelegate
 
+        ''' <summary>
+        ''' Starts signed out: the events and state that Restart and the worker thread use.
+        ''' </summary>
+        Public Sub New()
+            _LoggedIn = New CoreAuthResponse(ErrorCode.NotAuthorized, NOT_AUTHORIZED)
+            _CurrentStationStatus = New StationStatus()
+            _CloseEvent = New ManualResetEvent(False)
+            _RestartEvent = New ManualResetEvent(False)
+            _IMSStatusRequestedEvent = New ManualResetEvent(False)
+        End Sub
+
         ' Restart Method
-        Public Sub Restart(EndPointName As String, SerialNumber As String)
+        Public Sub Restart(
+EndPointName As String, SerialNumber As String)
             ' ThreadMain picks up the new endpoint and serial. Setting _CloseEvent makes its next
             ' pass log off, discard the current client and build a new one against _EndPointName.
             _EndPointName = EndPointName
