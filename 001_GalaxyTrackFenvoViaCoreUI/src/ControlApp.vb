@@ -12,6 +12,12 @@ Friend Class ControlApp
     ''' Set in Main; Instance and CloseSplashScreen see Nothing before Main runs.
     ''' </summary>
     Private Shared _me As ControlApp
+
+    ''' <summary>
+    ''' Silent mode, named in the start-up log line; nothing sets it, so the log says Normal.
+    ''' </summary>
+    Public Shared Property Silent As Boolean = False
+
     <STAThread>
     Public Shared Sub Main(args As String())
         _me = New ControlApp()

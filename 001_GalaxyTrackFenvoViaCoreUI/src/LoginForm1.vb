@@ -78,7 +78,7 @@ Public Class LoginForm1
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
         If mFormValidator.AllControlsAreValid Then
-            Dim StringHash As String = Security.EncryptStringHMACSHA256AsBase64(txtPassword.Text, "232")
+            Dim StringHash As String = Security.EncryptStringHMACSHA256AsBase64(txtPassword.Text, "YOUR_PIN_HASH_KEY")
             If mSelectedUserRecord IsNot Nothing Then
                 If mSelectedUserRecord.UserPin = StringHash Then
                     RaiseEvent UserLoginAttempted(Me, True)

@@ -251,19 +251,19 @@ Partial Class frmEditEmailCustomers
         'grdColEmailAddresses
         '
         Me.grdColEmailAddresses.Caption = "Email Addresses"
-        Me.grdColEmailAddresses.FieldName = "CustEmailAddresses"
+        Me.grdColEmailAddresses.FieldName = "EmailAddresses"
         Me.grdColEmailAddresses.Name = "grdColEmailAddresses"
         '
         'grdColCCEmailAddresses
         '
         Me.grdColCCEmailAddresses.Caption = "Cc Email Addresses"
-        Me.grdColCCEmailAddresses.FieldName = "CustCCEmailAddresses"
+        Me.grdColCCEmailAddresses.FieldName = "CCEmailAddresses"
         Me.grdColCCEmailAddresses.Name = "grdColCCEmailAddresses"
         '
         'grdColReplyToEmail
         '
         Me.grdColReplyToEmail.Caption = "ReplyTo Email Address"
-        Me.grdColReplyToEmail.FieldName = "ReplyToEmail"
+        Me.grdColReplyToEmail.FieldName = "ReplyToEmailAddress"
         Me.grdColReplyToEmail.Name = "grdColReplyToEmail"
         Me.grdColReplyToEmail.Visible = True
         Me.grdColReplyToEmail.VisibleIndex = 2

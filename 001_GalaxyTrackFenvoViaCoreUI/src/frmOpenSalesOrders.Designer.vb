@@ -70,14 +70,14 @@ Partial Class frmOpenSalesOrders
         '
         'colShipByDate
         '
-        Me.colShipByDate.FieldName = "Prop_ShipByDate"
+        Me.colShipByDate.FieldName = "ShipByDate"
         Me.colShipByDate.Name = "colShipByDate"
         Me.colShipByDate.Visible = True
         Me.colShipByDate.VisibleIndex = 0
         '
         'colShipMethodId
         '
-        Me.colShipMethodId.FieldName = "Prop_ShipMethodId"
+        Me.colShipMethodId.FieldName = "ShipMethodId"
         Me.colShipMethodId.Name = "colShipMethodId"
         Me.colShipMethodId.Visible = True
         Me.colShipMethodId.VisibleIndex = 1
@@ -85,35 +85,35 @@ Partial Class frmOpenSalesOrders
         'colFormatted_SalesOrderNo
         '
         Me.colFormatted_SalesOrderNo.Caption = "Order No"
-        Me.colFormatted_SalesOrderNo.FieldName = "Prop_OrderNo"
+        Me.colFormatted_SalesOrderNo.FieldName = "Formatted_SalesOrderNo"
         Me.colFormatted_SalesOrderNo.Name = "colFormatted_SalesOrderNo"
         Me.colFormatted_SalesOrderNo.Visible = True
         Me.colFormatted_SalesOrderNo.VisibleIndex = 2
         '
         'colCustName
         '
-        Me.colCustName.FieldName = "Prop_CustName"
+        Me.colCustName.FieldName = "CustName"
         Me.colCustName.Name = "colCustName"
         Me.colCustName.Visible = True
         Me.colCustName.VisibleIndex = 3
         '
         'colCustPONo
         '
-        Me.colCustPONo.FieldName = "Prop_CustPO"
+        Me.colCustPONo.FieldName = "CustPONo"
         Me.colCustPONo.Name = "colCustPONo"
         Me.colCustPONo.Visible = True
         Me.colCustPONo.VisibleIndex = 4
         '
         'colTotalLines
         '
-        Me.colTotalLines.FieldName = "Prop_NoOfLines"
+        Me.colTotalLines.FieldName = "TotalLines"
         Me.colTotalLines.Name = "colTotalLines"
         Me.colTotalLines.Visible = True
         Me.colTotalLines.VisibleIndex = 5
         '
         'colTotalQty
         '
-        Me.colTotalQty.FieldName = "Prop_Quantity"
+        Me.colTotalQty.FieldName = "TotalQty"
         Me.colTotalQty.Name = "colTotalQty"
         Me.colTotalQty.Visible = True
         Me.colTotalQty.VisibleIndex = 6

@@ -21,30 +21,30 @@ Public Class frmOpenSalesOrders
         ' combo box.
         Select Case cboOrderType.SelectedIndex
             Case 0
-                ordType = SageShipPriority.Normal
+                ordType = SageShipPriority.StandardOnly
                 strExportFileName = "Normal"
             Case 1
-                ordType = SageShipPriority.RepeatNight
+                ordType = SageShipPriority.CustomOnly
                 strExportFileName = "RepeatNights"
             Case 2
                 strExportFileName = "AllBoth"
-                ' The "All" entry is passed as SageShipPriority.BadVal; the status "All" entry
-                ' does the same with SalesOrderStatus.BadVal.
-                ordType = SageShipPriority.BadVal
+                ' The "All" entry is passed as SageShipPriority.ALL; the status "All" entry
+                ' does the same with SalesOrderStatus.ALL.
+                ordType = SageShipPriority.ALL
         End Select
 
         Select Case cboOrderStatus.SelectedIndex
             Case 0
-                statusType = SalesOrderStatus.Allocated
+                statusType = SalesOrderStatus.Open
                 strExportFileName += "Allocated"
             Case 1
-                statusType = SalesOrderStatus.OnHold
+                statusType = SalesOrderStatus.BackOrdered
                 strExportFileName += "OnHold"
             Case 2
-                statusType = SalesOrderStatus.Completed
+                statusType = SalesOrderStatus.Closed
                 strExportFileName += "Completed"
             Case 3
-                statusType = SalesOrderStatus.BadVal
+                statusType = SalesOrderStatus.ALL
                 strExportFileName += "All"
         End Select
 

@@ -21,7 +21,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim sm As StationMaster = Nothing
         Dim outError As String = String.Empty
 
-        Using db As New SqlConnection(GlobalFunctions.SzConnection())
+        Using db As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If GalaxyTrackCoreService.TryGetStationOnConnection(db, AuthToken, sm) Then
                 Response.ClearError()
             Else
@@ -75,7 +75,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim sm As StationMaster = Nothing
         Dim outError As String = String.Empty
 
-        Using db As New SqlConnection(GlobalFunctions.SzConnection())
+        Using db As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If GalaxyTrackCoreService.TryGetStationOnConnection(db, AuthToken, sm) Then
                 Response.ClearError()
             Else
@@ -134,7 +134,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim sm As StationMaster = Nothing
         Dim outError As String = String.Empty
 
-        Using db As New SqlConnection(GlobalFunctions.SzConnection())
+        Using db As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If GalaxyTrackCoreService.TryGetStationOnConnection(db, AuthToken, sm) Then
                 Response.ClearError()
             Else
@@ -191,7 +191,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim sm As StationMaster = Nothing
         Dim outError As String = String.Empty
 
-        Using db As New SqlConnection(GlobalFunctions.SzConnection())
+        Using db As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If GalaxyTrackCoreService.TryGetStationOnConnection(db, AuthToken, sm) Then
                 Response.ClearError()
             Else
@@ -262,7 +262,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim sm As StationMaster = Nothing
         Dim outError As String = String.Empty
 
-        Using db As New SqlConnection(GlobalFunctions.SzConnection())
+        Using db As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If GalaxyTrackCoreService.TryGetStationOnConnection(db, AuthToken, sm) Then
                 Response.ClearError()
             Else
@@ -307,7 +307,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim sm As StationMaster = Nothing
         Dim outError As String = String.Empty
 
-        Using db As New SqlConnection(GlobalFunctions.SzConnection())
+        Using db As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If GalaxyTrackCoreService.TryGetStationOnConnection(db, AuthToken, sm) Then
                 Response.ClearError()
             Else
@@ -376,7 +376,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim sm As StationMaster = Nothing
         Dim outError As String = String.Empty
 
-        Using db As New SqlConnection(GlobalFunctions.SzConnection())
+        Using db As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If GalaxyTrackCoreService.TryGetStationOnConnection(db, AuthToken, sm) Then
                 Response.ClearError()
             Else

@@ -17,7 +17,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim upStation As StationMaster = Nothing
         Dim ErrMsg As String = String.Empty
 
-        Using Cn = New SqlConnection(GlobalFunctions.ConnStr)
+        Using Cn = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             ' When this returns False it must still hand back a station carrying ErrCode and
             ' ErrMsg, because the Else branch reads them.
             If GalaxyTrackCoreService.TryGetStationOnConnection(Cn, AuthToken, upStation) Then
@@ -87,7 +87,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim upStation As StationMaster = Nothing
         Dim ErrMsg As String = String.Empty
 
-        Using Cn = New SqlConnection(GlobalFunctions.ConnStr)
+        Using Cn = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             If GalaxyTrackCoreService.TryGetStationOnConnection(Cn, AuthToken, upStation) Then
                 umResp.ClearError()
             Else
@@ -141,7 +141,7 @@ QtyCompare=@QtyCompare, Barcode=@Barcode where idItemUnitMeasureType=@idItemUnit
         Dim upStation As StationMaster = Nothing
         Dim ErrMsg As String = String.Empty
 
-        Using Cn = New SqlConnection(GlobalFunctions.ConnStr)
+        Using Cn = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             If GalaxyTrackCoreService.TryGetStationOnConnection(Cn, AuthToken, upStation) Then
                 umResp.ClearError()
             Else
@@ -186,7 +186,7 @@ QtyCompare=@QtyCompare, Barcode=@Barcode where idItemUnitMeasureType=@idItemUnit
         Dim ErrMsg As String = String.Empty
         Dim coreResp As New CoreResponse(ErrorCode.Unknown, CantDoCmdMsg)
 
-        Using Cn = New SqlConnection(GlobalFunctions.ConnStr)
+        Using Cn = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             If GalaxyTrackCoreService.TryGetStationOnConnection(Cn, AuthToken, upStation) Then
                 coreResp.ClearError()
             Else
@@ -194,7 +194,7 @@ QtyCompare=@QtyCompare, Barcode=@Barcode where idItemUnitMeasureType=@idItemUnit
             End If
 
             If Not coreResp.IsError Then
-                If GalaxyTrackCoreService._SendEmailAlert(Cn, AlertObs) Then
+                If GalaxyTrackCoreService.LogEmailAlert(Cn, AlertObs) Then
                     coreResp.ClearError()
                 Else
                     ' ErrMsg is never filled on this path, so a failed send reports SQLError with
@@ -215,7 +215,7 @@ QtyCompare=@QtyCompare, Barcode=@Barcode where idItemUnitMeasureType=@idItemUnit
         Dim upStation As StationMaster = Nothing
         Dim boListResp As New BackOrderItemListResponse(ErrorCode.Unknown, CantDoCmdMsg)
 
-        Using Cn = New SqlConnection(GlobalFunctions.ConnStr)
+        Using Cn = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             If GalaxyTrackCoreService.TryGetStationOnConnection(Cn, AuthToken, upStation) Then
                 boListResp.ClearError()
             Else
@@ -313,7 +313,7 @@ DoneRun:
         Dim upStation As StationMaster = Nothing
         Dim boListResp As New BackOrderItemListResponse(ErrorCode.Unknown, CantDoCmdMsg)
 
-        Using Cn = New SqlConnection(GlobalFunctions.ConnStr)
+        Using Cn = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             If GalaxyTrackCoreService.TryGetStationOnConnection(Cn, AuthToken, upStation) Then
                 boListResp.ClearError()
             Else

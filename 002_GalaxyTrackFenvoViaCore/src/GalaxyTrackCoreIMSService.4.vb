@@ -74,7 +74,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         ' The result starts as ERR_UNKNOWN, so any path that never sets or clears it reports an
         ' unknown error.
         Dim result As CoreResponse = New CoreResponse(ErrorCode.ERR_UNKNOWN, Global.Resources.StringTable.GetString(1864))
-        Using cn As SqlConnection = New SqlConnection(GlobalFunctions.SQLConnectionString())
+        Using cn As SqlConnection = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If (GalaxyTrackCoreService.TryGetStationOnConnection(cn, AuthToken, StationInfo)) Then
                 result.ClearError()
             Else

@@ -108,7 +108,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim errStation As StationMaster = Nothing
         Dim blnFound As Boolean = False
         Dim errMsg As String = String.Empty
-        Using sqlConn As New SqlConnection(GlobalFunctions.DatabaseConnectionString())
+        Using sqlConn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             'Get Station from Authentication Token
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(sqlConn, AuthToken, errStation) Then
                 ' errStation carries the failure code and message when the token check fails.
@@ -227,7 +227,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim res As New PalletReceiptListResponse(ErrorCode.Invalid_Application_Parameter, CMN_ERR_INIT)
         Dim errStation As StationMaster = Nothing
         Dim errMsg As String = String.Empty
-        Using sqlConn As New SqlConnection(GlobalFunctions.DatabaseConnectionString())
+        Using sqlConn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             'Get Station from Authentication Token
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(sqlConn, AuthToken, errStation) Then
                 res.SetError(errStation.ErrCode, errStation.ErrMsg)
@@ -304,7 +304,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim res As New PalletLocationListResponse(ErrorCode.Invalid_Application_Parameter, CMN_ERR_INIT)
         Dim errStation As StationMaster = Nothing
         Dim errMsg As String = String.Empty
-        Using sqlConn As New SqlConnection(GlobalFunctions.DatabaseConnectionString())
+        Using sqlConn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             'Get Station from Authentication Token
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(sqlConn, AuthToken, errStation) Then
                 res.SetError(errStation.ErrCode, errStation.ErrMsg)

@@ -38,7 +38,7 @@ Partial Public Class GalaxyTrackCoreIMSService
 #End Region
 
     Public Function GetUserList() As UserListResponse Implements ICoreIMSService.GetUserList
-        Return GalaxyTrackCoreService.SharedGetUserList()
+        Return GalaxyTrackCoreService.GetAllUsers()
     End Function
 
 #Region "Functions"
@@ -65,7 +65,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         ' entry with its error cleared.
         results.Add(New InventoryWithPalletLocationListResponse(255, My.Resources.ServerErrMsg_GENERAL))
 
-        Using conn As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Using conn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
             If GalaxyTrackCoreService.TryGetStationOnConnection(conn, AuthToken, myStation) Then
 
@@ -180,7 +180,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         ' failure. It is cleared only after the station check passes.
         Dim result As New IMSActivityRecordListResponse(255, My.Resources.ServerErrMsg_GENERAL)
 
-        Using conn As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Using conn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
             If GalaxyTrackCoreService.TryGetStationOnConnection(conn, AuthToken, myStation) Then
                 result.ClearError()
@@ -300,7 +300,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim myStation As StationMaster = Nothing
         Dim errMsg As String = String.Empty
 
-        Using conn As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Using conn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
             If GalaxyTrackCoreService.TryGetStationOnConnection(conn, AuthToken, myStation) Then
                 result.ClearError()
@@ -372,7 +372,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim myStation As StationMaster = Nothing
         Dim errMsg As String = String.Empty
 
-        Using conn As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Using conn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
             If GalaxyTrackCoreService.TryGetStationOnConnection(conn, AuthToken, myStation) Then
                 result.ClearError()

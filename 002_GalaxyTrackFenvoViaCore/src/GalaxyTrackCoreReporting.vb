@@ -20,7 +20,7 @@ Public Class GalaxyTrackCoreReporting
 
         ' Each call opens and disposes its own connection, so no connection state is shared
         ' between service calls.
-        Using MyConnection As New SqlClient.SqlConnection(GetConnectionString)
+        Using MyConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             Dim Result As String = ""
 
             If GalaxyTrackCoreService.OpenConnection(MyConnection, Result) Then
@@ -52,7 +52,7 @@ Public Class GalaxyTrackCoreReporting
         Dim FuncName As String = GalaxyTrackCoreService.GetClientAddress
         Dim Response As New UserActivityListResponse(ERR_STILL_IN_PROGRESS, MSG_STILL_IN_PROGRESS)
 
-        Using MyConnection As New SqlClient.SqlConnection(GetConnectionString)
+        Using MyConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             Dim Result As String = ""
 
             If GalaxyTrackCoreService.OpenConnection(MyConnection, Result) Then
@@ -78,7 +78,7 @@ Public Class GalaxyTrackCoreReporting
         Dim FuncName As String = GalaxyTrackCoreService.GetClientAddress
         Dim Response As New UserActivityListResponse(ERR_STILL_IN_PROGRESS, MSG_STILL_IN_PROGRESS)
 
-        Using MyConnection As New SqlClient.SqlConnection(GetConnectionString)
+        Using MyConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             Dim Result As String = ""
 
             If GalaxyTrackCoreService.OpenConnection(MyConnection, Result) Then
@@ -104,7 +104,7 @@ Public Class GalaxyTrackCoreReporting
         Dim FuncName As String = GalaxyTrackCoreService.GetClientAddress
         Dim Response As New UserActivityListResponse(ERR_STILL_IN_PROGRESS, MSG_STILL_IN_PROGRESS)
 
-        Using MyConnection As New SqlClient.SqlConnection(GetConnectionString)
+        Using MyConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             Dim Result As String = ""
 
             If GalaxyTrackCoreService.OpenConnection(MyConnection, Result) Then
@@ -130,7 +130,7 @@ Public Class GalaxyTrackCoreReporting
         Dim FuncName As String = GalaxyTrackCoreService.GetClientAddress
         Dim Response As New BackOrderItemListResponse(ERR_STILL_IN_PROGRESS, MSG_STILL_IN_PROGRESS)
 
-        Using MyConnection As New SqlClient.SqlConnection(GetConnectionString)
+        Using MyConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             Dim Result As String = ""
 
             If GalaxyTrackCoreService.OpenConnection(MyConnection, Result) Then
@@ -161,7 +161,7 @@ Public Class GalaxyTrackCoreReporting
         Dim FuncName As String = GalaxyTrackCoreService.GetClientAddress
         Dim Response As New CartListResponse(ERR_STILL_IN_PROGRESS, MSG_STILL_IN_PROGRESS)
 
-        Using MyConnection As New SqlClient.SqlConnection(GetConnectionString)
+        Using MyConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             Dim Result As String = ""
 
             If GalaxyTrackCoreService.OpenConnection(MyConnection, Result) Then
@@ -191,7 +191,7 @@ Public Class GalaxyTrackCoreReporting
 
         ' The report methods return a bare list with no error code. A connection failure is only
         ' logged here.
-        Using MyConnection As New SqlClient.SqlConnection(GetConnectionString)
+        Using MyConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             Dim Result As String = ""
 
             If GalaxyTrackCoreService.OpenConnection(MyConnection, Result) Then
@@ -214,7 +214,7 @@ Public Class GalaxyTrackCoreReporting
 
         Dim ReportList As List(Of DaysOnBackorderReport)
 
-        Using MyConnection As New SqlClient.SqlConnection(GetConnectionString)
+        Using MyConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             Dim Result As String = ""
 
             If GalaxyTrackCoreService.OpenConnection(MyConnection, Result) Then
@@ -237,7 +237,7 @@ Public Class GalaxyTrackCoreReporting
 
         Dim ReportList As List(Of BOReport)
 
-        Using MyConnection As New SqlClient.SqlConnection(GetConnectionString)
+        Using MyConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             Dim Result As String = ""
 
             If GalaxyTrackCoreService.OpenConnection(MyConnection, Result) Then

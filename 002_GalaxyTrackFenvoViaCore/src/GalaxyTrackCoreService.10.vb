@@ -208,7 +208,7 @@ Partial Public Class GalaxyTrackCoreService
 
         Dim coreOrder As DBGalaxyOrder = Nothing
 
-        Using dbcore As System.Data.SqlClient.SqlConnection = New SqlClient.SqlConnection(GlobalFunctions.GetCoreConrStr())
+        Using dbcore As System.Data.SqlClient.SqlConnection = New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
             If LoadGalaxyOrder(dbcore, s, coreOrder) Then
 
@@ -314,7 +314,7 @@ Partial Public Class GalaxyTrackCoreService
 
         t = New StationMaster(ErrorCode.FatalError, "An unknown error occurred verifying station information.")
 
-        Using dbCore As SqlClient.SqlConnection = New SqlClient.SqlConnection(GlobalFunctions.GetCoreConrStr())
+        Using dbCore As SqlClient.SqlConnection = New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
             Return TryGetStationOnConnection(dbCore, s, t)
 

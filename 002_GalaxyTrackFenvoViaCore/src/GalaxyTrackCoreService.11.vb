@@ -7,10 +7,6 @@ Imports RenleTro.GalaxyTrack.FenvoVia.Core
 Partial Public Class GalaxyTrackCoreService
     Implements ICoreService
 
-    ''' <summary>
-    ''' Raised after a new email alert has been logged.
-    ''' </summary>
-    Public Shared Event EmailAlertRaised As EventHandler(Of EmailAlertEventArgs)
 
     Private Shared Function GetStationMaster(conn As SqlConnection, name As String) As StationMaster
         ' This error result is returned only when an exception is thrown before any row is read. A
@@ -179,7 +175,7 @@ Partial Public Class GalaxyTrackCoreService
         ' instead of being logged, even though the row is already stored.
         If (success = True) Then
             ' Raise the event to notify anyone interested that there's been a new email alert
-            RaiseEvent EmailAlertRaised(Nothing, New EmailAlertEventArgs(log))
+            RaiseEvent EmailAlertAdded(Nothing, New EmailAlertEventArgs(log))
         End If
         Return success
     End Function

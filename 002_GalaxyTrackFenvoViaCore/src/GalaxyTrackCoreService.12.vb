@@ -63,7 +63,7 @@ Partial Public Class GalaxyTrackCoreService
             sql = CoreSqlResource.CreateAuditTrackingManualConversion
         End If
 
-        Using c = New SqlConnection(GlobalFunctions.GetGalaxyTrackCoreISAConnectionString)
+        Using c = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
 
             ' The response starts as an Unknown error and is cleared only here. On failure, the
             ' error code and message are copied from sm and the insert below is skipped.
@@ -165,7 +165,7 @@ Partial Public Class GalaxyTrackCoreService
 
         sql = CoreSqlResource.GetManualConversionLocation
 
-        Using c = New SqlConnection(GlobalFunctions.GetGalaxyTrackCoreISAConnectionString)
+        Using c = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
 
             ' On failure, the error code and message are taken from sm and no statement is run.
             If TryGetStationOnConnection(c, s, sm) = True Then

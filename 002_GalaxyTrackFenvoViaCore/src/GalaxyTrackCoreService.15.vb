@@ -24,9 +24,40 @@ Partial Public Class GalaxyTrackCoreService
 
 
     ''' <summary>
+    ''' Gives a cancelled pick's shipment back to its sales order, on the caller's command (and so
+    ''' its transaction).
+    ''' </summary>
+    Private Function ReturnGalaxyShipmentToSO(ByVal sqlCmd As SqlCommand, ByVal ShipKey As Integer) As Boolean
+        Return ExecuteShipmentProcedure(sqlCmd, "apispReturnGalaxyShipmentToSO", ShipKey)
+    End Function
+
+    ''' <summary>
+    ''' Clears the picked quantities of a shipment and its items when its order is opened again.
+    ''' </summary>
+    Private Function UpdateShipmentAndShipItem(ByVal sqlCmd As SqlCommand, ByVal ShipKey As Integer) As Boolean
+        Return ExecuteShipmentProcedure(sqlCmd, "apispResetGalaxyShipmentPicked", ShipKey)
+    End Function
+
+    Private Function ExecuteShipmentProcedure(ByVal sqlCmd As SqlCommand, ByVal ProcName As String, ByVal ShipKey As Integer) As Boolean
+        Try
+            sqlCmd.Parameters.Clear()
+            sqlCmd.CommandType = CommandType.StoredProcedure
+            sqlCmd.CommandText = ProcName
+            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ShipKey", ShipKey))
+            Return sqlCmd.ExecuteNonQuery() > 0
+        Catch ex As Exception
+            AppLogger.LogMsg(LogLevel.Error, "{0} failed for shipment {1}: {2}", ProcName, ShipKey, ex.Message)
+            Return False
+        Finally
+            sqlCmd.CommandType = CommandType.Text
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Maps the update type to its stored procedure and runs it. Errors are logged and returned as
     ''' False rather than thrown.
     ''' </summary>
+
     Private Function ExecuteLineItemUpdate(ByVal sqlCmd As SqlCommand,
                                            ByVal LineItemId As Integer,
                                            ByVal Qty As Double,

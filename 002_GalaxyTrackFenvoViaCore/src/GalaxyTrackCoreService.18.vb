@@ -101,7 +101,17 @@ Partial Public Class GalaxyTrackCoreService
     ''' resources must return the same column names. A missing column makes the reader's name
     ''' indexer throw, which is caught here and turns the whole load into False.
     ''' </summary>
+    ''' <summary>
+    ''' The headers of LoadAllSalesOrders whose default ship priority is the one given.
+    ''' </summary>
+    Private Shared Function GetSalesOrderHeadersByShipPriority(s As SqlConnection, Priority As Integer, ByRef t As List(Of SageSalesOrder)) As Boolean
+        If Not LoadAllSalesOrders(s, t) Then Return False
+        t.RemoveAll(Function(o) o.dfltShipPriority <> Priority)
+        Return True
+    End Function
+
     Private Shared Function GetSageSalesOrders(s As SqlConnection, t As Integer, ByRef u As List(Of SageSalesOrder)) As Boolean
+
         GetSageSalesOrders = False
         ' u is always a fresh list, never Nothing, even when the call fails.
         u = New List(Of SageSalesOrder)

@@ -28,7 +28,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim station As StationMaster = Nothing
         Dim failedSerials As String = String.Empty
 
-        Using dbc As New SqlConnection(GetConnectionString())
+        Using dbc As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
             ' On failure the code reads ErrCode and ErrMsg from station, so the lookup must fill
             ' station even when it returns False.
@@ -114,7 +114,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim result As Integer = -2
         Dim failedSerials As String = String.Empty
 
-        Using dbc As New SqlConnection(GetConnectionString())
+        Using dbc As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(dbc, AuthToken, station) Then
                 getResp.SetError(station.ErrCode, station.ErrMsg)
@@ -182,7 +182,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim station As StationMaster = Nothing
         Dim result As String = String.Empty
 
-        Using dbc As New SqlConnection(GetConnectionString())
+        Using dbc As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(dbc, AuthToken, station) Then
                 getResp.SetError(station.ErrCode, station.ErrMsg)
@@ -238,7 +238,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim station As StationMaster = Nothing
         Dim errMsg As String = String.Empty
 
-        Using s As New SqlConnection(GetConnectionString())
+        Using s As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(s, AuthToken, station) Then
                 getResp.SetError(station.ErrCode, station.ErrMsg)
@@ -311,7 +311,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim station As StationMaster = Nothing
         Dim errMsg As String = String.Empty
 
-        Using s As New SqlConnection(GetConnectionString())
+        Using s As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(s, AuthToken, station) Then
                 getResp.SetError(station.ErrCode, station.ErrMsg)
@@ -384,7 +384,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim station As StationMaster = Nothing
         Dim errorMessage As String = String.Empty
 
-        Using s As New SqlConnection(GetConnectionString())
+        Using s As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(s, AuthToken, station) Then
                 getResp.SetError(station.ErrCode, station.ErrMsg)
@@ -434,7 +434,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim station As StationMaster = Nothing
         Dim result As String = String.Empty
 
-        Using dbc As New SqlConnection(GetConnectionString())
+        Using dbc As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(dbc, AuthToken, station) Then
                 getResp.SetError(station.ErrCode, station.ErrMsg)

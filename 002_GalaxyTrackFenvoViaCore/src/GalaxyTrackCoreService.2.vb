@@ -14,8 +14,6 @@ Imports System.Threading
 Partial Public Class GalaxyTrackCoreService
     Implements ICoreService
 #Region "Events"
-    Public Shared Event ClientStatusUpdated As ClientStatusUpdatedDelegate
-    Public Shared Event ClientConnectionChange As ClientConnectionChangeDelegate
 
 #End Region
     Friend Shared Function AuthenticateStation2(ByVal MachineCode As String, ByRef CurrentUser As UserRecord) As CoreAuthResponse
@@ -32,7 +30,7 @@ Partial Public Class GalaxyTrackCoreService
 
         ' Every exit inside the Try goes through Finally, so the connection is disposed even if an
         ' exception escapes.
-        Dim sql As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Dim sql As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
         Try
             If OpenConnection(sql) = False Then
                 _resp.SetError(ErrorCode.DatabaseError, "Unable to Open DB Connection")
@@ -89,7 +87,7 @@ Partial Public Class GalaxyTrackCoreService
 Done:
             ' The connected flag comes from the station lookup, not from the response. It is
             ' raised for found and not-found stations alike.
-            RaiseEvent ClientConnectionChange(_st, Not _st.IsError)
+            RaiseEvent ClientConnectionChanged(_st, Not _st.IsError)
 Done1:
 
         Finally
@@ -112,7 +110,7 @@ Finish:
         Dim IPAddress = GetClientAddress()
         Dim _station As StationMaster = Nothing
 
-        Using sql As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Using sql As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If OpenConnection(sql) = False Then Exit Sub
             _station = GetStationMaster(sql, AuthToken)
             If _station Is Nothing Then Exit Sub
@@ -121,7 +119,7 @@ Finish:
                 AppLogger.LogMsg(LogLevel.Error, "Unable to find station with code {0} in the GalaxyTrackCoreService.LogOff function for station update", _station.ToString())
             End If
             ' The disconnect event is raised even when ClearAuthToken fails.
-            RaiseEvent ClientConnectionChange(_station, False)
+            RaiseEvent ClientConnectionChanged(_station, False)
         End Using
 
     End Sub
@@ -131,7 +129,7 @@ Finish:
         Dim _resp As New UserListResponse(ErrorCode.UnknownError, "Unknown Failure Occured in the GalaxyTrackCoreService.GetUserList function")
         Dim _station As StationMaster = Nothing
 
-        Using sql As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Using sql As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If OpenConnection(sql) = False Then
                 _resp.SetError(ErrorCode.DatabaseError, "Unable to Open DB Connection")
                 GoTo Done
@@ -174,7 +172,7 @@ Done:
             GoTo Done
         End If
         Dim _st As StationMaster
-        Using _sqlDB As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Using _sqlDB As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If OpenConnection(_sqlDB) = False Then
                 _resp.SetError(ErrorCode.DatabaseError, "Unable to Open DB Connection")
                 GoTo Done
@@ -188,7 +186,7 @@ Done:
             _resp.ClearError()
             ' The status is only passed to event handlers here. Nothing is written to the
             ' database.
-            RaiseEvent ClientStatusUpdated(_st, Status)
+            RaiseEvent ClientStatusUpdate(_st, Status)
         End Using
 Done:
         Timer.Stop()
@@ -205,7 +203,7 @@ Done:
         Dim _result As Boolean = False
         ' This connection serves the station lookup and the per-order LoadSalesOrder calls. The
         ' ERP data comes from the separate connection below.
-        Using sql As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Using sql As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If Not TryGetStationOnConnection(sql, AuthToken, _st) Then
                 _resp.SetError(_st.ErrCode, _st.ErrMsg)
             Else

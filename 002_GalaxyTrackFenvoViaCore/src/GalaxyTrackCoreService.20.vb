@@ -243,7 +243,7 @@ Partial Public Class GalaxyTrackCoreService
 
             ' The full exception is passed to the logger, and the caller only sees False. Failures
             ' to connect, to run the query or to convert a value all look the same to the caller.
-            Logger.AppLogger.LogMsg(LogLevel.Normal, "Error loading sales orders: {0}", ex)
+            AppLogger.LogMsg(LogLevel.Normal, "Error loading sales orders: {0}", ex)
         End Try
 
         Return res

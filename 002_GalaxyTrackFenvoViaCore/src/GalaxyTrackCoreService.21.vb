@@ -196,7 +196,7 @@ Partial Public Class GalaxyTrackCoreService
     Friend Shared Function TryInsertStation(ByVal s As StationMaster) As Boolean
         Dim sOut As Boolean = False
         Try
-            Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetVaultConnStr())
+            Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
                 Dim connErr As String = ""
                 If OpenConnection(dbConn, connErr) Then
                     sOut = ClearAuthToken(dbConn, s)
@@ -216,7 +216,7 @@ Partial Public Class GalaxyTrackCoreService
     Friend Shared Function TryUpdateStation(ByVal s As StationMaster) As Boolean
         Dim sOut As Boolean = False
         Try
-            Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetVaultConnStr())
+            Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
                 Dim connErr As String = ""
                 If OpenConnection(dbConn, connErr) Then
                     sOut = ClearImsAuthToken(dbConn, s)
@@ -232,7 +232,7 @@ Partial Public Class GalaxyTrackCoreService
     Friend Shared Function RunMaintenanceScript() As Boolean
         Dim outvalue As Boolean = False
         Try
-            Using dbconn As New SqlClient.SqlConnection(GlobalFunctions.GetVaultConnStr())
+            Using dbconn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
                 Dim connErr As String = ""
                 If OpenConnection(dbconn, connErr) Then
                     ' CommandType is left as Text. SQL Server runs a batch made of just a
@@ -257,7 +257,7 @@ Partial Public Class GalaxyTrackCoreService
         ' Allocated before connecting, so callers get an empty list rather than Nothing when
         ' the connection fails.
         stationList = New List(Of StationMaster)
-        Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetVaultConnStr())
+        Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             Dim connErr As String = ""
             If OpenConnection(dbConn, connErr) Then
                 ' Build a station list
@@ -298,7 +298,7 @@ Partial Public Class GalaxyTrackCoreService
     ''' </summary>
     Friend Shared Function UpdateStation(ByVal s As StationMaster) As Boolean
         Dim sOut As Boolean = False
-        Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetVaultConnStr())
+        Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             Dim connErr As String = ""
             If OpenConnection(dbConn, connErr) Then
                 Try
@@ -324,7 +324,7 @@ Partial Public Class GalaxyTrackCoreService
     End Function
 
     Friend Shared Function InsertStation(ByVal s As StationMaster) As Boolean
-        Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetVaultConnStr())
+        Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             Dim connErr As String = ""
             If OpenConnection(dbConn, connErr) Then
                 Try
@@ -352,7 +352,7 @@ Partial Public Class GalaxyTrackCoreService
     End Function
 
     Friend Shared Function DeleteStation(stationName As String) As Boolean
-        Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetVaultConnStr())
+        Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             Dim connErr As String = ""
             If OpenConnection(dbConn, connErr) Then
                 Try
@@ -375,7 +375,7 @@ Partial Public Class GalaxyTrackCoreService
         ' Starts as Unknown so that any path that sets neither an error nor success still
         ' reports an error code.
         Dim response As New UserListResponse(ErrorCode.Unknown, "")
-        Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetVaultConnStr())
+        Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             Dim connErr As String = ""
             If OpenConnection(dbConn, connErr) Then
                 If Not LoadUsers(dbConn, response.UserList) Then

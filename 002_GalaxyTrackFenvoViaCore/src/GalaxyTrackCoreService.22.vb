@@ -122,7 +122,7 @@ Partial Public Class GalaxyTrackCoreService
 
         Using Conn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If OpenConnection(Conn, "") Then
-                If Not LoadCustomerEmails(Conn, msg.CustEmailList) Then
+                If Not GetAllCustomerEmail(Conn, msg.CustEmailList) Then
                     msg.SetError(ErrorCode.DatabaseFailure, "Unable to read customer email information")
                 Else
                     msg.ClearError()
@@ -316,7 +316,7 @@ Partial Public Class GalaxyTrackCoreService
                         Success = LoadAllSalesOrders(sageConn, sageOrders)
                     Case Else
                         ' Any priority other than All is passed on as its integer value.
-                        Success = LoadSalesOrdersByPriority(sageConn, CInt(priority), sageOrders)
+                        Success = GetSalesOrderHeadersByShipPriority(sageConn, CInt(priority), sageOrders)
                 End Select
 
                 If Not Success Then

@@ -21,8 +21,6 @@ Partial Public Class GalaxyTrackCoreService
     Implements ICoreService
 #Region "Private class level variables"
 
-  Private Shared _dbConnectionStateChanged As ServiceStateChangedDelegate
-
   Public Delegate Sub ClientConnectionChangeDelegate(StnMaster As StationMaster, IsLoggedOn As Boolean)
   Public Delegate Sub ClientStatusUpdatedDelegate(StnMaster As StationMaster, StnStatus As StationStatus)
   Public Delegate Sub ClientTransactionReceivedDelegate(StnMaster As StationMaster, TransactionType As String)
@@ -69,7 +67,24 @@ Partial Public Class GalaxyTrackCoreService
       PostDate = Date.Now
     End Sub
 
+    ''' <summary>
+    ''' The shipment of a packed order in the posting session given: one line per shipment item,
+    ''' numbered from 1.
+    ''' </summary>
+    Public Sub New(SessionKey As Integer, Order As GalaxyOrder)
+      Me.New()
+      Me.SessionKey = SessionKey
+      RefShipmentNo = CStr(Order.Shipment.ShipKey)
+      RefPackageNo = RefShipmentNo
+      SONumber = Order.SalesOrder.TranNo
+      ShipMethod = Order.SalesOrder.ShipMethodId
+      For Each item In Order.Shipment.Items
+        ShipmentLines.Add(New SageShipmentLine(ShipmentLines.Count + 1, item))
+      Next
+    End Sub
+
   End Class
+
 
   ''' <summary>
   ''' class to store Sage Shipment lines in
@@ -328,8 +343,8 @@ Partial Public Class GalaxyTrackCoreService
     If svcStatus.State <> newState Then
       svcStatus.State = newState
       ' No handler registered means the state still changes, only silently.
-      If _dbConnectionStateChanged IsNot Nothing Then
-        _dbConnectionStateChanged.Invoke(svcStatus)
+      If DBConnectionStateChangeEvent IsNot Nothing Then
+        DBConnectionStateChangeEvent.Invoke(svcStatus)
       End If
     End If
 

@@ -30,7 +30,7 @@ Partial Public Class GalaxyTrackCoreService
 		Dim result As RenleTro.GalaxyTrack.FenvoVia.Core.GalaxyOrderResponse = New GalaxyOrderResponse(ErrorCode.UnknownError, "Failed to retrieve sales order.")
 		Dim errUser As RenleTro.GalaxyTrack.FenvoVia.Core.StationMaster = Nothing
 		Dim ok As Boolean = False
-		Using Connection As SqlConnection = New SqlConnection(GetDBConnectionStr)
+		Using Connection As SqlConnection = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
 
 			' On failure, errUser still carries ErrCode and ErrMsg, which are returned at the Else
 			' branch.
@@ -168,7 +168,7 @@ AFTER_ADD_REMOVE:
 
 									If (ok) Then
 										'commit'
-										CommitLogTx(tx, result)
+										CommitOrRollback(tx, result)
 									Else
 										Logger.AppLogger.LogMsg(LogLevel.WARN, "Error updating counters, undoing changes.")
 										result.SetError(ErrorCode.GalaxyDBError, "Error updating galaxy sales order from Sage")
@@ -262,7 +262,7 @@ AFTER_ADD_REMOVE:
 										End If
 
 										If (ok) Then
-											CommitLogTx(tx, result)
+											CommitOrRollback(tx, result)
 											'return this sales order response'
 										Else
 											result.SetError(ErrorCode.GalaxyDBError, "Error updating galaxy sales order from Sage")
@@ -331,7 +331,7 @@ AFTER_ADD_REMOVE:
 
 
 										If (ok) Then
-											CommitLogTx(tx, result)
+											CommitOrRollback(tx, result)
 										Else
 											result.SetError(ErrorCode.GalaxyDBError, "Error updating galaxy export ticket and sales order from Sage")
 											Try
@@ -447,7 +447,7 @@ AFTER_ADD_REMOVE:
 		' Disposing the command does not end the transaction, so commit or rollback can follow the
 		' Using block.
 		If (ok) Then
-			CommitLogTx(tx, response)
+			CommitOrRollback(tx, response)
 		Else
 			response.SetError(ErrorCode.GalaxyDBError, "Error updating galaxy sales order from Sage")
 			Try

@@ -10,10 +10,6 @@ Imports RenleTro.GalaxyTrack.FenvoVia.Core.IO
 Imports RenleTro.GalaxyTrack.FenvoVia.Core.IMS
 Partial Public Class GalaxyTrackCoreService
     Implements ICoreService
-    ''' <summary>
-    ''' Shared by every service instance. The null-conditional invoke means no subscriber is needed.
-    ''' </summary>
-    Private Shared _clientTransactionReceived As ClientTransactionReceivedDelegate
 #Region "Picking"
 #Region "Update"
 
@@ -34,13 +30,13 @@ Partial Public Class GalaxyTrackCoreService
         ' transaction is rolled back.
         Dim CompletedSuccessfully = False
         Try
-            Using conn As New SqlConnection(GetConnectionString())
+            Using conn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
                 Dim connError As String = ""
                 If OpenConnection(conn, connError) Then
                     If TryGetStationOnConnection(conn, AuthToken, Client) Then
                         ' Listeners are notified only after the token resolves to a station, and
                         ' before any write.
-                        _clientTransactionReceived?.Invoke(Client, FuncName)
+                        ClientTransactionReceivedEvent?.Invoke(Client, FuncName)
                         'Set the order status, update the shipment status and keep track of the items deliever to the customer
                         Order.SalesOrder.Locked = True
                         Order.SalesOrder.LockedBy = "Alex"
@@ -129,7 +125,7 @@ Partial Public Class GalaxyTrackCoreService
 
         ' There is no outer Try here. An exception leaves the method without a rollback call or
         ' the timing log, and disposal of the connection discards the uncommitted work.
-        Using conn As New SqlConnection(GetConnectionString())
+        Using conn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             Dim connError As String = ""
             ' When the connection fails to open, the response keeps its initial critical error and
             ' no transaction is started.
@@ -148,7 +144,7 @@ Partial Public Class GalaxyTrackCoreService
                         Results.SetError(Client.ErrCode, Client.ErrMsg)
                     Else
 
-                        _clientTransactionReceived?.Invoke(Client, FuncName)
+                        ClientTransactionReceivedEvent?.Invoke(Client, FuncName)
 
                         CancelTransaction = conn.BeginTransaction("CancelTransaction")
 
@@ -310,11 +306,11 @@ Partial Public Class GalaxyTrackCoreService
         Dim Client As StationMaster = Nothing ' Instantiated as nothing so the compiler shuts up
 
         Try
-            Using conn As New SqlConnection(GetConnectionString())
+            Using conn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
                 Dim connError As String = ""
                 If OpenConnection(conn, connError) Then
                     If TryGetStationOnConnection(conn, AuthToken, Client) Then
-                        _clientTransactionReceived?.Invoke(Client, FuncName)
+                        ClientTransactionReceivedEvent?.Invoke(Client, FuncName)
                         ' Skipped when ShipKey is -1.
                         If (PickOrder.Shipment.ShipKey) <> -1 Then
                             ' The delete runs on the connection without a transaction, so it stays

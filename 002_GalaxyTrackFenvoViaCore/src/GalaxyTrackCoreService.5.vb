@@ -17,7 +17,7 @@ Public Function PausePickOrder(AuthToken As String, PickOrder As GalaxyOrder) As
     Dim Success As Boolean = False
 
     Try
-        Using DatCon As New SqlConnection(GlobalFunctions.GetCommCellDBConnStr())
+        Using DatCon As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If TryGetStationOnConnection(DatCon, AuthToken, SvcClnt) Then
                 RaiseEvent ClientTransactionReceived(SvcClnt, "PausePickOrder")
                 Dim SqlTx As SqlClient.SqlTransaction = DatCon.BeginTransaction("PausePickOrder")
@@ -87,7 +87,7 @@ Public Function AssignCartToShipment(AuthToken As String, CartId As String, Ship
     Dim Resp As New CoreResponse(ErrorCode.UnknownError, "Unknown error")
     Dim SvcClnt As StationMaster = Nothing
 
-    Using DBConn As New SqlConnection(GlobalFunctions.GetCommCellDBConnStr())
+    Using DBConn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
         If OpenConnection(DBConn, "") Then
             SvcClnt = GetStationMaster(DBConn, AuthToken)
             ' If no station comes back, the response stays UnknownError.
@@ -130,7 +130,7 @@ Public Function LookupCart(AuthToken As String, CartID As String) As CartRespons
     Dim Resp As New CartResponse(ErrorCode.UnknownError, "Unknown error")
     Dim SvcClnt As StationMaster = Nothing
 
-    Using DBConn As New SqlConnection(GlobalFunctions.GetCommCellDBConnStr())
+    Using DBConn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
         If OpenConnection(DBConn, "") Then
             SvcClnt = GetStationMaster(DBConn, AuthToken)
             If SvcClnt IsNot Nothing Then
@@ -166,7 +166,7 @@ Public Function LookupAllShipmentCarts(AuthToken As String, CartID As String) As
     Dim Resp As New CartListResponse(ErrorCode.UnknownError, "Unknown error")
     Dim SvcClnt As StationMaster = Nothing
 
-    Using DBConn As New SqlConnection(GlobalFunctions.GetCommCellDBConnStr())
+    Using DBConn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
         If OpenConnection(DBConn, "") Then
             SvcClnt = GetStationMaster(DBConn, AuthToken)
             If SvcClnt IsNot Nothing Then
@@ -208,7 +208,7 @@ Public Function RemoveCartFromShipments(AuthToken As String, CartId As String) A
     Dim Resp As New CoreResponse(ErrorCode.UnknownError, "Unknown error")
     Dim SvcClnt As StationMaster = Nothing
 
-    Using DBConn As New SqlConnection(GlobalFunctions.GetCommCellDBConnStr())
+    Using DBConn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
         If OpenConnection(DBConn, "") Then
             SvcClnt = GetStationMaster(DBConn, AuthToken)
             If SvcClnt IsNot Nothing Then
@@ -249,7 +249,7 @@ Public Function GetSalesOrdersToPack(AuthToken As String) As SalesOrderListRespo
     Dim Resp As New SalesOrderListResponse(ErrorCode.UnknownError, "Unknown error")
     Dim SvcClnt As StationMaster = Nothing
 
-    Using ComCon As New SqlConnection(GlobalFunctions.GetCommCellDBConnStr())
+    Using ComCon As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
         If TryGetStationOnConnection(ComCon, AuthToken, SvcClnt) Then
             RaiseEvent ClientTransactionReceived(SvcClnt, "GetSalesOrdersToPack")
             ' Clearing the error here is what lets the Sage step below run.

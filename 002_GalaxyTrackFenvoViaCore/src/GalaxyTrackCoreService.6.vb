@@ -28,7 +28,7 @@ Partial Public Class GalaxyTrackCoreService
         Dim ordRSP As New GalaxyOrderResponse(ErrorCode.Unknown, "The request has not been processed.")
         Dim fld As StationMaster = Nothing
         Dim bResult As Boolean = False
-        Using dbc As New System.Data.SqlClient.SqlConnection(GlobalFunctions.GetGalaxyConnectionString())
+        Using dbc As New System.Data.SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             Dim ConnErrMsg As String = ""
             If OpenConnection(dbc, ConnErrMsg) = False Then
                 ordRSP.SetError(ErrorCode.SQLError, AppErrStr(ret_SQLError_Connection))
@@ -66,7 +66,7 @@ Partial Public Class GalaxyTrackCoreService
             Dim gSO As DBGalaxyOrder = Nothing
             If ordRSP.IsError = False Then
                 ' The shipment's SOKey is passed as a string to find the Galaxy order.
-                If GetGalaxySO(dbc, CStr(sShipment.SOKey), gSO) = False Then
+                If SelectSalesOrderByID(dbc, CStr(sShipment.SOKey), gSO) = False Then
                     ordRSP.SetError(ErrorCode.SQLError, AppErrStr(ret_GalaxySO_SQLProblem))
                 ElseIf gSO Is Nothing Then
                     ordRSP.SetError(ErrorCode.RecordNotFound, String.Format(AppErrStr(ret_GalaxySO_Missing), sShipment.SOKey))

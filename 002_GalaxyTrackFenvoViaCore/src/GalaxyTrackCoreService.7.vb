@@ -26,7 +26,7 @@ Partial Public Class GalaxyTrackCoreService
             Dim MethodName As String = GetClientAddress()
             Dim Usr As StationMaster = Nothing
 
-            Using cn As New SqlConnection(GlobalFunctions.BuildConnection())
+            Using cn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
                 Dim errMsg As String = ""
                 If OpenConnection(cn, errMsg) Then

@@ -20,7 +20,7 @@ Partial Public Class GalaxyTrackCoreService
 
         Dim bCompleteSuccess As Boolean = False
         Try
-            Using SqlConnection As New SqlClient.SqlConnection(GlobalFunctions.GetSqlConnectionString())
+            Using SqlConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
                 Dim sErrMsg As String = ""
                 If OpenConnection(SqlConnection, sErrMsg) Then
 
@@ -233,7 +233,7 @@ Partial Public Class GalaxyTrackCoreService
                                     Next
 
                                     Observation = New EmailAlertObservation(EmailAlertObservation.EmailAlertType.WebServiceNotice, sEmailSubject, sEmailBody)
-                                    SendEmailAlert(SqlConnection, Observation)
+                                    LogEmailAlert(SqlConnection, Observation)
                                 End If
                             End If
                         End If
@@ -265,7 +265,7 @@ Partial Public Class GalaxyTrackCoreService
     Public Function InsertIMSActivityRecord(
         SqlCmd As SqlClient.SqlCommand,
         AuthToken As String,
-        ActData As IMS.IMSActivityRecord) As CoreResponse Implements ICoreService.InsertIMSActivityRecord
+        ActData As IMS.IMSActivityRecord) As CoreResponse
         Dim sw As Stopwatch = Stopwatch.StartNew
         Dim sClientAddress As String = GetClientAddress()
 
@@ -273,7 +273,7 @@ Partial Public Class GalaxyTrackCoreService
         Dim oClient As StationMaster = Nothing
 
         ' Auth client
-        Using SqlConnection As New SqlClient.SqlConnection(GlobalFunctions.GetSqlConnectionString())
+        Using SqlConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
             ' ---- check to see if client is authenticated
             If TryGetStationOnConnection(SqlConnection, AuthToken, oClient) Then
@@ -314,7 +314,7 @@ Partial Public Class GalaxyTrackCoreService
         Dim oPackLoc As New IMS.PalletLocation
 
         Try
-            Using SqlConnection As New SqlClient.SqlConnection(GlobalFunctions.GetSqlConnectionString())
+            Using SqlConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
                 Dim sErrMsg As String = ""
                 If OpenConnection(SqlConnection, sErrMsg) Then
 
@@ -381,7 +381,7 @@ Partial Public Class GalaxyTrackCoreService
 
         ' There is no outer Try here, so exceptions from opening, authentication or the writes
         ' reach the caller instead of becoming an error response.
-        Using SqlConnection As New SqlClient.SqlConnection(GlobalFunctions.GetSqlConnectionString())
+        Using SqlConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             Dim sErrMsg As String = ""
             If OpenConnection(SqlConnection, sErrMsg) Then
 

@@ -14,7 +14,6 @@ Imports RenleTro.GalaxyTrack.FenvoVia.Core.XPO
 Partial Public Class GalaxyTrackCoreService
     Implements ICoreService
 
-    Public Shared Event PackSlipLogged As EventHandler(Of EmailManager.PackSlipEventArgs)
 
     Public Function GetBillToShipToAddressesBySalesOrder(AuthToken As String, SalesOrderNo As String) As BillToShipToAddressResponse Implements ICoreService.GetBillToShipToAddressesBySalesOrder
         Dim sw As Stopwatch = Stopwatch.StartNew
@@ -83,7 +82,7 @@ Partial Public Class GalaxyTrackCoreService
         Dim res As New ItemResponse(ErrorCode.Unknown)
         Dim thisStationMaster As StationMaster = Nothing
 
-        Using GalaxySubConnection As New SqlConnection(GlobalFunctions.GetGalaxySubConnectionString())
+        Using GalaxySubConnection As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If OpenConnection(GalaxySubConnection, "") Then
                 thisStationMaster = GetStationMaster(GalaxySubConnection, AuthToken)
                 ' If GetStationMaster returns Nothing, res keeps the ErrorCode.Unknown it was
@@ -123,7 +122,7 @@ Partial Public Class GalaxyTrackCoreService
         Dim res As New ItemResponse(ErrorCode.Unknown)
         Dim thisStationMaster As StationMaster = Nothing
 
-        Using GalaxySubConnection As New SqlConnection(GlobalFunctions.GetGalaxySubConnectionString())
+        Using GalaxySubConnection As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If OpenConnection(GalaxySubConnection, "") Then
                 thisStationMaster = GetStationMaster(GalaxySubConnection, AuthToken)
                 If thisStationMaster IsNot Nothing Then
@@ -162,7 +161,7 @@ Partial Public Class GalaxyTrackCoreService
         Dim thisStationMaster As StationMaster = Nothing
         Dim ok As Integer = 0
 
-        Using GalaxySubConnection As New SqlConnection(GlobalFunctions.GetGalaxySubConnectionString())
+        Using GalaxySubConnection As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If OpenConnection(GalaxySubConnection, "") Then
                 thisStationMaster = GetStationMaster(GalaxySubConnection, AuthToken)
                 If thisStationMaster IsNot Nothing Then
@@ -179,7 +178,7 @@ Partial Public Class GalaxyTrackCoreService
             If res.IsError = False Then
                 ' This second connection is also built from the GalaxySub connection string,
                 ' not Sage 500.
-                Using orderConn As New SqlConnection(GlobalFunctions.GetGalaxySubConnectionString())
+                Using orderConn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
                     If OpenConnection(orderConn, "") Then
                         ' The response is replaced by whatever ReadAvailableQty returns, so
                         ' fields set earlier on res survive only if that method keeps them.
@@ -206,7 +205,7 @@ Partial Public Class GalaxyTrackCoreService
         Dim res As New SlotLocationResponse(ErrorCode.Unknown)
         Dim thisStationMaster As StationMaster = Nothing
 
-        Using GalaxySubConnection As New SqlConnection(GlobalFunctions.GetGalaxySubConnectionString())
+        Using GalaxySubConnection As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If OpenConnection(GalaxySubConnection, "") Then
                 thisStationMaster = GetStationMaster(GalaxySubConnection, AuthToken)
                 If thisStationMaster IsNot Nothing Then
@@ -248,7 +247,7 @@ Partial Public Class GalaxyTrackCoreService
         Dim thisStationMaster As StationMaster = Nothing
 
         Dim verifyPartner As Boolean = False
-        Using GalaxySubConnection As New SqlConnection(GlobalFunctions.GetGalaxySubConnectionString())
+        Using GalaxySubConnection As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If TryGetStationOnConnection(GalaxySubConnection, authToken, thisStationMaster) Then
                 res.ClearError()
             Else
@@ -275,11 +274,11 @@ Partial Public Class GalaxyTrackCoreService
                             End If
                         End If
 
-                        SetStationUser(GalaxySubConnection, authToken, activity.UserId)
+                        SetUserLoggedInStatus(GalaxySubConnection, authToken, activity.UserId)
                         ' The station is reloaded after SetStationUser so the event carries
                         ' the new logged-in user, not the copy loaded before the change.
                         thisStationMaster = GetStationMaster(GalaxySubConnection, authToken)
-                        RaiseEvent ClientConnectionChange(thisStationMaster, True)
+                        RaiseEvent ClientConnectionChanged(thisStationMaster, True)
 
                     Case UserActivity.ActivityType.BillandShip
                         AppLogger.LogMsg(LogLevel.Info, "auth token {0} imsauth {1}", MaskAuthToken(thisStationMaster.AuthToken), MaskAuthToken(thisStationMaster.IMSAuthToken))
@@ -290,8 +289,8 @@ Partial Public Class GalaxyTrackCoreService
                         If (thisStationMaster.AuthToken IsNot Nothing And thisStationMaster.IMSAuthToken IsNot Nothing) Then
                             verifyPartner = True
                         Else
-                            SetStationUser(GalaxySubConnection, authToken, -1)
-                            RaiseEvent ClientConnectionChange(thisStationMaster, True)
+                            SetUserLoggedInStatus(GalaxySubConnection, authToken, -1)
+                            RaiseEvent ClientConnectionChanged(thisStationMaster, True)
                         End If
 
 
@@ -301,7 +300,7 @@ Partial Public Class GalaxyTrackCoreService
                     Case Audits.PackSlipLogged
                         Dim newPackSlip As New EmailManager.PackSlipLog(activity.ActivityTime, activity.CustID, activity.SalesOrder, activity.Data)
                         InsertPackSlipLog(GalaxySubConnection, newPackSlip)
-                        RaiseEvent PackSlipLogged(Nothing, New EmailManager.PackSlipEventArgs(newPackSlip))
+                        RaiseEvent PackSlipPrinted(Nothing, New EmailManager.PackSlipEventArgs(newPackSlip))
 
                 End Select
 

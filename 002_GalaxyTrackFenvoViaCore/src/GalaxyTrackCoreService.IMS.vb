@@ -17,7 +17,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         ' Nothing in this method opens cn, so every command below depends on the station check
         ' leaving the connection open. Each call gets its own connection, which is closed at End
         ' Using.
-        Using cn As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Using cn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(cn, AuthToken, station) Then
                 rtn.SetError(station.ErrCode, station.ErrMsg)
             Else
@@ -52,7 +52,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim sw As Stopwatch = Stopwatch.StartNew
         GalaxyTrackCoreService.GetClientAddress() : Dim rtn As New CoreResponse(ErrorCode.UnknownError)
         Dim station As StationMaster = Nothing, stationid As String = ""
-        Using cn As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Using cn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(cn, AuthToken, station) Then
                 rtn.SetError(station.ErrCode, station.ErrMsg)
             Else
@@ -81,7 +81,7 @@ Partial Public Class GalaxyTrackCoreIMSService
     Public Function InsertPalletLocation(ByVal AuthToken As String,
                                      ByVal Pallet As PalletLocation,
                                      ByVal IsHistorical As Boolean) _
-                                     As CoreResponse
+                                     As CoreResponse Implements ICoreIMSService.InsertPalletLocation
         'Always the first line in each service method
         Dim sw As Stopwatch = Stopwatch.StartNew
         GalaxyTrackCoreService.GetClientAddress() : Dim rtn As New CoreResponse(ErrorCode.UnknownError)
@@ -96,7 +96,7 @@ Partial Public Class GalaxyTrackCoreIMSService
             sql = "Insert into PalletLocationHistory (PalletID,FromLocation,ToLocation,State,CreatedBy,CreatedDttm) 
                                                 values (@PalletID, @FromLocation, @ToLocation, @State, @User, @TimeStamp)"
         End If
-        Using cn As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Using cn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(cn, AuthToken, station) Then
                 rtn.SetError(station.ErrCode, station.ErrMsg)
             Else
@@ -123,12 +123,12 @@ Partial Public Class GalaxyTrackCoreIMSService
 
     <Obsolete("Use CreateItemUnitMeasure Instead")>
     Public Function InsertItemUMData(ByVal AuthToken As String,
-                                ByVal Item As ProductItem) As CoreResponse
+                                ByVal Item As ProductItem) As CoreResponse Implements ICoreIMSService.InsertItemUMData
         'Always the first line in each service method
         Dim sw As Stopwatch = Stopwatch.StartNew
         GalaxyTrackCoreService.GetClientAddress() : Dim rtn As New CoreResponse(ErrorCode.UnknownError)
         Dim station As StationMaster = Nothing, stationid As String = ""
-        Using cn As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Using cn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(cn, AuthToken, station) Then
                 rtn.SetError(station.ErrCode, station.ErrMsg)
             Else
@@ -158,7 +158,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim sw As Stopwatch = Stopwatch.StartNew
         GalaxyTrackCoreService.GetClientAddress() : Dim rtn As New CoreResponse(ErrorCode.UnknownError)
         Dim station As StationMaster = Nothing, stationid As String = ""
-        Using cn As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Using cn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(cn, AuthToken, station) Then
                 rtn.SetError(station.ErrCode, station.ErrMsg)
             Else
@@ -197,7 +197,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim sw As Stopwatch = Stopwatch.StartNew
         GalaxyTrackCoreService.GetClientAddress() : Dim rtn As New CoreResponse(ErrorCode.UnknownError)
         Dim station As StationMaster = Nothing, err As String = ""
-        Using cn As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Using cn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(cn, AuthToken, station) Then
                 rtn.SetError(station.ErrCode, station.ErrMsg)
             Else
@@ -282,12 +282,12 @@ Partial Public Class GalaxyTrackCoreIMSService
     End Function
 
     Public Function UpdateItemData(ByVal AuthToken As String,
-                                ByVal Item As ProductItem) As CoreResponse
+                                ByVal Item As ProductItem) As CoreResponse Implements ICoreIMSService.UpdateItemData
         'Always the first line in each service method
         Dim sw As Stopwatch = Stopwatch.StartNew
         GalaxyTrackCoreService.GetClientAddress() : Dim rtn As New CoreResponse(ErrorCode.UnknownError)
         Dim station As StationMaster = Nothing, err As String = ""
-        Using cn As New SqlClient.SqlConnection(GlobalFunctions.GetConnectionString())
+        Using cn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If Not GalaxyTrackCoreService.TryGetStationOnConnection(cn, AuthToken, station) Then
                 rtn.SetError(station.ErrCode, station.ErrMsg)
             Else

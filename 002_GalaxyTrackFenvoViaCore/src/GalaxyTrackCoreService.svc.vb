@@ -69,7 +69,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim Response As New IMS.PalletLocationListResponse(ErrorCode.Unsuccessful, "Process was unsuccessful. General error.")
         Dim SM As StationMaster = Nothing
         Dim sErrorMsg As String = String.Empty
-        Using Conn As New SqlClient.SqlConnection(WebConnectionString)
+        Using Conn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
             ' On failure SM's error code and message are copied, so SM must be set even when the
             ' check fails. Conn is not opened in this method.
             If GalaxyTrackCoreService.TryGetStationOnConnection(Conn, AuthToken, SM) Then
@@ -140,7 +140,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim SM As StationMaster = Nothing
         Dim ErrorMsg As String = String.Empty
 
-        Using Conn As New SqlClient.SqlConnection(WebConnectionString)
+        Using Conn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
 
             If GalaxyTrackCoreService.TryGetStationOnConnection(Conn, AuthToken, SM) Then
                 Response.ClearError()
@@ -222,7 +222,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim Response As New IMS.InventoryResponse(ErrorCode.Unsuccessful, "Process was unsuccessful. General error.")
         Dim SM As StationMaster = Nothing
 
-        Using Conn As New SqlClient.SqlConnection(WebConnectionString)
+        Using Conn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
 
             If GalaxyTrackCoreService.TryGetStationOnConnection(Conn, AuthToken, SM) Then
                 Response.ClearError()
@@ -273,7 +273,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim SM As StationMaster = Nothing
         Dim ErrorMessage As String = String.Empty
 
-        Using Conn As New SqlClient.SqlConnection(WebConnectionString)
+        Using Conn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
 
             If GalaxyTrackCoreService.TryGetStationOnConnection(Conn, AuthToken, SM) Then
                 Response.ClearError()

@@ -49,7 +49,7 @@ Partial Public Class GalaxyTrackCoreService : Implements ICoreService
             RetVal.SetError(ErrorCode.NoAuthKey, LocalString(43852))
         Else
             Dim Client As StationMaster
-            Using conn As New SqlConnection(GlobalFunctions.GetConnectionString())
+            Using conn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
                 If OpenConnection(conn, "") Then
                     Client = ReadStation(conn, stationKey)
                     If Client.IsError Then
@@ -145,7 +145,7 @@ Partial Public Class GalaxyTrackCoreService : Implements ICoreService
     Friend Shared Sub ReportStationDisconnect(stationKey As String)
         Dim ip As String = GetClientAddress()
         Dim TheClient As StationMaster = Nothing
-        Using conn As New SqlConnection(GlobalFunctions.GetConnectionString())
+        Using conn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If OpenConnection(conn, "") Then
                 TheClient = GetStationMaster(conn, stationKey)
                 If TheClient Is Nothing Then Return

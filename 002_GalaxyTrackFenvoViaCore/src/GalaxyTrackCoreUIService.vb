@@ -106,13 +106,13 @@ Public Class GalaxyTrackCoreUIService
     End Function
 
     Public Function GetUserList() As UserListResponse Implements ICoreUIService.GetUserList
-        Return GalaxyTrackCoreService.GetUserList()
+        Return GalaxyTrackCoreService.GetAllUsers()
     End Function
     Public Function UpdateUser(User As UserRecord) As Boolean Implements ICoreUIService.UpdateUser
-        Return GalaxyTrackCoreService.UpdateUser(User)
+        Return GalaxyTrackCoreService.EditUser(User)
     End Function
     Public Function InsertUser(User As UserRecord) As Boolean Implements ICoreUIService.InsertUser
-        Return GalaxyTrackCoreService.InsertUser(User)
+        Return GalaxyTrackCoreService.AddUser(User)
     End Function
     Public Function DeleteUser(User As UserRecord) As Boolean Implements ICoreUIService.DeleteUser
         Return GalaxyTrackCoreService.DeleteUser(User)

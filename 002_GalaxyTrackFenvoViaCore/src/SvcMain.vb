@@ -90,9 +90,9 @@ Public Class SvcMain
 
         mCoreIMSHost = New System.ServiceModel.ServiceHost(GetType(GalaxyTrackCoreIMSService))
 
-        mCoreUIHost = New System.ServiceModel.ServiceHost(GetType(GalaxyTrackUIService))
+        mCoreUIHost = New System.ServiceModel.ServiceHost(GetType(GalaxyTrackCoreUIService))
 
-        mCoreReporting = New System.ServiceModel.ServiceHost(GetType(GalaxyTrackReportingService))
+        mCoreReporting = New System.ServiceModel.ServiceHost(GetType(GalaxyTrackCoreReporting))
 
         'Add discovery to the services.
         mCoreHost.Description.Behaviors.Add(New ServiceDiscoveryBehavior())
