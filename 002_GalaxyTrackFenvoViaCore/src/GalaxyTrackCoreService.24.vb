@@ -354,7 +354,7 @@ Partial Public Class GalaxyTrackCoreService
 
     ' OperationContext.Current is only set while a WCF operation is running. This must be called
     ' from inside a service call.
-    Return TryCast(OperationContext.Current.IncomingMessageProperties(RemoteEndpointMessageProperty.Name), RemoteEndpointMessageProperty).Address
+    Return TryCast(OperationContext.Current.IncomingMessageProperties(RemoteEndpointMessageProperty.Name), RemoteEndpointMessageProperty)?.Address
 
   End Function
 
