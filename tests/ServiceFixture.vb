@@ -13,6 +13,8 @@ Public Class ServiceFixture
     Public Shared ReadOnly RepoRoot As String = FindRepoRoot()
     Private ReadOnly mSql As Process
     Private ReadOnly mService As TestService
+    Private ReadOnly mSettingsPort As Integer = GalaxyTrack.FenvoVia.Core.App.Configuration.SQLServerPort
+
 
     Public Sub New()
         Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & Path.Combine(Path.GetTempPath(), "gt-tests-eventlog"))
@@ -48,6 +50,10 @@ Public Class ServiceFixture
     Public Sub Dispose() Implements IDisposable.Dispose
         mService.StopService()
         If Not mSql.HasExited Then mSql.Kill()
+        ' A test that saves the settings must not leave this run's port in the settings file.
+        GalaxyTrack.FenvoVia.Core.App.Configuration.SQLServerPort = mSettingsPort
+        GalaxyTrack.FenvoVia.Core.App.Configuration.Write()
+
     End Sub
 
     Private Shared Function FreePort() As Integer
