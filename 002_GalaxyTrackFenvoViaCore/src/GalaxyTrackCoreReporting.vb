@@ -565,6 +565,7 @@ Public Class GalaxyTrackCoreReporting
 
         Try
             Using MyCommand As New SqlCommand(SP, s)
+                MyCommand.CommandType = CommandType.StoredProcedure
                 ' The parameter names must match the procedures' declared parameters; the same
                 ' pair is sent whichever ReportType was chosen.
                 MyCommand.Parameters.Add("@ShPriority", SqlDbType.Int).Value = ShippingPriority
@@ -606,6 +607,7 @@ Public Class GalaxyTrackCoreReporting
 
         Try
             Using MyCommand As New SqlCommand(SP, s)
+                MyCommand.CommandType = CommandType.StoredProcedure
                 ' Only the date is sent to the procedure; any time part of ReportDate is passed
                 ' along as given.
                 MyCommand.Parameters.Add("@ActDate", SqlDbType.DateTime).Value = ReportDate

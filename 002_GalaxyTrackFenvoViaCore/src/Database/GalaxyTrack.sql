@@ -628,11 +628,12 @@ AS
 SELECT COUNT(*) FROM (SELECT Name FROM dbo.StationMaster GROUP BY Name HAVING COUNT(*) > 1) m;
 GO
 
+-- A part of a sales order number finds every order that contains it.
 CREATE PROCEDURE dbo.STSP_GET_USER_ACTIVITY_BY_SALES_ORDER @SalesOrder VARCHAR(10)
 AS
 SELECT a.ActivityTime, a.ActType, u.UserName, a.StationName, a.SalesOrder, a.CustID, a.Data
 FROM dbo.UserActivity a LEFT JOIN dbo.Users u ON u.UserID = a.UserID
-WHERE a.SalesOrder = @SalesOrder ORDER BY a.ActivityTime;
+WHERE a.SalesOrder LIKE '%' + @SalesOrder + '%' ORDER BY a.ActivityTime;
 GO
 
 -- Dates arrive as text (yyyy-MM-dd); both days are included whole.
