@@ -49,6 +49,7 @@ Partial Public Class GalaxyTrackCoreIMSService
 
         Try
             Using cmd As New SqlCommand("usp_IMSPalletReceipt_Upd", db)
+                cmd.CommandType = CommandType.StoredProcedure
                 cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@PalletID", Pallet.PalletID, 50, True))
                 cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@PONumber", Pallet.PONumber, 50, True))
                 cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@Vendor", Pallet.Vendor, 50, True))
@@ -110,6 +111,7 @@ Partial Public Class GalaxyTrackCoreIMSService
 
         Try
             Using cmd As New SqlCommand(query, db)
+                cmd.CommandType = CommandType.StoredProcedure
                 cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@PalletID", Pallet.PalletID, 50, True))
                 cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ToLocation", Pallet.ToLocation, 50, True))
                 cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@FromLocation", Pallet.FromLocation, 50, True))
@@ -161,6 +163,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim query As String = "usp_InventoryMaster_Upd"
         Try
             Using cmd As New SqlCommand(query, db)
+                cmd.CommandType = CommandType.StoredProcedure
                 ' pk and sQty are sent as text with Int32.MaxValue as the size, so no length
                 ' limit applies to them here.
                 cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@id", CStr(Item.pk), Int32.MaxValue, True))

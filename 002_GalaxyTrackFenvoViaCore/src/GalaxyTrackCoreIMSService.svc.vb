@@ -34,6 +34,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         lst = Nothing
         Try
             Using sqlCmd As New SqlCommand(sqlSB, s)
+                sqlCmd.CommandType = CommandType.StoredProcedure
                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SlotID", SentLocationID, 10, False))
                 Using dr As SqlDataReader = sqlCmd.ExecuteReader
                     Dim locs As New SortedList(Of String, SlotLocation)
@@ -151,6 +152,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         lst = Nothing
         Try
             Using sqlCmd As New SqlCommand(sqlSB, s)
+                sqlCmd.CommandType = CommandType.StoredProcedure
                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ItemID", SentItemID, 50, True))
                 Using dr As SqlDataReader = sqlCmd.ExecuteReader
                     lst = New List(Of ProductItem)
@@ -186,6 +188,7 @@ Partial Public Class GalaxyTrackCoreIMSService
 
         Try
             Using sqlCmd As New SqlCommand(sqlSB, s)
+                sqlCmd.CommandType = CommandType.StoredProcedure
                 ' The ID sent for a multi-product lookup is passed as the pallet ID.
                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@PalletID", SentItemID, 50, True))
                 ' Set before the query runs, so a pallet with no items still returns True with
@@ -267,6 +270,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         lst = Nothing
         Try
             Using sqlCmd As New SqlCommand(sqlSB, s)
+                sqlCmd.CommandType = CommandType.StoredProcedure
                 ' The parameter is added in both cases and carries Nothing when open pallets are
                 ' requested.
                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@PalletID", SentPalletID, 50, True))

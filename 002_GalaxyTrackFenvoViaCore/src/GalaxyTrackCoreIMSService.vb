@@ -241,7 +241,7 @@ Partial Public Class GalaxyTrackCoreIMSService
                     comm.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@begDate", New DateTime(sentBeginDate.Year, sentBeginDate.Month, sentBeginDate.Day, 0, 0, 0), False))
                     comm.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@endDate", New DateTime(sentEndDate.Year, sentEndDate.Month, sentEndDate.Day, 23, 59, 59), False))
 
-                ElseIf RetrieveGoal = "Slot" Or RetrieveGoal = "Pallet" Or RetrieveGoal = "ItemID" Then
+                ElseIf RetrieveGoal = "Slot" Or RetrieveGoal = "Pallet" Or RetrieveGoal = "ItemID" Or RetrieveGoal = "User" Then
 
                     comm.Parameters.Clear()
                     comm.CommandText = QueryText
@@ -266,7 +266,7 @@ Partial Public Class GalaxyTrackCoreIMSService
                         IMSActRec.Timestamp = GetDateValue(r("timestamp"), DateTime.MinValue)
                         IMSActRec.TransactionType = GetStringValue(r("TransactionType"), "", True)
                         IMSActRec.Activity = GetStringValue(r("Activity"), "", True)
-                        IMSActRec.BINLocation = GetStringValue(r("BINLocation"), "", True)
+                        IMSActRec.BINLocation = GetStringValue(r("BinLoc"), "", True)
                         IMSActRec.PalletID = GetStringValue(r("PalletID"), "", True)
                         IMSActRec.ItemID = GetStringValue(r("ItemID"), "", True)
                         IMSActRec.Quantity = GetIntegerValue(r("Qty"), -1)

@@ -89,7 +89,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim sql As String = ""
         ' The flag only chooses the target table. Both statements take the same columns and
         ' parameter names, so the parameter block below serves either one.
-        If IsHistorical Then
+        If Not IsHistorical Then
             sql = "Insert into PalletLocation (PalletID,FromLocation,ToLocation,State,CreatedBy,CreatedDttm) 
                                                 values (@PalletID, @FromLocation, @ToLocation, @State, @User, @TimeStamp)"
         Else

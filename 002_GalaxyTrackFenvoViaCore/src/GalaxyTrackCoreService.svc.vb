@@ -18,11 +18,11 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim result As Boolean = False
         Dim cmdText As String
         If SearchField = "ToLocation" Then
-            cmdText = ""
+            cmdText = "select * from dbo.IMSPalletLocation where ToLocation = @SlotID"
         ElseIf SearchField = "PalletID" Then
-            cmdText = ""
+            cmdText = "select * from dbo.IMSPalletLocation where PalletID = @SlotID"
         ElseIf SearchField = "" Then
-            cmdText = ""
+            cmdText = "select * from dbo.IMSPalletLocation"
         Else
             Return False
         End If
@@ -248,6 +248,7 @@ Partial Public Class GalaxyTrackCoreIMSService
                                 cu.PalletID = GetStringValue(dr.Item("PalletID"), "", True)
                                 cu.sQty = GetIntegerValue(dr.Item("Qty"), -1)
                                 cu.RowVer = GetRowversionValue(dr.Item("rowver"), Nothing)
+                                Response.InventoryItem = cu
 
                             Else
                                 Response.SetError(ErrorCode.NoDataFound, "No Data Found")
