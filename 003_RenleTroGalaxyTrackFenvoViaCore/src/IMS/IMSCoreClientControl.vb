@@ -76,8 +76,7 @@ Namespace IMS
         End Sub
 
         ' Restart Method
-        Public Sub Restart(
-EndPointName As String, SerialNumber As String)
+        Public Sub Restart(EndPointName As String, SerialNumber As String)
             ' ThreadMain picks up the new endpoint and serial. Setting _CloseEvent makes its next
             ' pass log off, discard the current client and build a new one against _EndPointName.
             _EndPointName = EndPointName
