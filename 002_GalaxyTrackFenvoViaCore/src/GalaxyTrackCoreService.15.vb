@@ -83,6 +83,7 @@ Partial Public Class GalaxyTrackCoreService
                     Return False
             End Select
 
+            sqlCmd.CommandType = CommandType.StoredProcedure
             sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@LineId", LineItemId))
             sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@NewQty", Qty))
 
@@ -91,6 +92,8 @@ Partial Public Class GalaxyTrackCoreService
         Catch ex As Exception
             result = False
             AppLogger.LogMsg(LogLevel.FATAL, "Unable to validate {0} item {1} qty {2}. Error: {3}", LineItemId, Qty, UpdateType, ex.Message)
+        Finally
+            sqlCmd.CommandType = CommandType.Text
         End Try
 
         Return result
@@ -113,6 +116,7 @@ Partial Public Class GalaxyTrackCoreService
 
             sqlCmd.Parameters.Clear()
             sqlCmd.CommandText = "apispUpdateGalaxyOrderLineQtyPickedForShipping"
+            sqlCmd.CommandType = CommandType.StoredProcedure
 
             sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ShippingUid", ShippingOrderID))
             sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ItemID", shipmentItem.ItemID, 50, False))
@@ -158,6 +162,8 @@ Partial Public Class GalaxyTrackCoreService
 
             Return oReturn
 
+        Finally
+            sqlCmd.CommandType = CommandType.Text
         End Try
 
     End Function
@@ -179,6 +185,7 @@ Partial Public Class GalaxyTrackCoreService
             sqlCmd.Parameters.Clear()
 
             sqlCmd.CommandText = "apispUpdateGalaxyShippingDetailStatus"
+            sqlCmd.CommandType = CommandType.StoredProcedure
             sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ShippingUid", ShippingOrderID))
             sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ItemID", itemID, 50, False))
             sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SlotLocation", slotLocation, 50, False))
@@ -190,6 +197,8 @@ Partial Public Class GalaxyTrackCoreService
             bSuccess = False
             AppLogger.LogMsg(LogLevel.ERROR, String.Format("Error while updating shipping detail. {0}", ex))
 
+        Finally
+            sqlCmd.CommandType = CommandType.Text
         End Try
 
         Return bSuccess
@@ -207,6 +216,7 @@ Partial Public Class GalaxyTrackCoreService
         Try
             sqlCmd.Parameters.Clear()
             sqlCmd.CommandText = "apispCreateImsActivity"
+            sqlCmd.CommandType = CommandType.StoredProcedure
             sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@Timestamp", ims.Timestamp, False))
             sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@TransactionType", ims.TransactionType, 50, False))
             sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@Activity", ims.Activity, 50, False))
@@ -229,6 +239,8 @@ Partial Public Class GalaxyTrackCoreService
 
         Catch ex As Exception
             oReturn.SetError(ErrorCode.IMSActivityRecordInsertError, ex.Message)
+        Finally
+            sqlCmd.CommandType = CommandType.Text
         End Try
         Return oReturn
     End Function
@@ -249,6 +261,7 @@ Partial Public Class GalaxyTrackCoreService
             'NOTE: Quantity at location always reflects the Reserve (Picking Area) where pickers can pick from.
 
             Using readQty As New SqlCommand("apispGetGalaxyQuantityForItemSlotLocation", sqlConn)
+                readQty.CommandType = CommandType.StoredProcedure
                 readQty.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ItemID", shipmentItem.ItemID, 50, False))
                 readQty.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SlotLocation", shipmentItem.PickedFromSlotLocation, 50, False))
 
@@ -299,6 +312,7 @@ Partial Public Class GalaxyTrackCoreService
 
                 sqlCmd.Parameters.Clear()
                 sqlCmd.CommandText = "apispGetGalaxyQuantityForItemSlotLocation"
+                sqlCmd.CommandType = CommandType.StoredProcedure
 
                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ItemID", shipmentItem.ItemID, 50, False))
                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SlotLocation", shipmentItem.PickedFromSlotLocation, 50, False))
@@ -332,6 +346,8 @@ Partial Public Class GalaxyTrackCoreService
             oReturn.SetError(ErrorCode.NoPickLocation, ex.Message)
             oReturn.AvailableQty = 0
             AppLogger.LogMsg(LogLevel.ERROR, String.Format("Unexpected database error while getting quantity at slot location. {0}", ex.Message))
+        Finally
+            sqlCmd.CommandType = CommandType.Text
         End Try
 
         Return oReturn
@@ -352,6 +368,7 @@ Partial Public Class GalaxyTrackCoreService
 
             sqlCmd.Parameters.Clear()
             sqlCmd.CommandText = "apispGetGalaxyPalletListForLocationAndItem"
+            sqlCmd.CommandType = CommandType.StoredProcedure
             sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@LocationID", locationId, 50, False))
             Dim drReader As SqlDataReader = sqlCmd.ExecuteReader()
 
@@ -371,6 +388,8 @@ Partial Public Class GalaxyTrackCoreService
             ' Failures are only logged, and rows read before the error are still returned. An
             ' empty list can therefore mean either no pallets or a failed query.
             AppLogger.LogMsg(LogLevel.ERROR, String.Format("Error while getting pallets for location. {0}", ex))
+        Finally
+            sqlCmd.CommandType = CommandType.Text
         End Try
 
         Return result
@@ -403,6 +422,7 @@ Partial Public Class GalaxyTrackCoreService
                 sqlCmd.Parameters.Clear()
 
                 sqlCmd.CommandText = "apispGetGalaxyQuantityForPalletID"
+                sqlCmd.CommandType = CommandType.StoredProcedure
                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ItemID", shipmentItem.ItemID.Trim(), 50, False))
                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SlotLocation", shipmentItem.PickedFromSlotLocation.Trim(), 50, False))
                 ' The guard above does not check locationid, so Nothing makes Trim throw and is
@@ -482,6 +502,8 @@ Partial Public Class GalaxyTrackCoreService
             oReturn.SetError(ErrorCode.InventoryUpdateError, String.Format("Unable to return picked item to stock; {0}.", ex.Message))
 
             Return oReturn
+        Finally
+            sqlCmd.CommandType = CommandType.Text
         End Try
 
 

@@ -256,6 +256,7 @@ ItemID = @ItemID and ToteID = @toteId
                 End If
 
                 command.Parameters.Add(SqlConnectionManager.AsSqlParameter("@status", cart.Status))
+                command.Parameters.Add(SqlConnectionManager.AsSqlParameter("@created", cart.CreateDate, True))
                 command.Parameters.Add(SqlConnectionManager.AsSqlParameter("@cartID", cart.CartId, 50))
                 success = command.ExecuteNonQuery() = 1
             End Using
@@ -383,6 +384,7 @@ update OoShipmentDetail set QtyPicked = @qty,Status=@status where ShipKey = @shi
                 command.Parameters.Add(SqlConnectionManager.AsSqlParameter("@qty", qty))
                 command.Parameters.Add(SqlConnectionManager.AsSqlParameter("@status", status))
                 command.Parameters.Add(SqlConnectionManager.AsSqlParameter("@shipKey", shipKey))
+                command.Parameters.Add(SqlConnectionManager.AsSqlParameter("@serialKey", shipKey))
                 success = command.ExecuteNonQuery = 1
             End Using
         Catch ex As Exception
