@@ -29,7 +29,7 @@ Public Class frmEditEmailCustomer
         ' Add any initialization after the InitializeComponent() call.
         Me.CustomerEmailRec = CustEmailRec
         lueCustomerID.Properties.DataSource = DBManager.GetActiveSageCustomerList
-        lueCustomerID.Properties.DisplayMember = "CustName"
+        lueCustomerID.Properties.DisplayMember = "CustID"
         ' save the list of customer IDs
         mlstCustID = ExistingCustID
 

@@ -48,7 +48,7 @@ Partial Public Class frmMain
 
         ' The tray manager must exist before RestoreWindowState, because the MinimizeToSysTray
         ' setter forwards to it.
-        mTrayMgr = New MinToSysTrayMgr(Me, True)
+        mTrayMgr = New MinToSysTrayMgr(Me, mMinimizeToSysTray)
 
         RestoreWindowState()
         chkKeepWindowOnTop.Checked = TopMost
@@ -216,10 +216,10 @@ Partial Public Class frmMain
             End If
 
             Select Case e
-                ' StationAdded does not look for an existing row. Only the Added event goes
-                ' through StationUpdated, which updates a row in place when one exists.
+                ' ConnStarted and Added go through StationUpdated, which updates a row in place
+                ' when one exists.
                 Case StationEventType.ConnStarted
-                    StationAdded(p)
+                    Me.StationUpdated(p)
                 Case StationEventType.ConnStopped
                     Me.StationConnectionChanged(p)
                 Case StationEventType.Added

@@ -188,8 +188,8 @@ Partial Public Class GalaxyTrackCoreService
                 Try
 
                     Using cmd As SqlCommand = conn.CreateCommand()
-                        cmd.CommandText = "INSERT INTO " & CustomerEmailRecord.TABLE_NAME & "(CustID, CustName, EmailAddresses, CCEmailAddresses, ReplyToEmailAddress, Subject, TextBody, CreatedDate, LastProcessed ) " _
-                                             & "VALUES (@CustID, @CustName, @EmailAddresses, @CCEmailAddresses, @ReplyToEmailAddress, @Subject, @TextBody, @CreatedDate, @LastProcessed )"
+                        cmd.CommandText = "UPDATE " & CustomerEmailRecord.TABLE_NAME & " SET CustName = @CustName, EmailAddresses = @EmailAddresses, CCEmailAddresses = @CCEmailAddresses, ReplyToEmailAddress = @ReplyToEmailAddress, " _
+                                             & "Subject = @Subject, TextBody = @TextBody, LastProcessed = @LastProcessed WHERE CustID = @CustID"
                         cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CustomerEmailRecord.PROP_CUST_ID, email.CustID, 50, False))
                         cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CustomerEmailRecord.PROP_CUST_NAME, email.CustName, 500, False))
                         cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CustomerEmailRecord.PROP_EMAIL_ADDRESSES, email.EmailAddresses, 500, False))
@@ -227,7 +227,7 @@ Partial Public Class GalaxyTrackCoreService
             If OpenConnection(Conn, "") Then
                 Try
 
-                    Using cmd As New SqlCommand("DELETE FROM " & CustomerEmailRecord.TABLE_NAME & " WHERE RowId = @CustID", Conn)
+                    Using cmd As New SqlCommand("DELETE FROM " & CustomerEmailRecord.TABLE_NAME & " WHERE CustID = @CustID", Conn)
                         cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CustomerEmailRecord.PROP_CUST_ID, email.CustID, 50, False))
 
                         Return (cmd.ExecuteNonQuery() = 1)

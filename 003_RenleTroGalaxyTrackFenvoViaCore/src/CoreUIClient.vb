@@ -10,6 +10,7 @@ Imports RenleTro.Threading
 Public Class CoreUIClient
     Inherits DuplexClientBase(Of ICoreUIService)
     Implements ICoreUIService
+    Implements IDisposable
 
     ''' <summary>
     ''' callbackInstance receives the service's callbacks, so its object must implement
@@ -33,6 +34,25 @@ Public Class CoreUIClient
 
     Public Sub New(callbackInstance As InstanceContext, binding As Channels.Binding, remoteAddress As EndpointAddress)
         MyBase.New(callbackInstance, binding, remoteAddress)
+    End Sub
+
+    ''' <summary>
+    ''' Mono 6.8's duplex client never ends its receive loop on Close, so Close waits out the close
+    ''' timeout and then throws; there the channel is aborted instead. Elsewhere this is the base Close.
+    ''' </summary>
+    Public Overloads Sub Close()
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then
+            MyBase.Abort()
+        Else
+            MyBase.Close()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Using ends in Dispose, which closes the client: through Close above, so Mono aborts it.
+    ''' </summary>
+    Private Sub DisposeClient() Implements IDisposable.Dispose
+        Close()
     End Sub
 
     ''' <summary>
