@@ -1,5 +1,4 @@
 Imports System.Collections.Concurrent
-Imports System.ServiceModel
 Imports RenleTro.Threading
 Imports RenleTro.Utility
 Imports DB = GalaxyTrack.FenvoVia.CoreUI.DBManager
@@ -10,39 +9,36 @@ Imports DB = GalaxyTrack.FenvoVia.CoreUI.DBManager
 ''' </summary>
 <Collection("service")>
 Public Class ControlPanelTests
-    Implements IDisposable
 
     ''' <summary>The key frmEditUser hashes a saved PIN with and LoginForm1 hashes the typed one with.</summary>
     Private Const PinHashKey As String = "YOUR_PIN_HASH_KEY"
 
     Private ReadOnly Fx As ServiceFixture
-    Private ReadOnly Poker As Threading.Timer
 
     Public Sub New(fx As ServiceFixture)
         Me.Fx = fx
         Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
-        Poker = New Threading.Timer(AddressOf Poke, Nothing, 2000, 2000)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Poker.Dispose()
     End Sub
 
     ''' <summary>
-    ''' Mono 6.8's net.tcp listener can miss a connection that arrives just as it starts waiting for
-    ''' one (it checks its queue, then registers its wait); the client then waits for the preamble
-    ''' answer until the next connection releases it. Every DBManager call is a new connection, so
-    ''' while a test runs one comes every 2 s.
+    ''' Runs a call of the control panel the way these tests can rely on under Mono 6.8:
+    ''' on a thread of its own, because Mono opens a client's channel factory inside a
+    ''' TransactionScope that it never ends, so the calling thread keeps an ambient transaction (on a
+    ''' pool thread the in-process service could later run its SQL in it and keep the stand-in's
+    ''' databases locked); and a moment after the previous call, because Mono's net.tcp listener
+    ''' starts waiting for the next connection about 100 ms after accepting one and can miss a
+    ''' connection that arrives just then (it checks its queue before it registers its wait).
     ''' </summary>
-    Private Shared Sub Poke(state As Object)
-        Dim client As New CoreUIClient(New InstanceContext(New CoreUICallbackHandler()), "netTcp_CoreUI")
-        Try
-            client.GetVersion()
-        Catch ex As Exception
-        Finally
-            client.Abort()
-        End Try
-    End Sub
+    Private Shared Function Ui(Of T)(action As Func(Of T)) As T
+        Dim result As T
+        Dim th As New Threading.Thread(Sub()
+                                           Threading.Thread.Sleep(250)
+                                           result = action()
+                                       End Sub)
+        th.Start()
+        th.Join()
+        Return result
+    End Function
 
     Private Class ClientControl
         Inherits CoreUIClientControl
@@ -82,8 +78,8 @@ Public Class ControlPanelTests
     <Fact>
     Public Sub SavedOperatorPinLogsInAndOthersDoNot()
         Dim saved = Security.EncryptStringHMACSHA256AsBase64("4711", PinHashKey)
-        Assert.True(DB.AddUser(New UserRecord With {.UserName = "CP-LOGIN", .UserPin = saved, .Active = True}))
-        Dim listed = DB.GetUserList().Single(Function(u) u.UserName = "CP-LOGIN")
+        Assert.True(Ui(Function() DB.AddUser(New UserRecord With {.UserName = "CP-LOGIN", .UserPin = saved, .Active = True})))
+        Dim listed = Ui(Function() DB.GetUserList()).Single(Function(u) u.UserName = "CP-LOGIN")
         Assert.True(listed.Active)
         Assert.Equal(Security.EncryptStringHMACSHA256AsBase64("4711", PinHashKey), listed.UserPin)
         Assert.NotEqual(Security.EncryptStringHMACSHA256AsBase64("4712", PinHashKey), listed.UserPin)
@@ -91,34 +87,34 @@ Public Class ControlPanelTests
 
     <Fact>
     Public Sub OperatorsAreAddedEditedAndDeleted()
-        Assert.True(DB.AddUser(New UserRecord With {.UserName = "CP-OPER", .UserPin = "x", .Active = True, .AdminLevel = 0}))
-        Dim user = DB.GetUserList().Single(Function(u) u.UserName = "CP-OPER")
+        Assert.True(Ui(Function() DB.AddUser(New UserRecord With {.UserName = "CP-OPER", .UserPin = "x", .Active = True, .AdminLevel = 0})))
+        Dim user = Ui(Function() DB.GetUserList()).Single(Function(u) u.UserName = "CP-OPER")
         user.AdminLevel = 1
         user.Active = False
-        Assert.True(DB.UpdateUser(user))
-        Dim edited = DB.GetUserList().Single(Function(u) u.UserName = "CP-OPER")
+        Assert.True(Ui(Function() DB.UpdateUser(user)))
+        Dim edited = Ui(Function() DB.GetUserList()).Single(Function(u) u.UserName = "CP-OPER")
         Assert.Equal(1, edited.AdminLevel)
         Assert.False(edited.Active)
-        Assert.True(DB.DeleteUser(edited))
-        Assert.DoesNotContain(DB.GetUserList(), Function(u) u.UserName = "CP-OPER")
+        Assert.True(Ui(Function() DB.DeleteUser(edited)))
+        Assert.DoesNotContain(Ui(Function() DB.GetUserList()), Function(u) u.UserName = "CP-OPER")
         ' Another edit or delete of the removed operator changes no row.
-        Assert.False(DB.UpdateUser(edited))
-        Assert.False(DB.DeleteUser(edited))
+        Assert.False(Ui(Function() DB.UpdateUser(edited)))
+        Assert.False(Ui(Function() DB.DeleteUser(edited)))
     End Sub
 
     <Fact>
     Public Sub StationsAreAddedEditedAndDeleted()
         Dim stn As New StationMaster With {.Name = "CP-STN", .Description = "Added", .IPAddress = "10.1.1.2", .ActivationKey = "QXBwfFNpZw==", .LicenseKey = "TElD"}
-        Assert.True(DB.AddStation(stn, 0))
-        Dim listed = DB.GetStationList().Single(Function(s) s.Name = "CP-STN")
+        Assert.True(Ui(Function() DB.AddStation(stn, 0)))
+        Dim listed = Ui(Function() DB.GetStationList()).Single(Function(s) s.Name = "CP-STN")
         Assert.Equal({"Added", "10.1.1.2", "QXBwfFNpZw==", "TElD"}, {listed.Description, listed.IPAddress, listed.ActivationKey, listed.LicenseKey})
         stn.Description = "Edited"
-        Assert.True(DB.UpdateStation(stn))
-        Assert.Equal("Edited", DB.GetStationList().Single(Function(s) s.Name = "CP-STN").Description)
-        Assert.True(DB.DeleteStation("CP-STN"))
-        Assert.DoesNotContain(DB.GetStationList(), Function(s) s.Name = "CP-STN")
-        Assert.False(DB.UpdateStation(stn))
-        Assert.False(DB.DeleteStation("CP-STN"))
+        Assert.True(Ui(Function() DB.UpdateStation(stn)))
+        Assert.Equal("Edited", Ui(Function() DB.GetStationList()).Single(Function(s) s.Name = "CP-STN").Description)
+        Assert.True(Ui(Function() DB.DeleteStation("CP-STN")))
+        Assert.DoesNotContain(Ui(Function() DB.GetStationList()), Function(s) s.Name = "CP-STN")
+        Assert.False(Ui(Function() DB.UpdateStation(stn)))
+        Assert.False(Ui(Function() DB.DeleteStation("CP-STN")))
     End Sub
 
     Private Sub AddSageOrder(soKey As Integer, tranNo As String, status As Integer, priority As Integer)
@@ -132,20 +128,20 @@ Public Class ControlPanelTests
     Public Sub MaintainOrdersFindsAnOpenSageOrderOnly()
         AddSageOrder(940101, "0000940101", 1, 1)
         AddSageOrder(940102, "0000940102", 4, 1)
-        Dim found = DB.GetSalesOrder("0000940101")
+        Dim found = Ui(Function() DB.GetSalesOrder("0000940101"))
         Assert.False(found.IsError, found.ErrMsg)
         Assert.Equal(940101, found.SageSalesOrder.SalesOrder.SOKey)
         Assert.Equal("Order Customer", found.SageSalesOrder.SalesOrder.CustName)
         Assert.Equal(3D, found.SageSalesOrder.ItemList.Single().QtyOrd)
-        Assert.Equal(ErrorCode.SalesOrderNotOpen, DB.GetSalesOrder("0000940102").ErrCode)
-        Assert.Equal(ErrorCode.SalesOrderNotFound, DB.GetSalesOrder("0000940199").ErrCode)
+        Assert.Equal(ErrorCode.SalesOrderNotOpen, Ui(Function() DB.GetSalesOrder("0000940102")).ErrCode)
+        Assert.Equal(ErrorCode.SalesOrderNotFound, Ui(Function() DB.GetSalesOrder("0000940199")).ErrCode)
     End Sub
 
     <Fact>
     Public Sub OrderResetReportsFailureAndRecordsNoActivityWhileItsDeleteIsHidden()
         Dim user As New UserRecord With {.UserID = 1, .UserName = "CP-RESET"}
         ' DeleteSalesOrderRecord's statement is StringTable.GetString(82480), which decodes to nothing.
-        Assert.False(DB.DeleteSalesOrder(940201, "940201", user))
+        Assert.False(Ui(Function() DB.DeleteSalesOrder(940201, "940201", user)))
         Assert.Equal(0L, CLng(Fx.Exec("GalaxyTrack", "SELECT COUNT(*) FROM UserActivity WHERE Data = '940201'")))
     End Sub
 
@@ -153,39 +149,39 @@ Public Class ControlPanelTests
     Public Sub OpenSalesOrdersAreFilteredByShipPriorityBeforeTheGalaxyTrackLookup()
         AddSageOrder(940301, "0000940301", 1, CInt(SageShipPriority.RFU4))
         ' No open order has priority 5: the filter leaves nothing to look up.
-        Dim none = DB.GetOpenSalesOrders(SageShipPriority.RFU5, SalesOrderStatus.Open)
+        Dim none = Ui(Function() DB.GetOpenSalesOrders(SageShipPriority.RFU5, SalesOrderStatus.Open))
         Assert.False(none.IsError, none.ErrMsg)
         Assert.Empty(none.SalesOrders)
         ' The order of priority 4 reaches LoadSalesOrder, whose statement is StringTable.GetString(78772).
-        Assert.Equal(ErrorCode.DatabaseFailure, DB.GetOpenSalesOrders(SageShipPriority.RFU4, SalesOrderStatus.Open).ErrCode)
+        Assert.Equal(ErrorCode.DatabaseFailure, Ui(Function() DB.GetOpenSalesOrders(SageShipPriority.RFU4, SalesOrderStatus.Open)).ErrCode)
     End Sub
 
     <Fact>
     Public Sub CustomerEmailsAreAddedEditedAndDeletedForASageCustomer()
         Fx.Exec("Sage500", "INSERT INTO AR_Customer (CustID, CustName) VALUES ('CP-CUST', 'Email Customer')")
-        Dim cust = DB.GetActiveSageCustomerList().Single(Function(c) c.CustID = "CP-CUST")
+        Dim cust = Ui(Function() DB.GetActiveSageCustomerList()).Single(Function(c) c.CustID = "CP-CUST")
         Dim rec As New CustomerEmailRecord("reply@example.com", "Shipped", "Body") With {.CustID = cust.CustID, .CustName = cust.CustName, .EmailAddresses = "a@example.com"}
-        Assert.True(DB.AddCustomerEmail(rec))
+        Assert.True(Ui(Function() DB.AddCustomerEmail(rec)))
         rec.EmailAddresses = "b@example.com;c@example.com"
-        Assert.True(DB.UpdateCustomerEmail(rec))
-        Dim listed = DB.GetAllCustomerEmail().Where(Function(r) r.CustID = "CP-CUST").ToList()
+        Assert.True(Ui(Function() DB.UpdateCustomerEmail(rec)))
+        Dim listed = Ui(Function() DB.GetAllCustomerEmail()).Where(Function(r) r.CustID = "CP-CUST").ToList()
         Assert.Equal({"b@example.com;c@example.com"}, listed.Select(Function(r) r.EmailAddresses))
         Assert.Equal("Email Customer", listed(0).CustName)
-        Assert.True(DB.DeleteCustomerEmail(rec))
-        Assert.DoesNotContain(DB.GetAllCustomerEmail(), Function(r) r.CustID = "CP-CUST")
-        Assert.False(DB.UpdateCustomerEmail(rec))
+        Assert.True(Ui(Function() DB.DeleteCustomerEmail(rec)))
+        Assert.DoesNotContain(Ui(Function() DB.GetAllCustomerEmail()), Function(r) r.CustID = "CP-CUST")
+        Assert.False(Ui(Function() DB.UpdateCustomerEmail(rec)))
     End Sub
 
     <Fact>
     Public Sub SmtpSettingsAreSavedByTheServiceAndReadBack()
-        Dim before = DB.GetSMTPServerSettings()
+        Dim before = Ui(Function() DB.GetSMTPServerSettings())
         Assert.False(before.IsError, before.ErrMsg)
         Try
-            Assert.True(DB.UpdateSMTPServerSettings(New SMTPInfo("127.0.0.9", 2525, "mailer", "s3cret")))
-            Dim after = DB.GetSMTPServerSettings().Info
+            Assert.True(Ui(Function() DB.UpdateSMTPServerSettings(New SMTPInfo("127.0.0.9", 2525, "mailer", "s3cret"))))
+            Dim after = Ui(Function() DB.GetSMTPServerSettings()).Info
             Assert.Equal({"127.0.0.9", "2525", "mailer", "s3cret"}, {after.SMTPServer, CStr(after.SMTPPort), after.SMTPUserName, after.SMTPPassword})
         Finally
-            DB.UpdateSMTPServerSettings(before.Info)
+            Ui(Function() DB.UpdateSMTPServerSettings(before.Info))
         End Try
     End Sub
 
