@@ -22,7 +22,7 @@ Public Class ManagerTests
         End Sub
 
         Public Function NextFor(name As String) As StationEventType
-            Dim change As KeyValuePair(Of StationEventType, StationInfo)
+            Dim change As KeyValuePair(Of StationEventType, StationInfo) = Nothing
             Do
                 Assert.True(Changes.TryTake(change, 10000), "no station change for " & name)
             Loop Until change.Value.StnMaster.Name = name
