@@ -1,6 +1,9 @@
 ''' <summary>
-''' The service's data folder and its connection strings, built from App.Configuration.
+''' The service's data folder and its connection strings, built from App.Configuration. The
+''' service's SQL uses explicit transactions only; Enlist=False keeps a connection out of any
+''' ambient transaction that Mono's WCF leaves on a pool thread.
 ''' </summary>
+
 Public Module GlobalFunctions
 
     Public Const ActionType_LocationDeposit As String = "Location_Deposit"
@@ -26,8 +29,10 @@ Public Module GlobalFunctions
             .InitialCatalog = Catalog,
             .UserID = cfg.SQLUserName,
             .Password = cfg.SQLPassword,
-            .Encrypt = False
+            .Encrypt = False,
+            .Enlist = False
         }.ConnectionString
+
 
     End Function
 
