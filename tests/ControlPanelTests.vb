@@ -76,13 +76,24 @@ Public Class ControlPanelTests
     End Sub
 
     <Fact>
-    Public Sub SavedOperatorPinLogsInAndOthersDoNot()
+    Public Sub LoginPicksTheLastOperatorAndTakesOnlyTheirSavedPin()
         Dim saved = Security.EncryptStringHMACSHA256AsBase64("4711", PinHashKey)
         Assert.True(Ui(Function() DB.AddUser(New UserRecord With {.UserName = "CP-LOGIN", .UserPin = saved, .Active = True})))
-        Dim listed = Ui(Function() DB.GetUserList()).Single(Function(u) u.UserName = "CP-LOGIN")
-        Assert.True(listed.Active)
-        Assert.Equal(Security.EncryptStringHMACSHA256AsBase64("4711", PinHashKey), listed.UserPin)
-        Assert.NotEqual(Security.EncryptStringHMACSHA256AsBase64("4712", PinHashKey), listed.UserPin)
+        Dim users = Ui(Function() DB.GetUserList())
+        ' The login dialog as LoginControl.LogInUser opens it, on a window of the test's display.
+        Using login As New GalaxyTrack.FenvoVia.CoreUI.LoginForm1("CP-LOGIN")
+            login.SetUserList(users)
+            login.Show()
+            Assert.Equal("CP-LOGIN", login.SelectedUser.UserName)
+            Dim pin = login.Controls.Find("txtPassword", True).Single()
+            Dim ok = CType(login.Controls.Find("btnOK", True).Single(), Windows.Forms.Button)
+            pin.Text = "4712"
+            ok.PerformClick()
+            Assert.NotEqual(Windows.Forms.DialogResult.OK, login.DialogResult)
+            pin.Text = "4711"
+            ok.PerformClick()
+            Assert.Equal(Windows.Forms.DialogResult.OK, login.DialogResult)
+        End Using
     End Sub
 
     <Fact>

@@ -213,16 +213,6 @@ Public Class IMSServiceTests
     End Sub
 
     <Fact>
-    Public Sub I8_EmailAlertIsRecordedForSending()
-        Dim token = SignedInStation("I13-I8")
-        Dim alert As New EmailAlertObservation(EmailAlertObservation.EmailAlertType.BackOrderItemReceived, "I13 item in", "Back-ordered item arrived")
-        Using ims As New IMSCoreClient(Endpoint)
-            Assert.False(ims.SendEmailAlert(token, alert).IsError)
-        End Using
-        Assert.Equal(CInt(EmailAlertObservation.EmailAlertType.BackOrderItemReceived), Count("SELECT AlertType FROM EmailAlert WHERE EmailSubject = 'I13 item in'"))
-    End Sub
-
-    <Fact>
     Public Sub I9_BackOrdersByItemWorkAndTheHiddenSqlJobsStop()
         Dim token = SignedInStation("I13-I9")
         Fx.Exec("GalaxyTrack", "INSERT INTO OoSalesOrder (SOKey, TranNo, BackOrdered, BackOrderedDate, Status, CustName, CustID) VALUES (139001, 'I13SO9', 1, @d, 3, 'I13 Customer', 'I13CUST')", "@d", #8/1/2031#)

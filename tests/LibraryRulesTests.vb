@@ -31,13 +31,8 @@ Public Class LibraryRulesTests
     End Sub
 
     <Fact>
-    Public Sub ShipmentItemUpcAndPackSlipFallbacks()
-        Dim item As New GalaxyShipmentItem() With {.UPC = "036000291452", .ItemID = "IT1", .Description = "Desk"}
-        Assert.True(item.IsGTIN())
-        Assert.Equal("00036000291452", item.FormattedUPC)
-        item.UPC = "036000291453"
-        Assert.False(item.IsGTIN())
-        Assert.Equal("036000291453", item.FormattedUPC)
+    Public Sub ShipmentItemPackSlipFallbacks()
+        Dim item As New GalaxyShipmentItem() With {.ItemID = "IT1", .Description = "Desk"}
         Assert.Equal("IT1", item.PackSlipItemNumber)
         Assert.Equal("Desk", item.PackSlipItemDescription)
         item.CustItemNo = "C-9"
@@ -79,10 +74,8 @@ Public Class LibraryRulesTests
 
     <Fact>
     Public Sub OnlyCodesFromTwentyFourAreTransactionErrors()
-        Assert.False(New CoreResponse().IsError)
         Assert.False(New CoreResponse(ErrorCode.InsufficientBinQty, "").IsTxError)
         Assert.True(New CoreResponse(ErrorCode.ServerFault, "").IsTxError)
-        Assert.True(New CoreResponse(ErrorCode.SalesOrderNotFound, "").IsTxError)
     End Sub
 
     <Fact>

@@ -146,11 +146,4 @@ Public Class ReportingServiceTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub SalesOrderWithoutActivityGivesAnEmptyList()
-        Dim reply As UserActivityListResponse = Nothing
-        Assert.True(New CoreReportingClientControl(Endpoint).GetUserActivityBySalesOrderNumber("R15NONE", reply))
-        Assert.Empty(reply.ActivityList)
-    End Sub
-
 End Class

@@ -13,10 +13,21 @@ Public Class ServiceFixture
     Public Shared ReadOnly RepoRoot As String = FindRepoRoot()
     Private ReadOnly mSql As Process
     Private ReadOnly mService As TestService
-    Private ReadOnly mSettingsPort As Integer = GalaxyTrack.FenvoVia.Core.App.Configuration.SQLServerPort
-
+    ''' <summary>The service's and the control panel's settings files as the tests found them (Nothing: none).</summary>
+    Private ReadOnly mSettings As New Dictionary(Of String, Byte())
+    Private ReadOnly mNewFolders As New List(Of String)
 
     Public Sub New()
+        For Each asm In {GetType(GalaxyTrack.FenvoVia.Core.SvcMain).Assembly, GetType(GalaxyTrack.FenvoVia.CoreUI.frmMain).Assembly}
+            ' Where each part's CoreAppDataPath keeps CoreConfig.config: CommonApplicationData/company/product.
+            Dim folder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData),
+                asm.GetCustomAttribute(Of AssemblyCompanyAttribute)().Company, asm.GetCustomAttribute(Of AssemblyProductAttribute)().Product)
+            Dim file = Path.Combine(folder, "CoreConfig.config")
+            mSettings(file) = If(IO.File.Exists(file), IO.File.ReadAllBytes(file), Nothing)
+            For Each f In {folder, Path.GetDirectoryName(folder)}
+                If Not Directory.Exists(f) Then mNewFolders.Add(f)
+            Next
+        Next
         Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & Path.Combine(Path.GetTempPath(), "gt-tests-eventlog"))
         Dim port = FreePort()
         Dim dataDir = Path.Combine(Path.GetTempPath(), "gt-tests-" & Guid.NewGuid().ToString("N"))
@@ -50,10 +61,17 @@ Public Class ServiceFixture
     Public Sub Dispose() Implements IDisposable.Dispose
         mService.StopService()
         If Not mSql.HasExited Then mSql.Kill()
-        ' A test that saves the settings must not leave this run's port in the settings file.
-        GalaxyTrack.FenvoVia.Core.App.Configuration.SQLServerPort = mSettingsPort
-        GalaxyTrack.FenvoVia.Core.App.Configuration.Write()
-
+        ' Tests that save settings, or read them first (which writes the defaults), leave them as found.
+        For Each s In mSettings
+            If s.Value IsNot Nothing Then
+                File.WriteAllBytes(s.Key, s.Value)
+            ElseIf File.Exists(s.Key) Then
+                File.Delete(s.Key)
+            End If
+        Next
+        For Each f In mNewFolders.Distinct().OrderByDescending(Function(x) x.Length)
+            If Directory.Exists(f) AndAlso Not Directory.EnumerateFileSystemEntries(f).Any() Then Directory.Delete(f)
+        Next
     End Sub
 
     Private Shared Function FreePort() As Integer

@@ -57,7 +57,6 @@ Partial Public Class GalaxyTrackCoreService
     ''' Maps the update type to its stored procedure and runs it. Errors are logged and returned as
     ''' False rather than thrown.
     ''' </summary>
-
     Private Function ExecuteLineItemUpdate(ByVal sqlCmd As SqlCommand,
                                            ByVal LineItemId As Integer,
                                            ByVal Qty As Double,

@@ -97,11 +97,6 @@ Partial Public Class GalaxyTrackCoreService
     End Function
 
     ''' <summary>
-    ''' Same field mapping as LoadAllSalesOrders, limited to the change-processing batch t. Both SQL
-    ''' resources must return the same column names. A missing column makes the reader's name
-    ''' indexer throw, which is caught here and turns the whole load into False.
-    ''' </summary>
-    ''' <summary>
     ''' The headers of LoadAllSalesOrders whose default ship priority is the one given.
     ''' </summary>
     Private Shared Function GetSalesOrderHeadersByShipPriority(s As SqlConnection, Priority As Integer, ByRef t As List(Of SageSalesOrder)) As Boolean
@@ -110,8 +105,12 @@ Partial Public Class GalaxyTrackCoreService
         Return True
     End Function
 
+    ''' <summary>
+    ''' Same field mapping as LoadAllSalesOrders, limited to the change-processing batch t. Both SQL
+    ''' resources must return the same column names. A missing column makes the reader's name
+    ''' indexer throw, which is caught here and turns the whole load into False.
+    ''' </summary>
     Private Shared Function GetSageSalesOrders(s As SqlConnection, t As Integer, ByRef u As List(Of SageSalesOrder)) As Boolean
-
         GetSageSalesOrders = False
         ' u is always a fresh list, never Nothing, even when the call fails.
         u = New List(Of SageSalesOrder)

@@ -44,8 +44,7 @@ Partial Public Class GalaxyTrackCoreService
 					result.SetError(ErrorCode.SageOrderNotFound, "Sales order not found in Sage Database")
 				End If
 				Dim GalaxyOrder As DBGalaxyOrder = Nothing
-				If result.IsError Then
-				ElseIf LoadGalaxyOrder(Connection, SalesOrderNo, GalaxyOrder) Then
+				If LoadGalaxyOrder(Connection, SalesOrderNo, GalaxyOrder) Then
 					If GalaxyOrder IsNot Nothing Then
 						'galaxy order does exist - validate it;
 						'check if locked

@@ -16,13 +16,6 @@ Imports RenleTro.Threading
 Public Class StationManager
     Inherits ThreadManager
 
-#Region "Constants"
-
-    ''' <summary>The station rows are re-read this often to catch stations added or removed elsewhere.</summary>
-    Private Const RefreshInterval_ms As Integer = 60000
-
-#End Region
-
 #Region "Class Variables"
 
     ''' <summary>Live station info by station name (case-insensitive); every access holds the lock on it.</summary>
@@ -53,15 +46,10 @@ Public Class StationManager
         AddHandler GalaxyTrackCoreService.ClientTransactionReceived, AddressOf OnClientTransactionReceived
         Try
             Dim waitHandles() As WaitHandle = New WaitHandle() {ShutdownEvent, mWakeEvent}
-            Dim lastRefresh As Date = Date.Now
             Do
-                Dim idx As Integer = WaitHandle.WaitAny(waitHandles, 1000)
+                Dim idx As Integer = WaitHandle.WaitAny(waitHandles)
                 If idx = 0 Then Exit Do
                 RunPending()
-                If Date.Now.Subtract(lastRefresh).TotalMilliseconds >= RefreshInterval_ms Then
-                    UpdateStationList()
-                    lastRefresh = Date.Now
-                End If
             Loop
         Finally
             RemoveHandler GalaxyTrackCoreService.ClientConnectionChanged, AddressOf OnClientConnectionChanged

@@ -48,7 +48,6 @@ Public MustInherit Class CoreMessage
         SetError(ErrCode, ErrCode.ToString)
     End Sub
     Public Sub SetError(ByVal ErrCode As ErrorCode, ByVal ErrMsg As String)
-
         Me.ErrCode = ErrCode
         Me.ErrMsg = ErrMsg
     End Sub

@@ -64,18 +64,6 @@ Public Class SMTPInfo
     Friend Shared EmbeddedResource7 As Byte() = New Byte(31) {}
 
     ''' <summary>
-    ''' Fills the key arrays once per process; the encrypted password never leaves the process.
-    ''' </summary>
-    Shared Sub New()
-        Using rng As New System.Security.Cryptography.RNGCryptoServiceProvider()
-            For Each key In {EmbeddedResource1, EmbeddedResource2, EmbeddedResource3, EmbeddedResource4, EmbeddedResource5, EmbeddedResource6, EmbeddedResource7}
-                rng.GetBytes(key)
-            Next
-        End Using
-    End Sub
-
-
-    ''' <summary>
     ''' The SMTP Server
     ''' </summary>
     <DataMember()>

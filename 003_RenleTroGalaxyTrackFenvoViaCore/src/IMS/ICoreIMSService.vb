@@ -3,10 +3,6 @@ Imports System.ServiceModel
 Namespace IMS
 
 ''' <summary>
-''' The four sign-in members below repeat those of ICoreService. They belong to a separate contract
-''' and are not inherited, so a change in one is not carried to the other.
-''' </summary>
-''' <summary>
 ''' The station sign-in of the IMS contract.
 ''' </summary>
 <ServiceContract()>
@@ -20,16 +16,19 @@ Public Interface IAuthBase
 
 End Interface
 
+''' <summary>
+''' The sign-in members below, with AuthenticateStation of IAuthBase, repeat those of ICoreService. They
+''' belong to a separate contract and are not inherited from ICoreService, so a change in one is not
+''' carried to the other.
+''' </summary>
 <ServiceContract()>
 Public Interface ICoreIMSService
     Inherits IAuthBase
-
 
 #Region "ICoreService"
 
     <OperationContract()>
     Function GetVersion() As String
-
 
     <OperationContract()>
     Sub StationLogOff(ByVal AuthToken As String)

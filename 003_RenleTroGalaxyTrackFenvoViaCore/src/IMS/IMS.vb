@@ -264,7 +264,6 @@ Namespace IMS
 
         ''' <summary>
         ''' Stores the reference as given, and Nothing is accepted.
-
         ''' </summary>
         Public Sub New(value As SlotLocation)
             SlotLoc = value
