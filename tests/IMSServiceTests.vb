@@ -45,9 +45,7 @@ Public Class IMSServiceTests
     Public Sub I2_SlotLocationsAreInsertedRetrievedUpdatedAndDeleted()
         Dim token = SignedInStation("I13-I2")
         Dim slot As New SlotLocation("I13S1", "R1", "S1", "L1", "Pick", "I13SEC", New List(Of String) From {"I13-ITEM-A", "I13-ITEM-B"})
-        Fx.Exec("GalaxyTrack", "INSERT INTO SlotLocation (SlotID, SlotType) VALUES ('I13S1', 'Pick')")
-        Fx.Exec("GalaxyTrack", "INSERT INTO Locations (LocID) VALUES ('I13L1')")
-        Fx.Exec("GalaxyTrack", "INSERT INTO LocationsCapacity (LocID) VALUES ('I13L1')")
+        Fx.Exec("GalaxyTrack", "INSERT INTO LocationsCapacity (LocID) VALUES ('I13S1')")
         Using ims As New IMSCoreClient(Endpoint)
             Assert.False(ims.InsertSlotLocation(token, slot).IsError)
 
@@ -57,14 +55,19 @@ Public Class IMSServiceTests
             Assert.Equal("I13SEC", found.Section)
             Assert.Equal({"I13-ITEM-A", "I13-ITEM-B"}, found.ReservedProducts.OrderBy(Function(i) i))
 
+            ' The update and the delete reach the slot that the insert made.
             slot.SlotType = "Bulk"
             slot.ReservedProducts = New List(Of String) From {"I13-ITEM-C"}
-            Assert.False(ims.UpdateSlotLocation(token, slot).IsError)
-            Assert.Equal("Bulk", Fx.Exec("GalaxyTrack", "SELECT SlotType FROM SlotLocation WHERE SlotID = 'I13S1'"))
-            Assert.Equal(1, Count("SELECT COUNT(*) FROM SlotReservedProducts WHERE SlotID = 'I13S1' AND ItemID = 'I13-ITEM-C'"))
+            Dim updated = ims.UpdateSlotLocation(token, slot)
+            Assert.False(updated.IsError, updated.ErrMsg)
+            found = Assert.Single(ims.RetrieveLocData(token, "I13S1", "Location_Pick").LocationList)
+            Assert.Equal("Bulk", found.SlotType)
+            Assert.Equal({"I13-ITEM-A", "I13-ITEM-B", "I13-ITEM-C"}, found.ReservedProducts.OrderBy(Function(i) i))
 
-            Assert.False(ims.DeleteLocData(token, "I13L1").IsError)
-            Assert.Equal(0, Count("SELECT COUNT(*) FROM Locations WHERE LocID = 'I13L1'") + Count("SELECT COUNT(*) FROM LocationsCapacity WHERE LocID = 'I13L1'"))
+            Dim deleted = ims.DeleteLocData(token, "I13S1")
+            Assert.False(deleted.IsError, deleted.ErrMsg)
+            Assert.Equal(ErrorCode.CustomError, ims.RetrieveLocData(token, "I13S1", "Location_Deposit").ErrCode)
+            Assert.Equal(0, Count("SELECT COUNT(*) FROM LocationsCapacity WHERE LocID = 'I13S1'"))
         End Using
     End Sub
 
@@ -135,26 +138,30 @@ Public Class IMSServiceTests
     Public Sub I5_PalletLocationsAndHistoryAreInsertedRetrievedUpdatedAndDeleted()
         Dim token = SignedInStation("I13-I5")
         Dim move As New PalletLocation("I13-PAL-5", "DOCK", "I13-A1", "Stored", "ann", #5/7/2031 9:00:00 AM#, Nothing)
-        Fx.Exec("GalaxyTrack", "INSERT INTO PalletHistory (TS) VALUES (@a)", "@a", #1/1/2098#)
-        Fx.Exec("GalaxyTrack", "INSERT INTO PalletHistory (TS) VALUES (@a)", "@a", #1/1/2099#)
         Using ims As New IMSCoreClient(Endpoint)
-            Assert.False(ims.InsertPalletLocation(token, move, True).IsError)
-            Assert.Equal(1, Count("SELECT COUNT(*) FROM PalletLocationHistory WHERE PalletID = 'I13-PAL-5'"))
+            ' An inserted pallet location and history row are found by the retrieves.
             Assert.False(ims.InsertPalletLocation(token, move, False).IsError)
-            Assert.Equal(1, Count("SELECT COUNT(*) FROM PalletLocation WHERE PalletID = 'I13-PAL-5'"))
-
-            Dim moved = ims.UpdatePalletLocation(token, move, False)
-            Assert.False(moved.IsError, moved.ErrMsg)
-            move.ToLocation = "I13-A2"
-            Assert.False(ims.UpdatePalletLocation(token, move, True).IsError)
             Dim byPallet = ims.RetrievePalletLocData(token, "I13-PAL-5", "PalletID")
             Assert.False(byPallet.IsError, byPallet.ErrMsg)
-            Assert.Equal("I13-A2", Assert.Single(byPallet.PalletLocationList).ToLocation)
-            Assert.Equal("I13-PAL-5", Assert.Single(ims.RetrievePalletLocData(token, "I13-A2", "ToLocation").PalletLocationList).PalletID)
-            Assert.Contains(ims.RetrievePalletLocHistData(token).PalletLocationList, Function(p) p.PalletID = "I13-PAL-5" AndAlso p.ToLocation = "I13-A1")
+            Assert.Equal("I13-A1", Assert.Single(byPallet.PalletLocationList).ToLocation)
+            Assert.False(ims.InsertPalletLocation(token, New PalletLocation("I13-PAL-5", "I13-A1", "I13-H1", "Stored", "ann", #1/1/2099#, Nothing), True).IsError)
+            Assert.Contains(ims.RetrievePalletLocHistData(token).PalletLocationList, Function(p) p.PalletID = "I13-PAL-5" AndAlso p.ToLocation = "I13-H1" AndAlso p.User = "ann")
 
+            ' A move adds the pallet's latest location (and a history row); a report edit corrects it.
+            move.FromLocation = "I13-A1"
+            move.ToLocation = "I13-A2"
+            Dim moved = ims.UpdatePalletLocation(token, move, False)
+            Assert.False(moved.IsError, moved.ErrMsg)
+            move.ToLocation = "I13-A3"
+            Assert.False(ims.UpdatePalletLocation(token, move, True).IsError)
+            Assert.Equal({"I13-A1", "I13-A3"}, ims.RetrievePalletLocData(token, "I13-PAL-5", "PalletID").PalletLocationList.Select(Function(p) p.ToLocation))
+            Assert.Equal("I13-PAL-5", Assert.Single(ims.RetrievePalletLocData(token, "I13-A3", "ToLocation").PalletLocationList).PalletID)
+            Assert.Contains(ims.RetrievePalletLocHistData(token).PalletLocationList, Function(p) p.PalletID = "I13-PAL-5" AndAlso p.ToLocation = "I13-A2")
+
+            ' History after the date goes; earlier history stays.
             Assert.False(ims.DeletePalletHist(token, #6/1/2098#).IsError)
-            Assert.Equal(1, Count("SELECT COUNT(*) FROM PalletHistory WHERE TS >= @a", "@a", #1/1/2098#))
+            Dim left = ims.RetrievePalletLocHistData(token).PalletLocationList.Where(Function(p) p.PalletID = "I13-PAL-5")
+            Assert.Equal({"I13-A2"}, left.Select(Function(p) p.ToLocation))
         End Using
     End Sub
 
@@ -205,6 +212,9 @@ Public Class IMSServiceTests
             Assert.False(byUser.IsError, byUser.ErrMsg)
             Assert.Equal("I13-PAL-7", Assert.Single(byUser.ActivityList).PalletID)
             Assert.Contains(ims.RetrieveIMSActivityRecord(token, Nothing, #7/8/2031#, #7/8/2031#, "TimeDate").ActivityList, Function(a) a.ItemID = "I13-ITEM-7")
+            Dim bySlot = ims.RetrieveIMSActivityRecord(token, "I13-B7", Date.MinValue, Date.MinValue, "Slot")
+            Assert.False(bySlot.IsError, bySlot.ErrMsg)
+            Assert.Equal("I13-ITEM-7", Assert.Single(bySlot.ActivityList).ItemID)
 
             Dim logged = ims.LogActivity(token, New UserActivity(UserActivity.ActivityType.PickOpenSO, 0, "I13SO7"))
             Assert.False(logged.IsError, logged.ErrMsg)

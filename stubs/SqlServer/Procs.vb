@@ -211,7 +211,7 @@ Partial Class Runner
     End Function
 
     Private Sub RunSql(x As List(Of Tok))
-        x = Restructure(x)
+        x = ThroughView(Restructure(x))
         Dim u = x(0).U, tok As Byte = If(InProc, &HFF, &HFD)
         Using c = Cmd(Rw(x))
             If (u = "INSERT" OrElse u = "UPDATE" OrElse u = "DELETE") AndAlso Find(x, 0, x.Count, "RETURNING") < 0 Then

@@ -15,6 +15,7 @@
 '   UPDATE a SET a.c = .. FROM T a [JOIN X ON c] WHERE w    UPDATE T AS a SET c = .. [FROM X] WHERE (c) AND (w)
 '   DELETE a FROM T a JOIN ..    DELETE FROM T WHERE rowid IN (SELECT a.rowid FROM T a JOIN ..)
 '   DELETE T WHERE ..  /  INSERT T (..)  /  TRUNCATE TABLE T      DELETE FROM / INSERT INTO / DELETE FROM
+'   INSERT / UPDATE / DELETE on a view of one table (SELECT c [AS name], .. FROM T)   the same on T, its columns named
 Imports System.Text
 
 Partial Class Runner
@@ -81,6 +82,32 @@ Partial Class Runner
                            "WHERE", If(cond IsNot Nothing, Cat("(", cond, ") AND"), New List(Of Tok)), whereTail)
         End Select
         Return t
+    End Function
+
+    ''' <summary>A write on a view that selects columns of one table goes to that table, the view's names turned back
+    ''' into the table's columns, as SQL Server writes through such a view (SQLite's views are read-only).</summary>
+    Function ThroughView(t As List(Of Tok)) As List(Of Tok)
+        Dim u = t(0).U, at = If(u = "UPDATE", 1, 2), after = 0, e = 0
+        If Not (u = "INSERT" OrElse u = "UPDATE" OrElse u = "DELETE") Then Return t
+        Dim name = NameAt(t, at, after).Last(), def As Object
+        Using c = Db.CreateCommand()
+            c.CommandText = "SELECT sql FROM sqlite_master WHERE type = 'view' AND name = @n COLLATE NOCASE"
+            c.Parameters.Add(New Mono.Data.Sqlite.SqliteParameter("@n", name))
+            def = c.ExecuteScalar()
+        End Using
+        If def Is Nothing Then Return t
+        Dim v = Lex(CStr(def)), sel = Find(v, 0, v.Count, "SELECT"), from = Find(v, sel, v.Count, "FROM")
+        Dim base = NameAt(v, from + 1, e).Last(), cols As New Dictionary(Of String, Tok)(StringComparer.OrdinalIgnoreCase)
+        If e < v.Count Then Return t
+        For Each r In Split(v, sel + 1, from)
+            cols(v(r(1) - 1).Bare) = v(r(0))
+        Next
+        Dim w = Cat(Part(t, 0, at), "[" & base & "]", Part(t, after, t.Count))
+        For i = at + 1 To w.Count - 1
+            Dim col As Tok = Nothing
+            If w(i).IsName AndAlso Not w(i).IsVar AndAlso w(i - 1).Text <> "." AndAlso cols.TryGetValue(w(i).Bare, col) Then w(i) = col
+        Next
+        Return w
     End Function
 
     ''' <summary>The SQLite text of tokens [a, b) of t (see the table at the top of this file).</summary>

@@ -268,21 +268,19 @@ CREATE TABLE dbo.SlotLocationDetails (
 )
 GO
 
-CREATE TABLE dbo.SlotLocation (
-    SlotID VARCHAR(10) NOT NULL,
-    SlotType VARCHAR(10)
-)
-GO
-
+-- Items reserved to a slot by the slot update; a row with no ItemID marks a slot it has written. The
+-- slot lookups read a slot's items from here and from SlotLocationDetails.
 CREATE TABLE dbo.SlotReservedProducts (
     SlotID VARCHAR(10) NOT NULL,
     ItemID VARCHAR(50)
 )
 GO
 
-CREATE TABLE dbo.Locations (
-    LocID VARCHAR(10) NOT NULL
-)
+-- The slot update and delete reach SlotLocations under these names (views, written through).
+CREATE VIEW dbo.SlotLocation AS SELECT SlotID, SlotType FROM dbo.SlotLocations
+GO
+
+CREATE VIEW dbo.Locations AS SELECT SlotID AS LocID FROM dbo.SlotLocations
 GO
 
 CREATE TABLE dbo.LocationsCapacity (
@@ -302,31 +300,6 @@ GO
 
 CREATE TABLE dbo.PalletReceiptDetail (
     PalletID VARCHAR(50) NOT NULL
-)
-GO
-
-CREATE TABLE dbo.PalletLocation (
-    PalletID VARCHAR(50) NOT NULL,
-    FromLocation VARCHAR(50),
-    ToLocation VARCHAR(50),
-    State VARCHAR(20),
-    CreatedBy VARCHAR(50),
-    CreatedDttm DATETIME
-)
-GO
-
-CREATE TABLE dbo.PalletLocationHistory (
-    PalletID VARCHAR(50) NOT NULL,
-    FromLocation VARCHAR(50),
-    ToLocation VARCHAR(50),
-    State VARCHAR(20),
-    CreatedBy VARCHAR(50),
-    CreatedDttm DATETIME
-)
-GO
-
-CREATE TABLE dbo.PalletHistory (
-    TS DATETIME
 )
 GO
 
@@ -350,6 +323,19 @@ CREATE TABLE dbo.PalletLocHist (
     [User] VARCHAR(50),
     [Timestamp] DATETIME
 )
+GO
+
+-- The pallet insert and the history delete reach the same rows under these names (views, written through).
+CREATE VIEW dbo.PalletLocation AS
+SELECT PalletID, FromLocation, ToLocation, State, [User] AS CreatedBy, [TimeStamp] AS CreatedDttm FROM dbo.IMSPalletLocation
+GO
+
+CREATE VIEW dbo.PalletLocationHistory AS
+SELECT PalletID, FromLocation, ToLocation, State, [User] AS CreatedBy, [Timestamp] AS CreatedDttm FROM dbo.PalletLocHist
+GO
+
+CREATE VIEW dbo.PalletHistory AS
+SELECT PalletID, FromLocation, ToLocation, State, [User], [Timestamp] AS TS FROM dbo.PalletLocHist
 GO
 
 CREATE TABLE dbo.Inventory (
@@ -376,13 +362,14 @@ CREATE TABLE dbo.IMSInventory (
 )
 GO
 
+-- BINLocation, which the activity search by slot reads, is the BinLoc that the inserts write.
 CREATE TABLE dbo.IMSActivity (
     RowID INT IDENTITY(1,1) PRIMARY KEY,
     [timestamp] DATETIME NOT NULL,
     TransactionType VARCHAR(50),
     Activity VARCHAR(50),
     BinLoc VARCHAR(50),
-    BINLocation VARCHAR(50),
+    BINLocation AS (BinLoc),
     Slot VARCHAR(10),
     PalletID VARCHAR(50),
     ItemID VARCHAR(50),
@@ -549,7 +536,7 @@ GO
 CREATE PROCEDURE dbo.spLowOrderPick_SlotLocationsForPick20 @SlotID VARCHAR(10)
 AS
 SELECT s.SlotID, s.[Section] AS SectionID, s.[Row] AS RowID, s.[Slot] AS SubRowID, s.[Level] AS LevelID, s.SlotType, d.ItemID
-FROM dbo.SlotLocations s JOIN dbo.SlotLocationDetails d ON d.SlotID = s.SlotID
+FROM dbo.SlotLocations s JOIN (SELECT SlotID, ItemID FROM dbo.SlotLocationDetails UNION SELECT SlotID, ItemID FROM dbo.SlotReservedProducts WHERE ItemID IS NOT NULL) d ON d.SlotID = s.SlotID
 WHERE s.SlotID = @SlotID OR s.[Section] = @SlotID;
 GO
 
@@ -557,13 +544,13 @@ GO
 CREATE PROCEDURE dbo.spSubstitute_SlotLocationsForDestination20 @SlotID VARCHAR(10)
 AS
 SELECT s.SlotID, s.[Section] AS SectionID, s.[Row] AS RowID, s.[Slot] AS SubRowID, s.[Level] AS LevelID, s.SlotType, d.ItemID
-FROM dbo.SlotLocations s LEFT JOIN dbo.SlotLocationDetails d ON d.SlotID = s.SlotID
+FROM dbo.SlotLocations s LEFT JOIN (SELECT SlotID, ItemID FROM dbo.SlotLocationDetails UNION SELECT SlotID, ItemID FROM dbo.SlotReservedProducts WHERE ItemID IS NOT NULL) d ON d.SlotID = s.SlotID
 WHERE s.SlotID = @SlotID OR s.[Section] = @SlotID;
 GO
 
 CREATE PROCEDURE dbo.spSubstitute_SlotLocationsForSource20 @SlotID VARCHAR(10)
 AS
-SELECT d.SlotID, d.ItemID FROM dbo.SlotLocationDetails d JOIN dbo.SlotLocations s ON s.SlotID = d.SlotID
+SELECT d.SlotID, d.ItemID FROM (SELECT SlotID, ItemID FROM dbo.SlotLocationDetails UNION SELECT SlotID, ItemID FROM dbo.SlotReservedProducts WHERE ItemID IS NOT NULL) d JOIN dbo.SlotLocations s ON s.SlotID = d.SlotID
 WHERE s.SlotID = @SlotID OR s.[Section] = @SlotID;
 GO
 
