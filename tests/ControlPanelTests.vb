@@ -97,6 +97,23 @@ Public Class ControlPanelTests
     End Sub
 
     <Fact>
+    Public Sub InactivityMonitorKeepsAnOperatorWhoJustLoggedIn()
+        Dim loggedOut As New Threading.ManualResetEventSlim(False)
+        Dim monitor As New GalaxyTrack.FenvoVia.CoreUI.LoginControl(New TimeSpan(0, 10, 0))
+        AddHandler monitor.Inactivity, Sub(s) loggedOut.Set()
+        monitor.Start()
+        Try
+            ' LogInUser records activity first; setting the timeout wakes the monitor to check at once.
+            monitor.ActivityOccured()
+            monitor.ActivityTimeout = New TimeSpan(0, 10, 0)
+            Assert.False(loggedOut.Wait(1500))
+            Assert.True(monitor.IsActive)
+        Finally
+            ThreadManager.ShutdownThreads(3000, monitor)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub OperatorsAreAddedEditedAndDeleted()
         Assert.True(Ui(Function() DB.AddUser(New UserRecord With {.UserName = "CP-OPER", .UserPin = "x", .Active = True, .AdminLevel = 0})))
         Dim user = Ui(Function() DB.GetUserList()).Single(Function(u) u.UserName = "CP-OPER")

@@ -21,7 +21,13 @@ Module Misc
         li.cbSize = Marshal.SizeOf(li)
         li.dwTime = 0
 
-        If GetLastInputInfo(li) Then
+        Dim called As Boolean
+        Try
+            called = GetLastInputInfo(li)
+        Catch ex As TypeLoadException
+            ' No user32 to call (Mono): answered as a failed call, so no idle time is seen.
+        End Try
+        If called Then
             ' Environment.TickCount is signed, so it is masked to the same unsigned 32-bit range
             ' as dwTime.
             Dim elapsed As Long = (CLng(Environment.TickCount) And &HFFFFFFFFL) - li.dwTime

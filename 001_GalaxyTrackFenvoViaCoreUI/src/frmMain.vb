@@ -28,7 +28,7 @@ Partial Public Class frmMain
     Private Const StatusUserCol As Integer = 4
     Private Const StatusStatusCol As Integer = 5
 
-    Private loginCtrl As LoginControl
+    Private WithEvents loginCtrl As LoginControl
 
     Private mMinimizeToSysTray As Boolean = False
     Private mTrayMgr As MinToSysTrayMgr
@@ -40,6 +40,7 @@ Partial Public Class frmMain
     Public Sub New()
         MyBase.New()
         InitializeComponent()
+        Text = AppTitle
     End Sub
 
     Protected Overrides Sub OnLoad(e As EventArgs)
@@ -103,6 +104,17 @@ Partial Public Class frmMain
             End If
         End Set
     End Property
+
+    Private Sub mnuFileLogin_Click(sender As Object, e As EventArgs) Handles mnuFileLogin.Click
+        loginCtrl.LogInUser(mCCClientCtrl.GetAllUsers)
+    End Sub
+
+    ''' <summary>
+    ''' The operator who left the panel idle past the timeout is logged out.
+    ''' </summary>
+    Private Sub loginCtrl_Inactivity(sender As LoginControl) Handles loginCtrl.Inactivity
+        sender.LogOutUser()
+    End Sub
 
     Private Sub mnuFileExit_Click(sender As Object, e As EventArgs) Handles mnuFileExit.Click
         Me.Close()
@@ -268,8 +280,11 @@ Partial Public Class frmMain
         UpdateDBStateStatus(tsslGalaxyTrackDBStatus, GalaxyTrackDBDisplayName, ServiceStatus.ServiceState.Unknown)
         UpdateDBStateStatus(tsslSage500DBStatus, Sage500DBDisplayName, ServiceStatus.ServiceState.Unknown)
 
+        ' A monitor left from an earlier InitApp (after Options) stops before it is replaced.
+        ThreadManager.ShutdownThreads(3000, loginCtrl)
         ' New TimeSpan(0, 10, 0) is 10 minutes, given as hours, minutes and seconds.
         loginCtrl = New LoginControl(New TimeSpan(0, 10, 0))
+        loginCtrl.Start()
         mCCClientCtrl = New CoreUIClientControl(App.Configuration.CoreEndpointName)
         ' Handlers are attached before Start so the first connection and callback events are not
         ' missed.
@@ -289,7 +304,7 @@ Partial Public Class frmMain
             RemoveHandler CoreUICallbackHandler.ServiceStateStateChanged, AddressOf ServiceStateChanged
         End If
 
-        ThreadManager.ShutdownThreads(3000, mCCClientCtrl)
+        ThreadManager.ShutdownThreads(3000, mCCClientCtrl, loginCtrl)
 
         AppLogger.LogMsgUncond(LogLevel.Info, "{0} closed", My.Application.Info.Title)
     End Sub
