@@ -268,12 +268,16 @@ CREATE TABLE dbo.SlotLocationDetails (
 )
 GO
 
--- Items reserved to a slot by the slot update; a row with no ItemID marks a slot it has written. The
--- slot lookups read a slot's items from here and from SlotLocationDetails.
+-- Items reserved to a slot by the slot update; a row with no ItemID marks a slot it has written.
 CREATE TABLE dbo.SlotReservedProducts (
     SlotID VARCHAR(10) NOT NULL,
     ItemID VARCHAR(50)
 )
+GO
+
+-- A slot's reserved items, as the slot lookups read them: the insert's and the update's.
+CREATE VIEW dbo.SlotItems AS
+SELECT SlotID, ItemID FROM dbo.SlotLocationDetails UNION SELECT SlotID, ItemID FROM dbo.SlotReservedProducts WHERE ItemID IS NOT NULL
 GO
 
 -- The slot update and delete reach SlotLocations under these names (views, written through).
@@ -536,7 +540,7 @@ GO
 CREATE PROCEDURE dbo.spLowOrderPick_SlotLocationsForPick20 @SlotID VARCHAR(10)
 AS
 SELECT s.SlotID, s.[Section] AS SectionID, s.[Row] AS RowID, s.[Slot] AS SubRowID, s.[Level] AS LevelID, s.SlotType, d.ItemID
-FROM dbo.SlotLocations s JOIN (SELECT SlotID, ItemID FROM dbo.SlotLocationDetails UNION SELECT SlotID, ItemID FROM dbo.SlotReservedProducts WHERE ItemID IS NOT NULL) d ON d.SlotID = s.SlotID
+FROM dbo.SlotLocations s JOIN dbo.SlotItems d ON d.SlotID = s.SlotID
 WHERE s.SlotID = @SlotID OR s.[Section] = @SlotID;
 GO
 
@@ -544,13 +548,13 @@ GO
 CREATE PROCEDURE dbo.spSubstitute_SlotLocationsForDestination20 @SlotID VARCHAR(10)
 AS
 SELECT s.SlotID, s.[Section] AS SectionID, s.[Row] AS RowID, s.[Slot] AS SubRowID, s.[Level] AS LevelID, s.SlotType, d.ItemID
-FROM dbo.SlotLocations s LEFT JOIN (SELECT SlotID, ItemID FROM dbo.SlotLocationDetails UNION SELECT SlotID, ItemID FROM dbo.SlotReservedProducts WHERE ItemID IS NOT NULL) d ON d.SlotID = s.SlotID
+FROM dbo.SlotLocations s LEFT JOIN dbo.SlotItems d ON d.SlotID = s.SlotID
 WHERE s.SlotID = @SlotID OR s.[Section] = @SlotID;
 GO
 
 CREATE PROCEDURE dbo.spSubstitute_SlotLocationsForSource20 @SlotID VARCHAR(10)
 AS
-SELECT d.SlotID, d.ItemID FROM (SELECT SlotID, ItemID FROM dbo.SlotLocationDetails UNION SELECT SlotID, ItemID FROM dbo.SlotReservedProducts WHERE ItemID IS NOT NULL) d JOIN dbo.SlotLocations s ON s.SlotID = d.SlotID
+SELECT d.SlotID, d.ItemID FROM dbo.SlotItems d JOIN dbo.SlotLocations s ON s.SlotID = d.SlotID
 WHERE s.SlotID = @SlotID OR s.[Section] = @SlotID;
 GO
 
