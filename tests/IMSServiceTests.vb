@@ -63,6 +63,14 @@ Public Class IMSServiceTests
             found = Assert.Single(ims.RetrieveLocData(token, "I13S1", "Location_Pick").LocationList)
             Assert.Equal("Bulk", found.SlotType)
             Assert.Equal({"I13-ITEM-A", "I13-ITEM-B", "I13-ITEM-C"}, found.ReservedProducts.OrderBy(Function(i) i))
+            ' A second update of the same slot saves its products too.
+            slot.SlotType = "Pick"
+            slot.ReservedProducts = New List(Of String) From {"I13-ITEM-D"}
+            updated = ims.UpdateSlotLocation(token, slot)
+            Assert.False(updated.IsError, updated.ErrMsg)
+            found = Assert.Single(ims.RetrieveLocData(token, "I13S1", "Location_Pick").LocationList)
+            Assert.Equal("Pick", found.SlotType)
+            Assert.Contains("I13-ITEM-D", found.ReservedProducts)
 
             Dim deleted = ims.DeleteLocData(token, "I13S1")
             Assert.False(deleted.IsError, deleted.ErrMsg)

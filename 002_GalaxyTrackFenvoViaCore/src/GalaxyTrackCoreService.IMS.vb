@@ -251,14 +251,14 @@ Partial Public Class GalaxyTrackCoreIMSService
                                  ByRef err As String) As Boolean
         Try
             ' This guard adds the row holding only SlotID at most once per slot, so repeated calls
-            ' do not add another bare row for the same slot.
+            ' do not add another bare row for the same slot. A guard that skips its insert answers -1.
             Using cm As New SqlClient.SqlCommand( _
                                                  "If Not Exists (Select 1 from SlotReservedProducts where SlotID = @sID) " & vbCrLf &
                                                  "BEGIN " & vbCrLf &
                                                     "INSERT into SlotReservedProducts (SlotID) values (@sID)" & vbCrLf &
                                                  "END", cn)
                 cm.Parameters.Add(SqlConnectionManager.AsSqlParameter("@sID", Slot.SlotID, 10, False))
-                If cm.ExecuteNonQuery >= 0 Then
+                If cm.ExecuteNonQuery >= -1 Then
                     cm.CommandText = "Insert into SlotReservedProducts (SlotID, ItemID) values (@sId, @itmId)"
                     ' With an empty ReservedProducts list, no item rows are written and only the
                     ' bare slot row is ensured.

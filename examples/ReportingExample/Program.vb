@@ -43,8 +43,9 @@ Module Program
         station.Restart("netTcp_Core", If(args.Length > 0, args(0), Environment.MachineName))
         station.Start()
         answered.WaitOne(15000)
-        Console.WriteLine("LastErrorCode: {0}, connected: {1}", station.LastErrorCode, station.IsConnected)
+        ' The event fires before the manager stores LastErrorCode, so it is read once the thread ends.
         ThreadManager.ShutdownThreads(5000, station)
+        Console.WriteLine("LastErrorCode: {0}, connected: {1}", station.LastErrorCode, station.IsConnected)
         Return 0
     End Function
 
