@@ -33,7 +33,7 @@ Public Class DBManager
             Client.Close()
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Error, My.Resources.DBManager_GetStationList, ex)
-            Client.Abort()
+            If Client IsNot Nothing Then Client.Abort()
             Perfs = Nothing
         End Try
 
@@ -55,7 +55,7 @@ Public Class DBManager
             RetVal = Client.UpdateStation(StnInfo)
             Client.Close()
         Catch ex As Exception
-            Client.Abort()
+            If Client IsNot Nothing Then Client.Abort()
             AppLogger.LogMsg(LogLevel.Error, My.Resources.DBManager_UpdateStation, ex)
         End Try
 
@@ -73,7 +73,7 @@ Public Class DBManager
             Client.Close()
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Error, My.Resources.DBManager_AddStation, ex)
-            Client.Abort()
+            If Client IsNot Nothing Then Client.Abort()
         End Try
 
         Return RetVal
@@ -90,7 +90,7 @@ Public Class DBManager
             Client.Close()
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Error, My.Resources.DBManager_DeleteStation, ex)
-            Client.Abort()
+            If Client IsNot Nothing Then Client.Abort()
         End Try
 
         Return RetVal
@@ -118,7 +118,7 @@ Public Class DBManager
             Client.Close()
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Error, My.Resources.DBManager_GetUserList, ex)
-            Client.Abort()
+            If Client IsNot Nothing Then Client.Abort()
             ' Clears whichever response is held, including one already received before Close
             ' failed.
             RetVal.UserList = Nothing
@@ -138,7 +138,7 @@ Public Class DBManager
             RetVal = Client.UpdateUser(UserRec)
             Client.Close()
         Catch ex As Exception
-            Client.Abort()
+            If Client IsNot Nothing Then Client.Abort()
             AppLogger.LogMsg(LogLevel.Error, My.Resources.DBManager_UpdateUser, ex)
         End Try
 
@@ -156,7 +156,7 @@ Public Class DBManager
             Client.Close()
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Error, My.Resources.DBManager_AddUserRec, ex)
-            Client.Abort()
+            If Client IsNot Nothing Then Client.Abort()
         End Try
 
         Return RetVal
@@ -173,7 +173,7 @@ Public Class DBManager
             Client.Close()
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Error, My.Resources.DBManager_DeleteUser, ex)
-            Client.Abort()
+            If Client IsNot Nothing Then Client.Abort()
         End Try
 
         Return RetVal
@@ -202,7 +202,7 @@ Public Class DBManager
             Client.Close()
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Error, My.Resources.DBManager_GetOrdHdr, ex)
-            Client.Abort()
+            If Client IsNot Nothing Then Client.Abort()
             ' If only Close failed, the error is set on the real service response, so data and
             ' error arrive together.
             RetVal.SetError(ErrorCode.UnrecoverableError, ex.ToString)
@@ -224,7 +224,7 @@ Public Class DBManager
             Client.Close()
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Error, My.Resources.DBManager_DeletingSalesOrder, ex)
-            Client.Abort()
+            If Client IsNot Nothing Then Client.Abort()
             ' Forces False even when the service already reported success and only Close failed.
             RetVal = False
         End Try
@@ -248,7 +248,7 @@ Public Class DBManager
             Client.Close()
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Error, My.Resources.DBManager_GetOrdHdr, ex)
-            Client.Abort()
+            If Client IsNot Nothing Then Client.Abort()
             RetVal.SetError(ErrorCode.UnrecoverableError, ex.ToString)
         End Try
 
@@ -310,7 +310,7 @@ Public Class DBManager
             RetVal = Client.UpdateCustomerEmail(CustRec)
             Client.Close()
         Catch ex As Exception
-            Client.Abort()
+            If Client IsNot Nothing Then Client.Abort()
             AppLogger.LogMsg(LogLevel.Error, My.Resources.DBManager_UpdateCustomerEmail, ex)
         End Try
 
@@ -328,7 +328,7 @@ Public Class DBManager
             Client.Close()
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Error, My.Resources.DBMANAGER_ADD_CUSTOMER_EMAIL_ERROR_TEXT, ex)
-            Client.Abort()
+            If Client IsNot Nothing Then Client.Abort()
         End Try
 
         Return RetVal
@@ -345,7 +345,7 @@ Public Class DBManager
             Client.Close()
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Error, My.Resources.DBManager_DeleteCustomerEmail, ex)
-            Client.Abort()
+            If Client IsNot Nothing Then Client.Abort()
         End Try
 
         Return RetVal
