@@ -152,7 +152,7 @@ Public Class LoginControl
 
     Public ReadOnly Property TimeoutTime As Date
         Get
-            Return mLastActivityTime.Subtract(mActivityTimeout)
+            Return mLastActivityTime.Add(mActivityTimeout)
         End Get
     End Property
 
