@@ -52,6 +52,7 @@ Public Class LoginForm1
         Dim Items As DevExpress.XtraEditors.Controls.ComboBoxItemCollection = cbUserName.Properties.Items
         Items.BeginUpdate()
         Try
+            Items.Clear()
             For Each Item In mUserList
                 If Item.Active Then
                     CurrentIndex = Items.Add(Item)

@@ -227,6 +227,10 @@ Namespace DevExpress.XtraEditors.Controls
             mOwner.Items.AddRange(items)
         End Sub
 
+        Public Sub Clear()
+            mOwner.Items.Clear()
+        End Sub
+
         Public Sub BeginUpdate()
             mOwner.BeginUpdate()
         End Sub
