@@ -81,7 +81,7 @@ Public Class frmEditStation
 
         ' The regex allows one letter plus up to 17 more characters, so 18 at most.
         Me._validator.AddCustomRegEx(txtName, config.Name, SINGLE_TOKEN_REGEX, True)
-        Me._validator.AddCustomRegEx(txtDescription, config.Description, SINGLE_TOKEN_REGEX, True)
+        Me._validator.AddCustomRegEx(txtDescription, config.Description, "^.*$", True)
         Me._validator.AddIPAddress(txtIPAddress, config.IPAddress)
 
         Me._validator.AddCustom(rtxActivationKey, config.ActivationKey, AddressOf ValidateActivationKey, True)
