@@ -308,7 +308,7 @@ Public Class frmEditUsers
                     ' failure the row keeps its old text.
                     If DBManager.UpdateUser(lUser) Then
                         lItem.SubItems(0).Text = lUser.UserName
-                        lItem.SubItems(1).Text = IIf(lUser.AdminLevel = 1, "Administrator", "User")
+                        lItem.SubItems(1).Text = IIf(lUser.AdminLevel <> 0, "Administrator", "User")
                         lItem.SubItems(2).Text = IIf(lUser.Active, "Active", "Inactive")
 
                         mUsersChanged = True
