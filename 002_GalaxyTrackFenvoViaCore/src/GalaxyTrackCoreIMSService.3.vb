@@ -238,7 +238,7 @@ QtyCompare=@QtyCompare, Barcode=@Barcode where idItemUnitMeasureType=@idItemUnit
                 End If
                 boListResp.ClearError()
             Else
-                boListResp.SetError(ErrorCode.SQLError, "Error reading report data.")
+                boListResp.SetError(upStation.ErrCode, upStation.ErrMsg)
                 GoTo DoneRun
 
             End If
@@ -332,7 +332,7 @@ DoneRun:
                 End If
                 boListResp.ClearError()
             Else
-                boListResp.SetError(ErrorCode.SQLError, "Error reading report data.")
+                boListResp.SetError(upStation.ErrCode, upStation.ErrMsg)
                 GoTo DoneRun
 
             End If
