@@ -200,6 +200,7 @@ Partial Public Class GalaxyTrackCoreService
 
         If LoadSageOrder(s, tmpLoadOrder) Then ' Load the sage order from SQL Server
             If tmpLoadOrder Is Nothing Then ' If tmpLoadOrder is nothing then LoadSageOrder didn't find the order specified by so key.
+                Return False
             End If
         Else
             ' A failed ERP load stops the sync before the tracking database is opened.
