@@ -217,7 +217,7 @@ Partial Public Class GalaxyTrackCoreService
 
     ''' <summary>
     ''' Shares the caller's command like UpdateSalesOrder. The result is True only when the
-    ''' statement reports exactly one affected row.
+    ''' statement reports at least one affected row.
     ''' </summary>
     Private Function DeleteSalesOrderLines(ByVal cmd As SqlClient.SqlCommand, ByVal soKey As Integer) As Boolean
         DeleteSalesOrderLines = False
@@ -225,7 +225,7 @@ Partial Public Class GalaxyTrackCoreService
             cmd.Parameters.Clear()
             cmd.CommandText = Resources.StringTable.GetString(85004)
             cmd.Parameters.Add(AsSqlParameter(Resources.StringTable.GetString(24736), soKey))
-            DeleteSalesOrderLines = cmd.ExecuteNonQuery() = 1
+            DeleteSalesOrderLines = cmd.ExecuteNonQuery() >= 1
         Catch ex As Exception
             DeleteSalesOrderLines = False
             ' As with the other deletes, failures are logged as warnings and swallowed, and the
