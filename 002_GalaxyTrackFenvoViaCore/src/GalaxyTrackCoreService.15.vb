@@ -427,18 +427,19 @@ Partial Public Class GalaxyTrackCoreService
                 ' The guard above does not check locationid, so Nothing makes Trim throw and is
                 ' reported through the Catch.
                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@LocationID", locationid.Trim(), 50, False))
-                Dim drReader As SqlDataReader = sqlCmd.ExecuteReader()
+                Using drReader As SqlDataReader = sqlCmd.ExecuteReader()
 
 
-                If drReader.Read() Then
-                    ' If no row is found, currentQty stays 0. A NULL QtyAvailable makes
-                    ' Convert.ToInt32 throw, which ends in the Catch as InventoryUpdateError.
-                    currentQty = Convert.ToInt32(drReader("QtyAvailable"))
-                End If
+                    If drReader.Read() Then
+                        ' If no row is found, currentQty stays 0. A NULL QtyAvailable makes
+                        ' Convert.ToInt32 throw, which ends in the Catch as InventoryUpdateError.
+                        currentQty = Convert.ToInt32(drReader("QtyAvailable"))
+                    End If
 
-                ' The reader must be closed before the same command runs the update, because a
-                ' connection without MARS cannot run another command while a reader is open.
-                drReader.Close()
+                    ' The reader must be closed before the same command runs the update, because a
+                    ' connection without MARS cannot run another command while a reader is open.
+                    drReader.Close()
+                End Using
 
                 ' The update writes an absolute quantity, not a delta: 5 on hand plus 3 returned
                 ' sends 8.
