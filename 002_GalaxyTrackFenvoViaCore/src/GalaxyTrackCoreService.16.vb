@@ -29,7 +29,7 @@ update o set ToteID = @ToteID, IsPicked = 1
 from OoShipmentPickerList o
 Where ItemID = @ItemID
 And SlotID = @SlotID
-and ToteID = @UserID
+and UserID = @UserID
 ]]>.Value()
                 command.Parameters.Add(SqlConnectionManager.AsSqlParameter("@userid", userId))
                 command.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ItemID", item.ItemID, 50))
@@ -50,7 +50,6 @@ values (@ItemID, @UserID, @SlotID, @ToteID, 1)
 
 ]]>.Value()
                     command.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ItemID", item.ItemID, 50))
-                    command.Parameters.Add(SqlConnectionManager.AsSqlParameter("@UserID", "Tote", 50))
                     command.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SlotID", item.PickedFromSlotLocation, 50))
                     command.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ToteID", toteId, 50))
                     command.Parameters.Add(SqlConnectionManager.AsSqlParameter("@userid", userId))
