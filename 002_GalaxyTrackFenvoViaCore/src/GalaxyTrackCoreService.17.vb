@@ -33,19 +33,22 @@ Partial Public Class GalaxyTrackCoreService
                                 .ClosedDate = SqlConnectionManager.GetDateValue(reader(Resources.StringTable.GetString(80078)), Nothing)
                             End With
                         End If
-                        Dim item As New DBGalaxyShipmentItem
-                        With item
-                            .ShipItemkey = SqlConnectionManager.GetIntegerValue(reader(Resources.StringTable.GetString(100102)), 0)
-                            .ShipKey = SqlConnectionManager.GetIntegerValue(reader(Resources.StringTable.GetString(100128)), 0)
-                            .LineItemKey = SqlConnectionManager.GetIntegerValue(reader(Resources.StringTable.GetString(86964)), 0)
-                            .QtyPicked = SqlConnectionManager.GetDecimalValue(reader(Resources.StringTable.GetString(23090)), Decimal.Zero)
-                            .QtyPacked = SqlConnectionManager.GetDecimalValue(reader(Resources.StringTable.GetString(23112)), Decimal.Zero)
-                            .QtyShipped = SqlConnectionManager.GetDecimalValue(reader(Resources.StringTable.GetString(23134)), Decimal.Zero)
-                            .PickedFromSlotLocation = SqlConnectionManager.GetStringValue(reader(Resources.StringTable.GetString(100150)), Nothing, True)
-                        End With
-                        ' Unlike the other loaders, every row becomes an item here, including rows
-                        ' whose item columns are null and read back as zero keys.
-                        shipment.Items.Add(item)
+                        Dim itemShipKey = SqlConnectionManager.GetIntegerValue(reader(Resources.StringTable.GetString(100128)), 0)
+                        ' As in the other loaders, rows whose item columns are null read back as
+                        ' zero keys and add no item.
+                        If itemShipKey > 0 Then
+                            Dim item As New DBGalaxyShipmentItem
+                            With item
+                                .ShipItemkey = SqlConnectionManager.GetIntegerValue(reader(Resources.StringTable.GetString(100102)), 0)
+                                .ShipKey = itemShipKey
+                                .LineItemKey = SqlConnectionManager.GetIntegerValue(reader(Resources.StringTable.GetString(86964)), 0)
+                                .QtyPicked = SqlConnectionManager.GetDecimalValue(reader(Resources.StringTable.GetString(23090)), Decimal.Zero)
+                                .QtyPacked = SqlConnectionManager.GetDecimalValue(reader(Resources.StringTable.GetString(23112)), Decimal.Zero)
+                                .QtyShipped = SqlConnectionManager.GetDecimalValue(reader(Resources.StringTable.GetString(23134)), Decimal.Zero)
+                                .PickedFromSlotLocation = SqlConnectionManager.GetStringValue(reader(Resources.StringTable.GetString(100150)), Nothing, True)
+                            End With
+                            shipment.Items.Add(item)
+                        End If
                     End While
                 End Using
                 success = True
