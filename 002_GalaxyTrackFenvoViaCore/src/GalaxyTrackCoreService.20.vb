@@ -43,7 +43,7 @@ Partial Public Class GalaxyTrackCoreService
                 ' rows with zero or negative values. Columns are read by name below, so their
                 ' order in the result does not matter. Every name read must be a column of this
                 ' result, or the reader's indexer throws and the whole load fails.
-                cmdGetSalesOrders.CommandText = "SELECT * FROM tsoSalesOrder WHERE Status > 0"
+                cmdGetSalesOrders.CommandText = "SELECT so.*, c.* FROM tsoSalesOrder so LEFT JOIN tarCustomer c ON c.CustKey = so.CustKey WHERE so.Status > 0"
                 ' Without MARS, only one open reader is allowed per connection. The Using block
                 ' closes this reader before the caller can run another command on sqlConn.
                 Using rdrGetSalesOrders As SqlDataReader = cmdGetSalesOrders.ExecuteReader()
@@ -167,8 +167,9 @@ Partial Public Class GalaxyTrackCoreService
                             ' CreateType, CreateUserID, CurrExchSchdKey, CustClassKey,
                             ' DfltShipToAddrKey, Hold, ImportLogKey, SalesSourceKey, Status,
                             ' UpdateCounter, UpdateDate, UpdateUserID and UserFld1 to UserFld4.
-                            ' Each one resolves to a single column of this row, so the customer
-                            ' gets exactly the same value as the order. For example, the
+                            ' Each one resolves to the first column of that name in this row,
+                            ' which is the order's, so the customer gets exactly the same value
+                            ' as the order. For example, the
                             ' customer's Status is also always above zero.
                             .CompanyID = SqlConnectionManager.GetStringValue(rdrGetSalesOrders("CompanyID"), Nothing, True)
                             .ConsolidatedStatement = SqlConnectionManager.GetIntegerValue(rdrGetSalesOrders("ConsolidatedStatement"), 0)
