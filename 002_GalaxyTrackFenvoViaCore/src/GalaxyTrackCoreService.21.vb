@@ -164,7 +164,7 @@ Partial Public Class GalaxyTrackCoreService
                         dbcmd.CommandType = CommandType.StoredProcedure
                         dbcmd.CommandText = "dbo.GT_ObtainOrderLock"
                         dbcmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@OrderId", uniqueId))
-                        dbcmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SessionId", "GalaxyTrack", 3, False))
+                        dbcmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SessionId", "GalaxyTrack", 30, False))
                         dbcmd.Parameters.Add("@Return", SqlDbType.Int)
                         dbcmd.Parameters("@Return").Direction = ParameterDirection.Output
                         dbcmd.ExecuteScalar()

@@ -163,7 +163,7 @@ GO
 
 -- Checks a staging session before posting: @Return is its number of SageShipment rows, 1 = session
 -- open, 2 = shipment staged, 0 = no such session.
-CREATE PROCEDURE dbo.GT_ObtainOrderLock @OrderId INT, @SessionId VARCHAR(3), @Return INT OUTPUT
+CREATE PROCEDURE dbo.GT_ObtainOrderLock @OrderId INT, @SessionId VARCHAR(30), @Return INT OUTPUT
 AS
 SET @Return = (SELECT COUNT(*) FROM dbo.SageShipment WHERE SessionKey = @OrderId);
 SELECT @Return;
