@@ -44,7 +44,9 @@ Partial Public Class GalaxyTrackCoreService
 					result.SetError(ErrorCode.SageOrderNotFound, "Sales order not found in Sage Database")
 				End If
 				Dim GalaxyOrder As DBGalaxyOrder = Nothing
-				If LoadGalaxyOrder(Connection, SalesOrderNo, GalaxyOrder) Then
+				If result.IsError Then
+					'sage order not available - error already set'
+				ElseIf LoadGalaxyOrder(Connection, SalesOrderNo, GalaxyOrder) Then
 					If GalaxyOrder IsNot Nothing Then
 						'galaxy order does exist - validate it;
 						'check if locked
@@ -225,6 +227,7 @@ AFTER_ADD_REMOVE:
 										If ok Then
 											If Not InsertSalesOrder(cmd, result.Order.SalesOrder) Then
 												result.SetError(ErrorCode.GalaxyDBError, "Error updating sales order from Sage")
+												ok = False
 											Else
 												result.ClearError()
 												ok = True
@@ -288,17 +291,24 @@ AFTER_ADD_REMOVE:
 									result.Order.Shipment = New GalaxyShipment(et)
 									result.Order.Shipment.Status = ShipmentStatus.Open
 
-									' This assumes the open shipment already holds an item for
-									' each Galaxy line key, because GetItem's result is used
-									' directly.
+									' A Galaxy line key with no item on the open shipment gets a
+									' new shipment item, inserted in the refresh transaction below.
+									Dim newShipItems As New List(Of GalaxyShipmentItem)
 									For Each item As GalaxyItem In GalaxyOrder.ItemList
 										Dim si As SageItem = SageOrder.GetLineItem(item.LineItemKey)
 										If si Is Nothing Then
 											result.SetError(ErrorCode.GalaxyError, "Failed to get sage item on {0}")
+											ok = False
 											Exit For
 										Else
+											Dim shipItem As GalaxyShipmentItem = result.Order.Shipment.GetItem(item.LineItemKey)
+											If shipItem Is Nothing Then
+												shipItem = New GalaxyShipmentItem(result.Order.Shipment.ShipKey, si.SOLineDistKey, item.QtyAvailableToPick, si)
+												result.Order.Shipment.Items.Add(shipItem)
+												newShipItems.Add(shipItem)
+											End If
 											result.Order.Shipment.SetSageItem(si)
-											result.Order.Shipment.GetItem(item.LineItemKey).QtyAvailableToPick = item.QtyAvailableToPick
+											shipItem.QtyAvailableToPick = item.QtyAvailableToPick
 											result.Order.Shipment.SetLineItem(item)
 										End If
 									Next
@@ -307,12 +317,20 @@ AFTER_ADD_REMOVE:
 									' transaction, so a later rollback does not affect them.
 									If Not LoadCartsByShipKey(Connection, result.Order.Shipment.ShipKey, result.Order.CartList) Then
 										result.SetError(ErrorCode.GalaxyDBError, "Could not load galaxy order cart items.")
+										ok = False
 									End If
 
 									Dim tx As SqlClient.SqlTransaction = Connection.BeginTransaction("RefreshExportTicket")
 									Using cmd As SqlCommand = Connection.CreateCommand
 										cmd.Transaction = tx
-										If Not UpdateShipmentStatus(cmd, result.Order.Shipment) Then
+										For Each shipItem As GalaxyShipmentItem In newShipItems
+											If ok Then
+												ok = InsertShipmentItem(cmd, shipItem)
+											End If
+										Next
+										If Not ok Then
+											'earlier step failed - rolled back below'
+										ElseIf Not UpdateShipmentStatus(cmd, result.Order.Shipment) Then
 											result.SetError(ErrorCode.GalaxyDBError, "Failed to update export ticket line items.")
 											ok = False
 										Else
@@ -322,8 +340,11 @@ AFTER_ADD_REMOVE:
 
 										' This persists the lock fields and refreshed ExtComments
 										' set above.
-										If Not InsertSalesOrder(cmd, result.Order.SalesOrder) Then
+										If Not ok Then
+											'skip'
+										ElseIf Not InsertSalesOrder(cmd, result.Order.SalesOrder) Then
 											result.SetError(ErrorCode.GalaxyDBError, "Error updating sales order from Sage")
+											ok = False
 										Else
 											result.ClearError()
 											ok = True
