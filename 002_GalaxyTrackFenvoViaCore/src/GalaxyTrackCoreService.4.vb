@@ -39,7 +39,7 @@ Partial Public Class GalaxyTrackCoreService
                         ClientTransactionReceivedEvent?.Invoke(Client, FuncName)
                         'Set the order status, update the shipment status and keep track of the items deliever to the customer
                         Order.SalesOrder.Locked = True
-                        Order.SalesOrder.LockedBy = "Alex"
+                        Order.SalesOrder.LockedBy = Client.Name
                         Order.SalesOrder.LockedReason = ShipmentStatus.Inventory
                         Order.SalesOrder.Status = SalesOrderStatus.Filled
                         Order.Shipment.Status = ShipmentStatus.Inventory
@@ -132,164 +132,167 @@ Partial Public Class GalaxyTrackCoreService
             If OpenConnection(conn, connError) Then
 
                 comm = conn.CreateCommand
+                Using comm
 
-                AppLogger.LogMsg(LogLevel.ApiCallComplete, "Rolling back the cancel transaction")
+                    AppLogger.LogMsg(LogLevel.ApiCallComplete, "Rolling back the cancel transaction")
 
-                Client = GetStationMaster(conn, AuthToken)
+                    Client = GetStationMaster(conn, AuthToken)
 
-                ' A Nothing station also leaves the initial critical error in place.
-                If Client IsNot Nothing Then
+                    ' A Nothing station also leaves the initial critical error in place.
+                    If Client IsNot Nothing Then
 
-                    If Client.IsError Then
-                        Results.SetError(Client.ErrCode, Client.ErrMsg)
-                    Else
-
-                        ClientTransactionReceivedEvent?.Invoke(Client, FuncName)
-
-                        CancelTransaction = conn.BeginTransaction("CancelTransaction")
-
-                        ' SqlClient requires a command on a connection with a pending transaction
-                        ' to carry that transaction before it runs.
-                        comm.Transaction = CancelTransaction
-
-                        Results.ClearError()
-
-                        'Restort the GalaxyShipment SOKey back to its sales order
-                        If PickOrder.Shipment.SOKey <> -1 Then
-                            ' Skipped when SOKey is -1.
-                            If Not ReturnGalaxyShipmentToSO(comm, PickOrder.Shipment.ShipKey) Then
-                                Results.SetError(ErrorCode.DatabaseError, "There was an error trying to return the shipment back to the sales order. ")
-                            Else
-                                Results.ClearError()
-                            End If
+                        If Client.IsError Then
+                            Results.SetError(Client.ErrCode, Client.ErrMsg)
                         Else
+
+                            ClientTransactionReceivedEvent?.Invoke(Client, FuncName)
+
+                            CancelTransaction = conn.BeginTransaction("CancelTransaction")
+
+                            ' SqlClient requires a command on a connection with a pending transaction
+                            ' to carry that transaction before it runs.
+                            comm.Transaction = CancelTransaction
+
                             Results.ClearError()
-                        End If
 
-                        'Set the SalesOrder Status back to paused.
-                        If Not Results.IsError Then
-                            ' A backordered order goes back to BackOrder; any other goes back to
-                            ' Paused, unlocked.
-                            If PickOrder.SalesOrder.BackOrdered Then
-                                PickOrder.SalesOrder.Status = SalesOrderStatus.BackOrder
-                            Else
-                                PickOrder.SalesOrder.Status = SalesOrderStatus.Paused
-                            End If
-                            PickOrder.SalesOrder.Locked = False
-                            PickOrder.SalesOrder.LockedBy = Nothing
-                            PickOrder.SalesOrder.LockedReason = Nothing
-                            If Not InsertSalesOrder(comm, PickOrder.SalesOrder) Then
-                                Results.SetError(ErrorCode.DatabaseError, "There was a problem resetting the Sales order's status to being available for pick")
+                            'Restort the GalaxyShipment SOKey back to its sales order
+                            If PickOrder.Shipment.SOKey <> -1 Then
+                                ' Skipped when SOKey is -1.
+                                If Not ReturnGalaxyShipmentToSO(comm, PickOrder.Shipment.ShipKey) Then
+                                    Results.SetError(ErrorCode.DatabaseError, "There was an error trying to return the shipment back to the sales order. ")
+                                Else
+                                    Results.ClearError()
+                                End If
                             Else
                                 Results.ClearError()
                             End If
-                        End If
 
-                        ' With no carts, only the shipment return and the sales order reset are
-                        ' committed.
-                        If PickOrder.CartList.Count > 0 And Not Results.IsError Then
-
-                            For Each Cart As GalaxyCart In PickOrder.CartList
-                                Dim QtyReturnToItem As List(Of (String, Integer, String))
-
-                                ' Each step below runs only while no error is set. After the first
-                                ' failure the loop keeps iterating over the remaining carts but
-                                ' does no further work.
-                                If Not Results.IsError Then
-                                    AppLogger.LogMsg(LogLevel.ApiCallComplete, "Retrieving the quantity to return to Gobal ATP...")
-                                    'Get the shipment items for the cart
-                                    QtyReturnToItem = QueryItemLocations(comm, GSIList, Cart.CartId)
-                                    If QtyReturnToItem Is Nothing OrElse QtyReturnToItem.Count < 0 Then
-                                        Results.SetError(ErrorCode.CartItemError, "There was a problem retrieving the items in the cart. ")
-                                    Else
-                                        Results.ClearError()
-                                    End If
+                            'Set the SalesOrder Status back to paused.
+                            If Not Results.IsError Then
+                                ' A backordered order goes back to BackOrder; any other goes back to
+                                ' Paused, unlocked.
+                                If PickOrder.SalesOrder.BackOrdered Then
+                                    PickOrder.SalesOrder.Status = SalesOrderStatus.BackOrder
+                                Else
+                                    PickOrder.SalesOrder.Status = SalesOrderStatus.Paused
                                 End If
-
-                                If Not Results.IsError Then
-                                    AppLogger.LogMsg(LogLevel.ApiCallComplete, "Removing the cart from the galaxy shipment...")
-                                    'Remove the cart from the galaxy shipment
-                                    'If the cart is not in the shipment, then fail because the update failed.
-                                    If Not UpdateShipmentItems(comm, GSIList, Cart.CartId) Then
-                                        Results.SetError(ErrorCode.CartError, "There was an error trying to remove the cart ")
-                                    Else
-                                        Results.ClearError()
-                                    End If
+                                PickOrder.SalesOrder.Locked = False
+                                PickOrder.SalesOrder.LockedBy = Nothing
+                                PickOrder.SalesOrder.LockedReason = Nothing
+                                If Not InsertSalesOrder(comm, PickOrder.SalesOrder) Then
+                                    Results.SetError(ErrorCode.DatabaseError, "There was a problem resetting the Sales order's status to being available for pick")
+                                Else
+                                    Results.ClearError()
                                 End If
+                            End If
 
-                                If Not Results.IsError Then
-                                    'Subtract the Quantity Reserved up to the cart item quantity
-                                    AppLogger.LogMsg(LogLevel.ApiCallComplete, "Removing the quantity to cart the reserved quantity")
-                                    For Each SCI As (ItemId As String, Qty As Integer, Bin As String) In QtyReturnToItem
-                                        ' Stops at the first item whose stock update fails.
-                                        ' Earlier updates stay pending in the transaction until
-                                        ' the rollback below.
-                                        If Not UpdateStockAtSlot(comm, SCI.ItemId, SCI.Qty, SCI.Bin) Then
-                                            Results.SetError(ErrorCode.GlobalATPError, $"There was an error trying to return the item {SCI.ItemId} back to the Global ATP.")
-                                            Exit For
+                            ' With no carts, only the shipment return and the sales order reset are
+                            ' committed.
+                            If PickOrder.CartList.Count > 0 And Not Results.IsError Then
+
+                                For Each Cart As GalaxyCart In PickOrder.CartList
+                                    Dim QtyReturnToItem As List(Of (String, Integer, String))
+
+                                    ' Each step below runs only while no error is set. After the first
+                                    ' failure the loop keeps iterating over the remaining carts but
+                                    ' does no further work.
+                                    If Not Results.IsError Then
+                                        AppLogger.LogMsg(LogLevel.ApiCallComplete, "Retrieving the quantity to return to Gobal ATP...")
+                                        'Get the shipment items for the cart
+                                        QtyReturnToItem = QueryItemLocations(comm, GSIList, Cart.CartId)
+                                        If QtyReturnToItem Is Nothing OrElse QtyReturnToItem.Count < 0 Then
+                                            Results.SetError(ErrorCode.CartItemError, "There was a problem retrieving the items in the cart. ")
+                                        Else
+                                            Results.ClearError()
                                         End If
-                                    Next
-                                End If
+                                    End If
 
-                                If Not Results.IsError Then
-                                    For Each Item In QtyReturnToItem
-                                        If Not Results.IsError Then
-                                            AppLogger.LogMsg(LogLevel.ApiCallComplete, "Creating IMS Record for returning the item to the Global ATP")
-                                            Dim PickCompleteItemQtyRecord As New IMSActivityRecord
-                                            'Create the IMS record for the returning inventory
-                                            With PickCompleteItemQtyRecord
-                                                .Activity = "Pick Cancelled"
-                                                .ItemID = Item.Item1
-                                                .PalletID = PickOrder.GetCartString
-                                                .Quantity = Item.Item2
-                                                .BINLocation = Item.Item3
-                                                .Comment = $"{Item.Item2} Qty of {Item.Item1} from Cart {PickOrder.GetCartString()} Bin Location {Item.Item3} returned to Global ATP"
-                                                .TransactionType = "Import"
-                                                .Timestamp = Date.Now
-                                                .User = userName
-                                            End With
+                                    If Not Results.IsError Then
+                                        AppLogger.LogMsg(LogLevel.ApiCallComplete, "Removing the cart from the galaxy shipment...")
+                                        'Remove the cart from the galaxy shipment
+                                        'If the cart is not in the shipment, then fail because the update failed.
+                                        If Not UpdateShipmentItems(comm, GSIList, Cart.CartId) Then
+                                            Results.SetError(ErrorCode.CartError, "There was an error trying to remove the cart ")
+                                        Else
+                                            Results.ClearError()
+                                        End If
+                                    End If
 
-                                            ' This replaces Results with the insert's own
-                                            ' response. From here on, success or failure comes
-                                            ' from the last insert.
-                                            Results = InsertIMSActivityRecord(comm, AuthToken, PickCompleteItemQtyRecord)
-
-                                            If Results.IsError Then
-                                                ' A failed insert is reported as an IMS error
-                                                ' regardless of the code the insert returned.
-                                                Results.SetError(ErrorCode.IMSError, $"There was an error creating the IMS records for returning Cart {PickOrder.GetCartString}. Check Galaxy to be sure that the Qty's are correct.")
-                                                AppLogger.LogMsg(LogLevel.ApplicationError, $"There was an error creating the IMS records for returning Cart {PickOrder.GetCartString}. Check Galaxy to be sure that the Qty's are correct.")
+                                    If Not Results.IsError Then
+                                        'Subtract the Quantity Reserved up to the cart item quantity
+                                        AppLogger.LogMsg(LogLevel.ApiCallComplete, "Removing the quantity to cart the reserved quantity")
+                                        For Each SCI As (ItemId As String, Qty As Integer, Bin As String) In QtyReturnToItem
+                                            ' Stops at the first item whose stock update fails.
+                                            ' Earlier updates stay pending in the transaction until
+                                            ' the rollback below.
+                                            If Not UpdateStockAtSlot(comm, SCI.ItemId, SCI.Qty, SCI.Bin) Then
+                                                Results.SetError(ErrorCode.GlobalATPError, $"There was an error trying to return the item {SCI.ItemId} back to the Global ATP.")
+                                                Exit For
                                             End If
-                                        End If
-                                    Next
-                                End If
-                            Next
-                        End If
+                                        Next
+                                    End If
 
-                        ' Any error rolls back the shipment return, the sales order reset, the
-                        ' stock returns and the activity records together.
-                        If Not Results.IsError Then
-                            Try
-                                CancelTransaction.Commit()
-                                Results.ClearError()
-                            Catch ex As Exception
-                                AppLogger.LogMsg(LogLevel.ApplicationError, "There was an exception during cancel.", ex.Message)
+                                    If Not Results.IsError Then
+                                        For Each Item In QtyReturnToItem
+                                            If Not Results.IsError Then
+                                                AppLogger.LogMsg(LogLevel.ApiCallComplete, "Creating IMS Record for returning the item to the Global ATP")
+                                                Dim PickCompleteItemQtyRecord As New IMSActivityRecord
+                                                'Create the IMS record for the returning inventory
+                                                With PickCompleteItemQtyRecord
+                                                    .Activity = "Pick Cancelled"
+                                                    .ItemID = Item.Item1
+                                                    .PalletID = PickOrder.GetCartString
+                                                    .Quantity = Item.Item2
+                                                    .BINLocation = Item.Item3
+                                                    .Comment = $"{Item.Item2} Qty of {Item.Item1} from Cart {PickOrder.GetCartString()} Bin Location {Item.Item3} returned to Global ATP"
+                                                    .TransactionType = "Import"
+                                                    .Timestamp = Date.Now
+                                                    .User = userName
+                                                End With
+
+                                                ' This replaces Results with the insert's own
+                                                ' response. From here on, success or failure comes
+                                                ' from the last insert.
+                                                Results = InsertIMSActivityRecord(comm, AuthToken, PickCompleteItemQtyRecord)
+
+                                                If Results.IsError Then
+                                                    ' A failed insert is reported as an IMS error
+                                                    ' regardless of the code the insert returned.
+                                                    Results.SetError(ErrorCode.IMSError, $"There was an error creating the IMS records for returning Cart {PickOrder.GetCartString}. Check Galaxy to be sure that the Qty's are correct.")
+                                                    AppLogger.LogMsg(LogLevel.ApplicationError, $"There was an error creating the IMS records for returning Cart {PickOrder.GetCartString}. Check Galaxy to be sure that the Qty's are correct.")
+                                                End If
+                                            End If
+                                        Next
+                                    End If
+                                Next
+                            End If
+
+                            ' Any error rolls back the shipment return, the sales order reset, the
+                            ' stock returns and the activity records together.
+                            If Not Results.IsError Then
                                 Try
-                                    CancelTransaction.Rollback()
-                                Catch ex2 As Exception
-                                    AppLogger.LogMsg(LogLevel.ApplicationError, "There was an exception while rolling back an error from the cancel transaction.", ex2.Message)
+                                    CancelTransaction.Commit()
+                                    Results.ClearError()
+                                Catch ex As Exception
+                                    AppLogger.LogMsg(LogLevel.ApplicationError, "There was an exception during cancel.", ex.Message)
+                                    Results.SetError(ErrorCode.DatabaseError, ex.Message)
+                                    Try
+                                        CancelTransaction.Rollback()
+                                    Catch ex2 As Exception
+                                        AppLogger.LogMsg(LogLevel.ApplicationError, "There was an exception while rolling back an error from the cancel transaction.", ex2.Message)
+                                    End Try
                                 End Try
-                            End Try
-                        Else
-                            Try
-                                AppLogger.LogMsg(LogLevel.ApiCallComplete, "Rolling back the cancel transaction")
-                                CancelTransaction.Rollback()
-                            Catch ex As Exception
-                                AppLogger.LogMsg(LogLevel.ApplicationError, "There was an exception while rolling back an error from the cancel transaction.", ex.Message)
-                            End Try
+                            Else
+                                Try
+                                    AppLogger.LogMsg(LogLevel.ApiCallComplete, "Rolling back the cancel transaction")
+                                    CancelTransaction.Rollback()
+                                Catch ex As Exception
+                                    AppLogger.LogMsg(LogLevel.ApplicationError, "There was an exception while rolling back an error from the cancel transaction.", ex.Message)
+                                End Try
+                            End If
                         End If
                     End If
-                End If
+                End Using
             End If
         End Using
 
@@ -311,11 +314,13 @@ Partial Public Class GalaxyTrackCoreService
                 If OpenConnection(conn, connError) Then
                     If TryGetStationOnConnection(conn, AuthToken, Client) Then
                         ClientTransactionReceivedEvent?.Invoke(Client, FuncName)
+                        Dim ShipmentDeleted As Boolean = True
                         ' Skipped when ShipKey is -1.
                         If (PickOrder.Shipment.ShipKey) <> -1 Then
                             ' The delete runs on the connection without a transaction, so it stays
                             ' in effect even if the sales order write below fails.
                             If Not TryDeleteShipment(conn, PickOrder.Shipment.ShipKey) Then
+                                ShipmentDeleted = False
                                 Results.SetError(ErrorCode.DatabaseError, "There was an error trying to return the shipment back to the sales order. ")
                             End If
                         End If
@@ -334,9 +339,9 @@ Partial Public Class GalaxyTrackCoreService
                             If Not InsertSalesOrder(comm, PickOrder.SalesOrder) Then
                                 Results.SetError(ErrorCode.DatabaseError, "There was an error Backordering the Sales Order. Check Galaxy for accuracy before rescaning.")
                             Else
-                                ' This also clears any error left by the shipment delete above, so
-                                ' the response reflects only the sales order write.
-                                Results.ClearError()
+                                ' This clears the error only when the shipment delete above did not
+                                ' fail, so a delete error is still reported.
+                                If ShipmentDeleted Then Results.ClearError()
                             End If
                         End Using
                     Else
