@@ -97,7 +97,10 @@ Public Function AssignCartToShipment(AuthToken As String, CartId As String, Ship
                 Else
                     RaiseEvent ClientTransactionReceived(SvcClnt, "AssignCartToShipment")
                     Dim Crt As GalaxyCart = Nothing
-                    If TryLoadCart(DBConn, CartId, Crt) Then
+                    Dim Loaded As Boolean = TryLoadCart(DBConn, CartId, Crt)
+                    If Loaded AndAlso Crt Is Nothing Then
+                        Resp.SetError(ErrorCode.CartNotFound, "(AssignCartToShipment) Cart Not Found!")
+                    ElseIf Loaded Then
                         ' Key and Assigned status are set together before the cart is written back
                         ' with InsertCart.
                         Crt.ShipKey = ShipKey
@@ -217,7 +220,10 @@ Public Function RemoveCartFromShipments(AuthToken As String, CartId As String) A
                 Else
                     RaiseEvent ClientTransactionReceived(SvcClnt, "RemoveCartFromShipments")
                     Dim Crt As GalaxyCart = Nothing
-                    If TryLoadCart(DBConn, CartId, Crt) Then
+                    Dim Loaded As Boolean = TryLoadCart(DBConn, CartId, Crt)
+                    If Loaded AndAlso Crt Is Nothing Then
+                        Resp.SetError(ErrorCode.CartNotFound, "(RemoveCartFromShipments) Cart Not Found!")
+                    ElseIf Loaded Then
                         ' ShipKey 0 together with Dangling status marks a cart as free of any
                         ' shipment.
                         Crt.ShipKey = 0
@@ -286,14 +292,14 @@ Public Function GetSalesOrdersToPack(AuthToken As String) As SalesOrderListRespo
                                 'This should NEVER happen, but if we have an order in Sage but not GalaxyTrack, the
                                 ' order is corrupt.
                                 Call LogMsgUncond(LogLevel.Info, "Sage order {0} not found in Galaxy!", SageOrd.TranNo)
-                                Call Resp.SetError(ErrorCode.InvalidDbOrder, "Sage order {0} not found in Galaxy!" & SageOrd.TranNo)
+                                Call Resp.SetError(ErrorCode.InvalidDbOrder, String.Format("Sage order {0} not found in Galaxy!", SageOrd.TranNo))
                             ElseIf SageOrd.UpdateCounter <> GSo.SOUpdateCounter Then
                                 Resp.SetError(ErrorCode.SageOrderOutOfDate, "Sage Sales Order out of date.")
                                 Call LogMsgUncond(LogLevel.Info, "SgOrd# {0}: Update counter doesn't match! GalSo: {1}, SagSo: {2}!", SageOrd.TranNo, GSo.SOUpdateCounter, SageOrd.UpdateCounter)
                             End If
-                            ' This also runs for a missing order and for a counter mismatch, so
+                            ' This also runs for a counter mismatch, so
                             ' the list can hold those orders beside the error.
-                            Call Resp.SalesOrders.Add(GSo)
+                            If GSo IsNot Nothing Then Call Resp.SalesOrders.Add(GSo)
                         End If
                     Next
                 End If
