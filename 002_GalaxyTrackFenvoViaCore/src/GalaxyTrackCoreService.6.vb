@@ -127,17 +127,22 @@ BeforeDBTransaction:
                         SqlCmd.Transaction = SqlTranRelease
                         ''Update the QtyPicked based on the sum of the shipments.
                         Dim DeltaQty As Double
+                        bResult = True
                         For Each shipItem As DBGalaxyShipmentItem In sShipment.Items
                             ' This is the order line's picked quantity minus this shipment's
                             ' picked quantity for that line. For example, 10 picked on the line
                             ' and 4 on this shipment gives 6.
                             DeltaQty = gSO.GetItem(shipItem.LineItemKey).QtyPicked - _
                                 shipItem.QtyPicked
-                            bResult = ExecuteLineItemUpdate(SqlCmd, shipItem.LineItemKey, _
-                                                            DeltaQty, GalaxyLineItemUpdateType.QtyPicked)
+                            If bResult = True Then
+                                bResult = ExecuteLineItemUpdate(SqlCmd, shipItem.LineItemKey, _
+                                                                DeltaQty, GalaxyLineItemUpdateType.QtyPicked)
+                            End If
                         Next
 
-                        bResult = UpdateShipmentAndShipItem(SqlCmd, sShipment.ShipKey)
+                        If bResult = True Then
+                            bResult = UpdateShipmentAndShipItem(SqlCmd, sShipment.ShipKey)
+                        End If
 
                         gSO.SalesOrder.Locked = False
                         gSO.SalesOrder.LockedBy = Nothing
