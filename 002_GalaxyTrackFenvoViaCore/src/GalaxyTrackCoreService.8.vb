@@ -84,7 +84,7 @@ Partial Public Class GalaxyTrackCoreService
                                 End If
 
                                 ' Add IMS record for this activity
-                                If response.IsError = False Then
+                                If bCompleteSuccess Then
                                     AppLogger.LogMsg(LogLevel.DEBUG, "Entry successfully updated. Inserting IMS ACTIVITY record....")
 
                                     Dim oActRec As New IMS.IMSActivityRecord
@@ -204,7 +204,11 @@ Partial Public Class GalaxyTrackCoreService
                                 If bCompleteSuccess Then
                                     bCompleteSuccess = ValidateStationCode(iSONumber, iSageShipmentNumber)
                                     AppLogger.LogMsgUncond(LogLevel.DEBUG, "UpdatePackOrder: SageShipmentNumber: [{0}] iSONumber [{1}]", iSageShipmentNumber, oShipment.SONumber)
-                                    response.ClearError()
+                                    If bCompleteSuccess Then
+                                        response.ClearError()
+                                    Else
+                                        response.SetError(ErrorCode.SAGE_SHIPPING_ERROR, GetMessageText(SAGE_SHIPPING_ERROR_OCCURRED))
+                                    End If
                                 Else
                                     AppLogger.LogMsg(LogLevel.WEBSERVICE, "UpdatePackOrder: Skipped SqlCmd_GetShipmentNumber")
                                     response.SetError(ErrorCode.SAGE_SHIPPING_ERROR, String.Format("SqlCmd_GetShipmentNumber returned FALSE. Sage Number: [{0}]", iSageShipmentNumber))
@@ -223,7 +227,7 @@ Partial Public Class GalaxyTrackCoreService
                                 If Not bCompleteSuccess Then
                                     Dim sEmailSubject As String = String.Format("Insert into Sage 100 failed for Pack Order {0}", oShipment.SONumber)
 
-                                    Dim sEmailBody As String = String.Format("Insert into Sage 100 failed for Pack Order {0}.  Will attempt again shortly.{4}{4}Error message:{4}    {1}: {2}{4}{4}{4}Shipment file line items: {3}", oShipment.SONumber, vbNewLine, iSageShipmentNumber, vbNewLine, vbNewLine)
+                                    Dim sEmailBody As String = String.Format("Insert into Sage 100 failed for Pack Order {0}.  Will attempt again shortly.{4}{4}Error message:{4}    {1}: {2}{4}{4}{4}Shipment file line items: {3}", oShipment.SONumber, response.ErrCode, response.ErrMsg, vbNewLine, vbNewLine)
                                     sEmailBody += String.Format(Resources.StringTable.GetString(60950), Resources.StringTable.GetString(61012), Resources.StringTable.GetString(61012), vbNewLine)
 
                                     Dim Observation As EmailAlertObservation
@@ -454,7 +458,7 @@ Partial Public Class GalaxyTrackCoreService
 
         sw.Stop()
         AppLogger.LogMsg(LogLevel.DEBUG, "[{0}] SHIPKEY [{1}] - SONAME [{2}] ({3} ms)",
-                         sClientAddress, PackOrder.Shipment, PackOrder.SalesOrder.TranNo, sw.ElapsedMilliseconds.ToString())
+                         sClientAddress, PackOrder.Shipment.ShipKey, PackOrder.SalesOrder.TranNo, sw.ElapsedMilliseconds.ToString())
 
         response.CurrentTime = DateTime.Now
         Return response
