@@ -108,10 +108,19 @@ Public Class SvcMain
 
         ' An exception from Open leaves OnStart, and the service control manager then reports the
         ' start as failed.
-        mCoreHost.Open()
-        mCoreIMSHost.Open()
-        mCoreUIHost.Open()
-        mCoreReporting.Open()
+        Try
+            mCoreHost.Open()
+            mCoreIMSHost.Open()
+            mCoreUIHost.Open()
+            mCoreReporting.Open()
+        Catch
+            mCoreHost.Abort()
+            mCoreIMSHost.Abort()
+            mCoreUIHost.Abort()
+            mCoreReporting.Abort()
+            RenleTro.Threading.ThreadManager.ShutdownThreads(10000, mSysMgr)
+            Throw
+        End Try
     End Sub
 
     ' Stop this service
