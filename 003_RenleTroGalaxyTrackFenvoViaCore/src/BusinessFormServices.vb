@@ -95,8 +95,9 @@ Public Class timItem
             ' With no unit of measure loaded there is no UPC to read, so Nothing is returned
             ' instead of an error.
             If ItemUOM Is Nothing Then Return Nothing
-            ' UPC must be set and at least two characters long, or Substring throws. The first two
+            ' A UPC that is not set or is shorter than two characters gives Nothing. The first two
             ' characters are dropped, so a 14-character UPC gives its last 12.
+            If ItemUOM.UPC Is Nothing OrElse ItemUOM.UPC.Length < 2 Then Return Nothing
             Return ItemUOM.UPC.Substring(2)
         End Get
     End Property
