@@ -43,6 +43,7 @@ Public Class CoreClientControl
 
     Private mActKey As String
     Private mAuth As CoreAuthResponse
+    Private ReadOnly mAuthLock As New Object
     Private mAuthToken As String
     Private mErrCode As ErrorCode
     Private mErrMsg As String
@@ -106,7 +107,7 @@ Public Class CoreClientControl
     ''' attempted while the shared channel is down.
     ''' </summary>
     Private Function IsAuthorized() As Boolean
-        SyncLock mAuth
+        SyncLock mAuthLock
             Return (mAuth IsNot Nothing) AndAlso (Not mAuth.IsError)
         End SyncLock
     End Function
@@ -149,7 +150,7 @@ Public Class CoreClientControl
         Try
             Dim LastCode As ErrorCode = mAuth.ErrCode
 
-            SyncLock mAuth
+            SyncLock mAuthLock
                 mAuth = mConnection.AuthenticateStation(mActKey, mUsr)
                 rv = Not mAuth.IsError
                 mAuthToken = mAuth.AuthToken
@@ -243,12 +244,14 @@ Public Class CoreClientControl
             Else
                 reply = New UserListResponse(ErrorCode.NotAuthorized, My.Resources.ERR_NOT_AUTHED)
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            ' A failed call also drops the shared connection. IsConnected then turns false, and
-            ' the worker thread runs its reconnect schedule.
-            CloseConnection()
+            ' A failed call also signals the worker thread, which drops the shared connection and
+            ' runs its reconnect schedule.
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -273,10 +276,12 @@ Public Class CoreClientControl
             Else
                 reply = New SalesOrderListResponse(ErrorCode.NotAuthorized, My.Resources.ERR_NOT_AUTHED)
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -301,10 +306,12 @@ Public Class CoreClientControl
             Else
                 reply = New IMSQtyResponse(ErrorCode.NotAuthorized, My.Resources.ERR_NOT_AUTHED)
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -329,10 +336,12 @@ Public Class CoreClientControl
             Else
                 reply = New GalaxyOrderResponse(ErrorCode.NotAuthorized, My.Resources.ERR_NOT_AUTHED)
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -359,10 +368,12 @@ Public Class CoreClientControl
                 ' not-authorized and fallback replies.
                 reply = New GalaxyOrderResponse(ErrorCode.NotAuthorized, My.Resources.ERR_NOT_AUTH_VENDOR)
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -388,10 +399,12 @@ Public Class CoreClientControl
                     reply = c.LookupItemByUPC_IMS(mAuthToken, UPC)
                 End If
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -415,10 +428,12 @@ Public Class CoreClientControl
                     reply = c.LookupBINLocationBySlotID(mAuthToken, SlotID)
                 End If
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -441,10 +456,12 @@ Public Class CoreClientControl
                     reply = c.LookupCart(mAuthToken, CartId)
                 End If
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -467,10 +484,12 @@ Public Class CoreClientControl
                     reply = c.LookupAllShipmentCarts(mAuthToken, CartId)
                 End If
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -493,10 +512,12 @@ Public Class CoreClientControl
                     reply = c.AssignCartToShipment(mAuthToken, CartId, ShipKey)
                 End If
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -519,10 +540,12 @@ Public Class CoreClientControl
                     reply = c.RemoveCartFromShipments(mAuthToken, CartId)
                 End If
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -544,10 +567,12 @@ Public Class CoreClientControl
                     reply = c.UpdatePickOrder(mAuthToken, PickOrder)
                 End If
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -569,10 +594,12 @@ Public Class CoreClientControl
                     reply = c.PausePickOrder(mAuthToken, PickOrder)
                 End If
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -594,10 +621,12 @@ Public Class CoreClientControl
                     reply = c.CancelPickOrder(mAuthToken, PickOrder, GSIList, userName)
                 End If
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -619,10 +648,12 @@ Public Class CoreClientControl
                     reply = c.BackorderPickOrder(mAuthToken, PickOrder)
                 End If
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -644,10 +675,12 @@ Public Class CoreClientControl
                     reply = c.UpdatePackOrder(mAuthToken, PackOrder)
                 End If
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -672,10 +705,12 @@ Public Class CoreClientControl
                     reply = c.AddItemsToCart(mAuthToken, GSI, CartID, UserID, CInt(QtyToAdd))
                 End If
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -703,10 +738,12 @@ Public Class CoreClientControl
                     reply = c.CancelPackOrder(mAuthToken, PackOrder)
                 End If
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -728,10 +765,12 @@ Public Class CoreClientControl
                     reply = c.GetBillToShipToAddressesBySalesOrder(mAuthToken, SalesOrderNo)
                 End If
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -756,7 +795,7 @@ Public Class CoreClientControl
             Catch ex As Exception
                 c.Abort()
 
-                CloseConnection()
+                mAuthInfoEvent.Set()
             End Try
         End Using
 
@@ -779,10 +818,12 @@ Public Class CoreClientControl
                     reply = c.LogActivity(mAuthToken, Act)
                 End If
             End If
+
+            c.Close()
         Catch ex As Exception
             c.Abort()
 
-            CloseConnection()
+            mAuthInfoEvent.Set()
         End Try
 
         If (reply Is Nothing) Then
@@ -865,7 +906,7 @@ Public Class CoreClientControl
                                 ' this one.
                                 ConnectionStopper.Reset()
 
-                                If (CheckAuthentication()) Then
+                                If (CheckAuthentication() OrElse (mErrCode <> ErrorCode.NoResponse)) Then
                                     RaiseEvent AuthenticationChanged(Me, mAuth)
 
                                     If (mAuth.IsError) Then
