@@ -7,6 +7,7 @@ Imports System.ServiceModel
 Public Class CoreReportingClient
     Inherits ClientBase(Of ICoreReporting)
     Implements ICoreReporting
+    Implements IDisposable
 
     Public Sub New()
         MyBase.New()
@@ -65,6 +66,20 @@ Public Class CoreReportingClient
     Public Function GetBOReport(ReportType As Integer) As System.Collections.Generic.List(Of BOReport) Implements ICoreReporting.GetBOReport
         Return MyBase.Channel.GetBOReport(ReportType)
     End Function
+
+    Private Sub DisposeChannel() Implements IDisposable.Dispose
+        If MyBase.State = CommunicationState.Faulted Then
+            MyBase.Abort()
+            Return
+        End If
+        Try
+            MyBase.Close()
+        Catch ex As CommunicationException
+            MyBase.Abort()
+        Catch ex As System.TimeoutException
+            MyBase.Abort()
+        End Try
+    End Sub
 End Class
 
 ''' <summary>
