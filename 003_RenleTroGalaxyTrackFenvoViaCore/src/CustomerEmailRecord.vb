@@ -115,8 +115,8 @@ Public Class CustomerEmailRecord
             Dim s As New List(Of String)
             ' Splits on comma or semicolon. Empty pieces are dropped before trimming, so "a@x;;
             ' b@y" gives "a@x" and "b@y", but "a@x, ;b@y" also yields an empty entry from the
-            ' space-only piece. Throws if EmailAddresses is Nothing.
-            For Each AddressLine In EmailAddresses.Split(",;".ToCharArray(), StringSplitOptions.RemoveEmptyEntries).ToList
+            ' space-only piece. An EmailAddresses of Nothing gives an empty list.
+            For Each AddressLine In If(EmailAddresses, String.Empty).Split(",;".ToCharArray(), StringSplitOptions.RemoveEmptyEntries).ToList
                 s.Add(AddressLine.Trim)
             Next
             ' A new list is built on each read, so changes to it never write back to
@@ -134,8 +134,8 @@ Public Class CustomerEmailRecord
     Public ReadOnly Property CCEmailAddressList() As List(Of String)
         Get
             Dim s As New List(Of String)
-            ' Same parsing rules as EmailAddressList. CCEmailAddresses must not be Nothing.
-            For Each AddressLine In CCEmailAddresses.Split(",;".ToCharArray(), StringSplitOptions.RemoveEmptyEntries).ToList
+            ' Same parsing rules as EmailAddressList. A CCEmailAddresses of Nothing gives an empty list.
+            For Each AddressLine In If(CCEmailAddresses, String.Empty).Split(",;".ToCharArray(), StringSplitOptions.RemoveEmptyEntries).ToList
                 s.Add(AddressLine.Trim)
             Next
             Return s
