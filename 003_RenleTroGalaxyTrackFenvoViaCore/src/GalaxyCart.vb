@@ -52,7 +52,7 @@ Public Class GalaxyCart
     ''' Matches Equals by hashing CartId alone, so equal carts hash alike.
     ''' </summary>
     Overrides Function GetHashCode() As Integer
-        Return CartId.GetHashCode
+        Return If(CartId, String.Empty).GetHashCode
     End Function
 
     ''' <summary>
