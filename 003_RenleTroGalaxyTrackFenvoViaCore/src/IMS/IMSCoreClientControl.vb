@@ -39,6 +39,7 @@ Namespace IMS
         Private _IMSServiceClient As IMSCoreClient  ' WCF Service Client
         Private _SerialNumber As String             ' Serial Number for this
         Private _LoggedIn As CoreAuthResponse       ' Login Credentials
+        Private ReadOnly _AuthLock As New Object    ' Serializes station logins
         ''' <summary>
         ''' Passed to every service call. It is replaced by each AuthenticateStation and cleared to
         ''' Nothing by KillIMSClient.
@@ -262,9 +263,8 @@ Namespace IMS
 
 
         ''' <summary>
-        ''' From here most wrappers also call KillIMSClient when the call throws. That logs the
-        ''' station off and drops the shared client, so ThreadMain sees IsConnected as False and
-        ''' logs in again.
+        ''' From here most wrappers also set _CloseEvent when the call throws. ThreadMain then logs
+        ''' the station off, drops the shared client and logs in again.
         ''' </summary>
         Public Function RetrieveItemData(SentItemID As String, RetrieveGoal As String, ByRef reply As ProductItemListResponse) As Boolean
             reply = Nothing
@@ -287,8 +287,8 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    ' Tears down the shared station client as well as the per-call one.
-                    KillIMSClient()
+                    ' Also makes ThreadMain tear down and rebuild the shared station client.
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -321,7 +321,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -354,7 +354,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -387,7 +387,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -419,7 +419,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -452,7 +452,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -484,7 +484,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -518,7 +518,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -551,7 +551,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -589,7 +589,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -622,7 +622,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -655,7 +655,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -688,7 +688,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -721,7 +721,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -754,7 +754,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -787,7 +787,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -820,7 +820,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -852,7 +852,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -884,7 +884,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -950,7 +950,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -983,7 +983,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -1017,7 +1017,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -1050,7 +1050,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -1083,7 +1083,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -1116,7 +1116,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -1150,7 +1150,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -1183,7 +1183,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -1216,7 +1216,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -1319,7 +1319,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -1513,7 +1513,7 @@ Namespace IMS
 
                 Catch ex As Exception
                     tmpClient.Abort()
-                    KillIMSClient()
+                    _CloseEvent.Set()
                 End Try
 
             End Using
@@ -1623,9 +1623,9 @@ Namespace IMS
                                 ' stays stopped, which is why the drop branch above starts a new
                                 ' one.
                                 localElapsedTimer.Reset()
-                                ' Also False when AuthenticateStation threw. In that case it has
+                                ' Taken when AuthenticateStation threw. In that case it has
                                 ' set _CloseEvent, and the next pass builds a fresh client first.
-                                If Not AuthenticateStation() Then
+                                If Not AuthenticateStation() AndAlso _LastErrorCode = ErrorCode.NoResponse Then
 
 
                                     ' _ReconnectionTimeout is left as it was, so the next attempt
@@ -1735,10 +1735,7 @@ Namespace IMS
         ''' <returns></returns>
         ''' <remarks>Thread Safe</remarks>
         Private Function IsAuthenticated() As Boolean
-            ' SyncLock throws on Nothing, so _LoggedIn must already hold a response before any
-            ' wrapper or the thread calls this. Inside the wrappers that exception lands in their
-            ' catch.
-            SyncLock _LoggedIn
+            SyncLock _AuthLock
                 Return (_LoggedIn IsNot Nothing AndAlso Not _LoggedIn.IsError)
             End SyncLock
         End Function
@@ -1765,8 +1762,7 @@ Namespace IMS
             ' Logs off only while the channel is not faulted and the login is valid, since
             ' StationLogOff needs a usable channel and a token. A faulted channel is aborted
             ' instead of closed. Any failure during log-off or Close falls back to Abort, and the
-            ' field is set to Nothing in every case. Wrapper threads call this too, not only
-            ' ThreadMain.
+            ' field is set to Nothing in every case. Only ThreadMain calls this.
             Try
                 If _IMSServiceClient IsNot Nothing Then
 
@@ -1814,7 +1810,7 @@ Namespace IMS
                 Dim wasAuthenticated As ErrorCode = _LoggedIn.ErrCode
 
                 ' Make sure another thread is not trying to stop us
-                SyncLock _LoggedIn
+                SyncLock _AuthLock
 
                     ' Send off the authenticate message to the end point
                     AppLogger.LogMsg(LogLevel.Debug, "IMS_CC_01: Authenticating the GalaxyTrack IMS with the configured activation key")
