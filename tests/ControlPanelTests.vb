@@ -133,6 +133,11 @@ Public Class ControlPanelTests
     <Fact>
     Public Sub StationsAreAddedEditedAndDeleted()
         Dim stn As New StationMaster With {.Name = "CP-STN", .Description = "Added", .IPAddress = "10.1.1.2", .ActivationKey = "QXBwfFNpZw==", .LicenseKey = "TElD"}
+        ' The edit window takes a description of several words.
+        Using form As New GalaxyTrack.FenvoVia.CoreUI.frmEditStation(New StationMaster With {.Name = "CP-STN", .Description = "Packing line 2", .IPAddress = "10.1.1.2", .ActivationKey = "QXBwfFNpZw==", .LicenseKey = "TElD"}, New List(Of StationMaster))
+            form.Show()
+            Assert.True(form.Controls.Find("btnOK", True).Single().Enabled)
+        End Using
         Assert.True(Ui(Function() DB.AddStation(stn, 0)))
         Dim listed = Ui(Function() DB.GetStationList()).Single(Function(s) s.Name = "CP-STN")
         Assert.Equal({"Added", "10.1.1.2", "QXBwfFNpZw==", "TElD"}, {listed.Description, listed.IPAddress, listed.ActivationKey, listed.LicenseKey})

@@ -256,6 +256,7 @@ Public Class IMSServiceTests
         Using ims As New IMSCoreClient(Endpoint)
             Dim reply = ims.InsertInventoryData("I13-WRONG-TOKEN", New Inventory With {.ItemID = "I13-ITEM-X", .sQty = 1})
             Assert.Equal(ErrorCode.NotActivated, reply.ErrCode)
+            Assert.Equal(ErrorCode.NotActivated, ims.GetBackOrdersByItemId("I13-WRONG-TOKEN", "I13-ITEM-X").ErrCode)
         End Using
         Assert.Equal(0, Count("SELECT COUNT(*) FROM Inventory WHERE ItemID = 'I13-ITEM-X'"))
     End Sub

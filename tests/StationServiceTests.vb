@@ -111,10 +111,13 @@ Public Class StationServiceTests
     End Sub
 
     <Fact>
-    Public Sub MissingCartAndPackShipmentAreAnsweredWithTheirCodes()
+    Public Sub MissingCartOrderAndPackShipmentAreAnsweredWithTheirCodes()
         Dim token = SignedInStation("MISSING-STATION")
         Using station As New CoreClient("netTcp_Core")
             Assert.Equal(ErrorCode.CartNotFound, station.LookupCart(token, "NO-CART").ErrCode)
+            Assert.Equal(ErrorCode.CartNotFound, station.AssignCartToShipment(token, "NO-CART", 14).ErrCode)
+            Assert.Equal(ErrorCode.CartNotFound, station.RemoveCartFromShipments(token, "NO-CART").ErrCode)
+            Assert.Equal(ErrorCode.SageOrderNotFound, station.OpenSalesOrderForPicking(token, "NO-ORDER").ErrCode)
             Assert.Equal(ErrorCode.NoCartsFound, station.OpenSalesOrderForPacking(token, -14).ErrCode)
         End Using
     End Sub
