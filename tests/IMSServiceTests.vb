@@ -242,7 +242,7 @@ Public Class IMSServiceTests
             Assert.Equal("I13SO9", bo.TranNo)
             Assert.Equal(6.0, bo.QtyBO)
 
-            ' Both rest on hidden SQL (GalaxyTrackCoreIMSService.4.vb): the empty command fails.
+            ' Both rest on hidden SQL (GalaxyTrackCoreIMSService.BackOrdersAndActivity.vb): the empty command fails.
             Dim current = ims.GetCurrentBackOrderItems(token)
             Assert.Equal(ErrorCode.SQLError, current.ErrCode)
             Assert.Equal("Error reading Back Order data.", current.ErrMsg)
