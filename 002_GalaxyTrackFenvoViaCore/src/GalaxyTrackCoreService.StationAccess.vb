@@ -91,7 +91,7 @@ Done:
 Done1:
 
         Finally
-            If sql IsNot Nothing Then CType(sql, IDisposable).Dispose()
+            If sql IsNot Nothing Then sql.Dispose()
         End Try
 Finish:
         Timer.Stop()
