@@ -24,7 +24,7 @@ Partial Public Class GalaxyTrackCoreIMSService
 #End Region
 #Region "Access"
     Public Function AuthenticateStation(ActivationKey As String, ByRef UsrRecord As RenleTro.GalaxyTrack.FenvoVia.Core.UserRecord) As CoreAuthResponse Implements IAuthBase.AuthenticateStation
-        Return GalaxyTrackCoreService.AuthenticateStation2(ActivationKey, UsrRecord)
+        Return GalaxyTrackCoreService.AuthenticateImsStation(ActivationKey, UsrRecord)
     End Function
 
     Public Sub StationLogOff(AuthToken As String) Implements ICoreIMSService.StationLogOff

@@ -102,10 +102,10 @@ Public Function AssignCartToShipment(AuthToken As String, CartId As String, Ship
                         Resp.SetError(ErrorCode.CartNotFound, "(AssignCartToShipment) Cart Not Found!")
                     ElseIf Loaded Then
                         ' Key and Assigned status are set together before the cart is written back
-                        ' with InsertCart.
+                        ' with UpdateCart.
                         Crt.ShipKey = ShipKey
                         Crt.Status = CartStatus.Assigned
-                        If InsertCart(DBConn, Crt) Then
+                        If UpdateCart(DBConn, Crt) Then
                             Resp.ClearError()
                         Else
                             Resp.SetError(ErrorCode.DatabaseError, "Sql: Error updating Cart with Shipkey")
@@ -228,7 +228,7 @@ Public Function RemoveCartFromShipments(AuthToken As String, CartId As String) A
                         ' shipment.
                         Crt.ShipKey = 0
                         Crt.Status = CartStatus.Dangling
-                        If InsertCart(DBConn, Crt) Then
+                        If UpdateCart(DBConn, Crt) Then
                             Resp.ClearError()
                         Else
                             Resp.SetError(ErrorCode.DatabaseError, "Sql: Error updating Cart with Shipkey")

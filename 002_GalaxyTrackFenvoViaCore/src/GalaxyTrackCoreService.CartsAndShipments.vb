@@ -86,7 +86,7 @@ values (@ItemID, @UserID, @SlotID, @ToteID, 1)
     ''' deletes them. Returns False if any item has a blank ID, the tote ID is blank, or the
     ''' first occurrence of an item removes nothing. An empty list returns True.
     ''' </summary>
-    Private Function UpdateShipmentItems(command As SqlCommand, items As List(Of GalaxyShipmentItem),
+    Private Function RemoveItemsFromTote(command As SqlCommand, items As List(Of GalaxyShipmentItem),
                                                          toteId As String) As Boolean
         Dim success As Boolean = True ' true for success.
         Dim processedItemIds As List(Of String) = New List(Of String)()
@@ -233,7 +233,7 @@ ItemID = @ItemID and ToteID = @toteId
     ''' A Nothing cart returns False without a database call. Success requires exactly one
     ''' updated row, so a CartID that is not in OoCart gives False.
     ''' </summary>
-    Private Function InsertCart(connection As SqlConnection, cart As GalaxyCart) As Boolean
+    Private Function UpdateCart(connection As SqlConnection, cart As GalaxyCart) As Boolean
         Dim success As Boolean = False
 
         If cart Is Nothing Then

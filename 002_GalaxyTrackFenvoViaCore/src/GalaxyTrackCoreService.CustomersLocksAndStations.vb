@@ -118,7 +118,7 @@ Partial Public Class GalaxyTrackCoreService
         End Try
         Return rtn
     End Function
-    Private Function ProbeSystemStatus(ByRef lockexp As Integer) As Boolean
+    Private Function CheckOrderLock(ByRef lockexp As Integer) As Boolean
         Dim outVal As Boolean = False
         ' Stays -1 when the connection or the procedure call fails, so -1 marks "no value
         ' read".
@@ -151,7 +151,7 @@ Partial Public Class GalaxyTrackCoreService
         End Using
         Return outVal
     End Function
-    Private Function ValidateStationCode(ByVal uniqueId As Integer, ByRef lockError As Integer) As Boolean
+    Private Function ObtainOrderLock(ByVal orderId As Integer, ByRef lockError As Integer) As Boolean
         Dim outval As Boolean = False
         ' Left at 0 when the connection cannot be opened; a procedure that runs but returns
         ' NULL gives -1 instead.
@@ -163,7 +163,7 @@ Partial Public Class GalaxyTrackCoreService
                     Try
                         dbcmd.CommandType = CommandType.StoredProcedure
                         dbcmd.CommandText = "dbo.GT_ObtainOrderLock"
-                        dbcmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@OrderId", uniqueId))
+                        dbcmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@OrderId", orderId))
                         dbcmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SessionId", "GalaxyTrack", 30, False))
                         dbcmd.Parameters.Add("@Return", SqlDbType.Int)
                         dbcmd.Parameters("@Return").Direction = ParameterDirection.Output
@@ -174,7 +174,7 @@ Partial Public Class GalaxyTrackCoreService
                         ' through lockError.
                         outval = ((lockError = 1) OrElse (lockError = 2))
                     Catch ex As Exception
-                        AppLogger.LogMsg(LogLevel.Critical, "[ObtainOrderLock][SQL] KOID[{0}] Failure [{1}]", {uniqueId, ex.Message})
+                        AppLogger.LogMsg(LogLevel.Critical, "[ObtainOrderLock][SQL] KOID[{0}] Failure [{1}]", {orderId, ex.Message})
                         outval = False
                     End Try
                 End Using
@@ -189,11 +189,10 @@ Partial Public Class GalaxyTrackCoreService
 
 #Region "NA - Stations"
     ''' <summary>
-    ''' Despite the name, this only opens the station database and passes the station to
-    ''' ClearAuthToken, returning its result. A connection that will not open gives False
-    ''' without a log entry.
+    ''' Opens the station database and passes the station to ClearAuthToken, returning its
+    ''' result. A connection that will not open gives False without a log entry.
     ''' </summary>
-    Friend Shared Function TryInsertStation(ByVal s As StationMaster) As Boolean
+    Friend Shared Function ClearStationAuthToken(ByVal s As StationMaster) As Boolean
         Dim sOut As Boolean = False
         Try
             Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
@@ -213,7 +212,7 @@ Partial Public Class GalaxyTrackCoreService
     ''' Opens the station database and returns whatever ClearImsAuthToken reports. A connection
     ''' failure gives False and is not logged.
     ''' </summary>
-    Friend Shared Function TryUpdateStation(ByVal s As StationMaster) As Boolean
+    Friend Shared Function ClearStationImsAuthToken(ByVal s As StationMaster) As Boolean
         Dim sOut As Boolean = False
         Try
             Using dbConn As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())

@@ -297,10 +297,10 @@ Partial Public Class GalaxyTrackCoreIMSService
                 ' Both updates run whatever the other's outcome is. A failure in the second
                 ' replaces the first message in the response, and nothing is logged here, unlike
                 ' in UpdateSlotLocation.
-                If Not UpdateItemMaster2(cn, Item, err) Then
+                If Not UpdateProductItemMaster(cn, Item, err) Then
                     rtn.SetError(ErrorCode.SystemError, err)
                 End If
-                If Not UpdateItemUnitMeasure2(cn, Item, err) Then
+                If Not UpdateProductUnitByBarcode(cn, Item, err) Then
                     rtn.SetError(ErrorCode.SystemError, err)
                 End If
             End If
@@ -312,7 +312,7 @@ Partial Public Class GalaxyTrackCoreIMSService
     ''' Returns True only when at least one row matched the item ID. Zero matches count as failure,
     ''' with err left as passed in.
     ''' </summary>
-    Private Shared Function UpdateItemMaster2(ByVal cn As SqlClient.SqlConnection,
+    Private Shared Function UpdateProductItemMaster(ByVal cn As SqlClient.SqlConnection,
                                  ByVal Item As ProductItem,
                                  ByRef err As String) As Boolean
         Try
@@ -328,7 +328,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         End Try
     End Function
 
-    Private Shared Function UpdateItemUnitMeasure2(ByVal cn As SqlClient.SqlConnection,
+    Private Shared Function UpdateProductUnitByBarcode(ByVal cn As SqlClient.SqlConnection,
                                  ByVal Item As ProductItem,
                                  ByRef err As String) As Boolean
         ' The unit row is found by barcode, not by item ID, so this changes the unit and factor of

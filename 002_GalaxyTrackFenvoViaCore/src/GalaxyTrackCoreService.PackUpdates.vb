@@ -76,7 +76,7 @@ Partial Public Class GalaxyTrackCoreService
                                 ' Update pallet location records for shipment items and new pallet locations 
                                 If Not String.IsNullOrWhiteSpace(Order.GetCartString()) Then
                                     If bCompleteSuccess Then
-                                        bCompleteSuccess = UpdateShipmentItems(SqlCmd, Order.Shipment.Items, Order.GetCartString())
+                                        bCompleteSuccess = RemoveItemsFromTote(SqlCmd, Order.Shipment.Items, Order.GetCartString())
                                     End If
                                     If Not bCompleteSuccess Then AppLogger.LogMsg(LogLevel.WEBSERVICE, "Unable to update pallet location records for shipment items. Tote: " + Order.GetCartString())
                                 Else
@@ -183,7 +183,7 @@ Partial Public Class GalaxyTrackCoreService
                                 ' skipped in turn, each logging and setting
                                 ' SAGE_SHIPPING_ERROR.
                                 If bCompleteSuccess Then
-                                    bCompleteSuccess = ProbeSystemStatus(iSONumber)
+                                    bCompleteSuccess = CheckOrderLock(iSONumber)
                                 Else
                                     AppLogger.LogMsg(LogLevel.WEBSERVICE, "UpdatePackOrder: Skipped GetMaxSageSOIDNumber")
                                     response.SetError(ErrorCode.SAGE_SHIPPING_ERROR, GetMessageText(SAGE_SHIPPING_ERROR_OCCURRED))
@@ -202,7 +202,7 @@ Partial Public Class GalaxyTrackCoreService
                                 ' this is the value sage assigns to this shipment as the shipment number
                                 Dim iSageShipmentNumber As Integer = 255
                                 If bCompleteSuccess Then
-                                    bCompleteSuccess = ValidateStationCode(iSONumber, iSageShipmentNumber)
+                                    bCompleteSuccess = ObtainOrderLock(iSONumber, iSageShipmentNumber)
                                     AppLogger.LogMsgUncond(LogLevel.DEBUG, "UpdatePackOrder: SageShipmentNumber: [{0}] iSONumber [{1}]", iSageShipmentNumber, oShipment.SONumber)
                                     If bCompleteSuccess Then
                                         response.ClearError()

@@ -211,7 +211,7 @@ Partial Public Class GalaxyTrackCoreService
                                         AppLogger.LogMsg(LogLevel.ApiCallComplete, "Removing the cart from the galaxy shipment...")
                                         'Remove the cart from the galaxy shipment
                                         'If the cart is not in the shipment, then fail because the update failed.
-                                        If Not UpdateShipmentItems(comm, GSIList, Cart.CartId) Then
+                                        If Not RemoveItemsFromTote(comm, GSIList, Cart.CartId) Then
                                             Results.SetError(ErrorCode.CartError, "There was an error trying to remove the cart ")
                                         Else
                                             Results.ClearError()

@@ -16,7 +16,7 @@ Partial Public Class GalaxyTrackCoreService
 #Region "Events"
 
 #End Region
-    Friend Shared Function AuthenticateStation2(ByVal MachineCode As String, ByRef CurrentUser As UserRecord) As CoreAuthResponse
+    Friend Shared Function AuthenticateImsStation(ByVal MachineCode As String, ByRef CurrentUser As UserRecord) As CoreAuthResponse
         ' Entry point for station sign-in. Returns a new auth token and fills CurrentUser only
         ' when the station's previous session is still recent. A blank machine code returns before
         ' any database work.

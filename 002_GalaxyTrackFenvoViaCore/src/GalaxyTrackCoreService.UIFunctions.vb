@@ -281,7 +281,7 @@ Partial Public Class GalaxyTrackCoreService
 
     End Function
 
-    Friend Shared Function LogUserActivity(ByVal salesOrderId As Integer, ByVal note As String, ByVal user As UserRecord) As Boolean
+    Friend Shared Function DeleteSalesOrder(ByVal salesOrderId As Integer, ByVal note As String, ByVal user As UserRecord) As Boolean
 
         Using conn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             ' The delete runs first, and activity is recorded only when it succeeds.

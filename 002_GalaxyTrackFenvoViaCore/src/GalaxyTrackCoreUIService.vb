@@ -123,7 +123,7 @@ Public Class GalaxyTrackCoreUIService
     End Function
     Public Function DeleteSalesOrder(SOKey As Integer, SONumber As String, User As UserRecord) As Boolean _
         Implements ICoreUIService.DeleteSalesOrder
-        Return GalaxyTrackCoreService.LogUserActivity(SOKey, SONumber, User)
+        Return GalaxyTrackCoreService.DeleteSalesOrder(SOKey, SONumber, User)
     End Function
 
     Public Function BackOrderSalesOrder(SONumber As String) As Boolean Implements ICoreUIService.BackOrderSalesOrder
