@@ -22,22 +22,22 @@ Public Class DBManager
     ''' </summary>
     Shared Function GetStationList() As List(Of StationMaster)
 
-        Dim Perfs As New List(Of StationMaster)
+        Dim Stations As New List(Of StationMaster)
         Dim Client As CoreUIClient = Nothing
 
         Try
             Client = New CoreUIClient(mContext, App.Configuration.CoreEndpointName)
-            Perfs = Client.GetStationList
+            Stations = Client.GetStationList
 
             ' If Close throws, the catch still runs and the list already fetched is discarded.
             Client.Close()
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Error, My.Resources.DBManager_GetStationList, ex)
             If Client IsNot Nothing Then Client.Abort()
-            Perfs = Nothing
+            Stations = Nothing
         End Try
 
-        Return Perfs
+        Return Stations
 
     End Function
 

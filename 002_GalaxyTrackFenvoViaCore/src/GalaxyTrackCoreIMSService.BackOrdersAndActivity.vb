@@ -70,15 +70,15 @@ Partial Public Class GalaxyTrackCoreIMSService
     Public Function SetBackOrdertoPickState(ByVal AuthToken As String, ByVal SOKey As Integer) As CoreResponse Implements ICoreIMSService.SetBackOrdertoPickState
         Dim sw = Stopwatch.StartNew()
         Dim callID As String = GalaxyTrackCoreService.GetClientAddress()
-        Dim StationInfo As StationMaster = Nothing
+        Dim Station As StationMaster = Nothing
         ' The result starts as ERR_UNKNOWN, so any path that never sets or clears it reports an
         ' unknown error.
         Dim result As CoreResponse = New CoreResponse(ErrorCode.ERR_UNKNOWN, Global.Resources.StringTable.GetString(1864))
         Using cn As SqlConnection = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
-            If (GalaxyTrackCoreService.TryGetStationOnConnection(cn, AuthToken, StationInfo)) Then
+            If (GalaxyTrackCoreService.TryGetStationOnConnection(cn, AuthToken, Station)) Then
                 result.ClearError()
             Else
-                result.SetError(StationInfo.ErrCode, StationInfo.ErrMsg)
+                result.SetError(Station.ErrCode, Station.ErrMsg)
             End If
 
             ' The status change runs only after the station check passes, and both use the same

@@ -106,14 +106,14 @@ Partial Public Class GalaxyTrackCoreIMSService
         ' The response starts out as an error and only becomes usable once the station check below
         ' clears it.
         Dim res As New ProductItemListResponse(ErrorCode.Invalid_Application_Parameter, CMN_ERR_INIT)
-        Dim errStation As StationMaster = Nothing
+        Dim station As StationMaster = Nothing
         Dim blnFound As Boolean = False
         Dim errMsg As String = String.Empty
         Using sqlConn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             'Get Station from Authentication Token
-            If Not GalaxyTrackCoreService.TryGetStationOnConnection(sqlConn, AuthToken, errStation) Then
-                ' errStation carries the failure code and message when the token check fails.
-                res.SetError(errStation.ErrCode, errStation.ErrMsg)
+            If Not GalaxyTrackCoreService.TryGetStationOnConnection(sqlConn, AuthToken, station) Then
+                ' station carries the failure code and message when the token check fails.
+                res.SetError(station.ErrCode, station.ErrMsg)
             Else
                 res.ClearError()
             End If
@@ -228,12 +228,12 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim timer As Stopwatch = System.Diagnostics.Stopwatch.StartNew
         GalaxyTrackCoreService.GetClientAddress()
         Dim res As New PalletReceiptListResponse(ErrorCode.Invalid_Application_Parameter, CMN_ERR_INIT)
-        Dim errStation As StationMaster = Nothing
+        Dim station As StationMaster = Nothing
         Dim errMsg As String = String.Empty
         Using sqlConn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             'Get Station from Authentication Token
-            If Not GalaxyTrackCoreService.TryGetStationOnConnection(sqlConn, AuthToken, errStation) Then
-                res.SetError(errStation.ErrCode, errStation.ErrMsg)
+            If Not GalaxyTrackCoreService.TryGetStationOnConnection(sqlConn, AuthToken, station) Then
+                res.SetError(station.ErrCode, station.ErrMsg)
             Else
                 res.ClearError()
             End If
@@ -306,12 +306,12 @@ Partial Public Class GalaxyTrackCoreIMSService
         Dim timer As Stopwatch = System.Diagnostics.Stopwatch.StartNew
         GalaxyTrackCoreService.GetClientAddress()
         Dim res As New PalletLocationListResponse(ErrorCode.Invalid_Application_Parameter, CMN_ERR_INIT)
-        Dim errStation As StationMaster = Nothing
+        Dim station As StationMaster = Nothing
         Dim errMsg As String = String.Empty
         Using sqlConn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             'Get Station from Authentication Token
-            If Not GalaxyTrackCoreService.TryGetStationOnConnection(sqlConn, AuthToken, errStation) Then
-                res.SetError(errStation.ErrCode, errStation.ErrMsg)
+            If Not GalaxyTrackCoreService.TryGetStationOnConnection(sqlConn, AuthToken, station) Then
+                res.SetError(station.ErrCode, station.ErrMsg)
             Else
                 res.ClearError()
             End If

@@ -24,7 +24,7 @@ Partial Public Class GalaxyTrackCoreService
             ' This holds the client address. It is written into the timing log line as the method
             ' name.
             Dim MethodName As String = GetClientAddress()
-            Dim Usr As StationMaster = Nothing
+            Dim Station As StationMaster = Nothing
 
             Using cn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
@@ -38,13 +38,13 @@ Partial Public Class GalaxyTrackCoreService
 
                     Try
 
-                        Usr = GetStationMaster(cn, AuthToken)
+                        Station = GetStationMaster(cn, AuthToken)
 
-                        If (Usr Is Nothing) Then
+                        If (Station Is Nothing) Then
                             theCoreResponse.SetError(ErrorCode.InvalidAuth, "Invalid Auth")
                             AppLogger.LogMsg(LogLevel.Trace, "Add items to cart - Invalid Auth.")
-                        ElseIf (Usr.IsError) Then
-                            theCoreResponse.SetError(Usr.ErrCode, Usr.ErrMsg & " - Unable to validate authentication")
+                        ElseIf (Station.IsError) Then
+                            theCoreResponse.SetError(Station.ErrCode, Station.ErrMsg & " - Unable to validate authentication")
                         End If
                     Catch ex As Exception
                         AppLogger.LogMsg(LogLevel.Error, "Add items to cart - Unable to validate authentication. " & ex.Message)
@@ -53,11 +53,11 @@ Partial Public Class GalaxyTrackCoreService
 
 
                     ' Nothing is raised and no transaction is started unless authentication
-                    ' succeeded, so Usr is never Nothing past this point.
+                    ' succeeded, so Station is never Nothing past this point.
                     If (Not theCoreResponse.IsError) Then
 
                         'Start a transaction 
-                        RaiseEvent ClientTransactionReceived(Usr, "BEGIN_TRANSACTION")
+                        RaiseEvent ClientTransactionReceived(Station, "BEGIN_TRANSACTION")
                         ' The same name is written into the activity record's TransactionType
                         ' further down.
                         Dim tx As SqlTransaction = cn.BeginTransaction("BEGIN_TRANSACTION")

@@ -26,20 +26,20 @@ Partial Public Class GalaxyTrackCoreService
         ' The response starts as an Unknown error. Each later step runs only while IsError is
         ' False, so the first failure decides the error returned.
         Dim ordRSP As New GalaxyOrderResponse(ErrorCode.Unknown, "The request has not been processed.")
-        Dim fld As StationMaster = Nothing
+        Dim station As StationMaster = Nothing
         Dim bResult As Boolean = False
         Using dbc As New System.Data.SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             Dim ConnErrMsg As String = ""
             If OpenConnection(dbc, ConnErrMsg) = False Then
                 ordRSP.SetError(ErrorCode.SQLError, AppErrStr(ret_SQLError_Connection))
             Else
-                If TryGetStationOnConnection(dbc, AuthToken, fld) Then
-                    RaiseEvent ClientTransactionReceived(fld, "OpenSalesOrderForPacking")
+                If TryGetStationOnConnection(dbc, AuthToken, station) Then
+                    RaiseEvent ClientTransactionReceived(station, "OpenSalesOrderForPacking")
                     ' The Unknown error is cleared only once the auth token resolves to a station
                     ' on this connection.
                     ordRSP.ClearError()
                 Else
-                    ordRSP.SetError(fld.ErrCode, fld.ErrMsg)
+                    ordRSP.SetError(station.ErrCode, station.ErrMsg)
                 End If
             End If
 
@@ -71,10 +71,10 @@ Partial Public Class GalaxyTrackCoreService
                 ElseIf gSO Is Nothing Then
                     ordRSP.SetError(ErrorCode.RecordNotFound, String.Format(AppErrStr(ret_GalaxySO_Missing), sShipment.SOKey))
                 ElseIf gSO.SalesOrder.Status = SalesOrderStatus.Archived Then
-                    AppLogger.LogMsg(LogLevel.Warning, "{0} has already been archived and will not be released to {1}.", gSO.SalesOrder.TranNo, fld.Name)
+                    AppLogger.LogMsg(LogLevel.Warning, "{0} has already been archived and will not be released to {1}.", gSO.SalesOrder.TranNo, station.Name)
                     ordRSP.SetError(ErrorCode.InvalidStatus, String.Format(AppErrStr(ret_GalaxySO_WrongStatus), gSO.SalesOrder.Formatted_SalesOrderNo))
                 ElseIf gSO.SalesOrder.LockedReason <> ShipmentStatus.StagedForPacking Then
-                    AppLogger.LogMsg(LogLevel.Warning, "{0} has not yet been completed and will not be released to {1}. Current state={2}", gSO.SalesOrder.TranNo, fld.Name, gSO.SalesOrder.LockedReason)
+                    AppLogger.LogMsg(LogLevel.Warning, "{0} has not yet been completed and will not be released to {1}. Current state={2}", gSO.SalesOrder.TranNo, station.Name, gSO.SalesOrder.LockedReason)
                     ordRSP.SetError(ErrorCode.InvalidStatus, String.Format(AppErrStr(ret_GalaxySO_NotStagedForPacking), gSO.SalesOrder.Formatted_SalesOrderNo))
                 End If
             End If
@@ -215,7 +215,7 @@ BeforeDBTransaction:
                 ' through the transaction below. If that transaction fails, the response still
                 ' carries the order in this locked state, together with the error.
                 ordRSP.Order.SalesOrder.Locked = True
-                ordRSP.Order.SalesOrder.LockedBy = fld.Name
+                ordRSP.Order.SalesOrder.LockedBy = station.Name
                 ordRSP.Order.SalesOrder.LockedReason = ShipmentStatus.OpenForPacking
                 ordRSP.Order.SalesOrder.Status = SalesOrderStatus.Processing
 

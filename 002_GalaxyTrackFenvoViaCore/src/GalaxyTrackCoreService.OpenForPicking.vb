@@ -28,14 +28,14 @@ Partial Public Class GalaxyTrackCoreService
 		' Starts as UnknownError, so any path that never sets or clears the error returns this
 		' failure. It is cleared only after the station check passes.
 		Dim result As RenleTro.GalaxyTrack.FenvoVia.Core.GalaxyOrderResponse = New GalaxyOrderResponse(ErrorCode.UnknownError, "Failed to retrieve sales order.")
-		Dim errUser As RenleTro.GalaxyTrack.FenvoVia.Core.StationMaster = Nothing
+		Dim station As RenleTro.GalaxyTrack.FenvoVia.Core.StationMaster = Nothing
 		Dim ok As Boolean = False
 		Using Connection As SqlConnection = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
 
-			' On failure, errUser still carries ErrCode and ErrMsg, which are returned at the Else
+			' On failure, station still carries ErrCode and ErrMsg, which are returned at the Else
 			' branch.
-			If (TryGetStationOnConnection(Connection, AuthToken, errUser)) Then
-				RaiseEvent ClientTransactionReceived(errUser, "(OpenSalesOrderForPicking): ")
+			If (TryGetStationOnConnection(Connection, AuthToken, station)) Then
+				RaiseEvent ClientTransactionReceived(station, "(OpenSalesOrderForPicking): ")
 				result.ClearError()
 				Dim SageOrder As SageOrder = Nothing
 				If Not LoadSageOrder(SalesOrderNo, SageOrder) Then
@@ -57,7 +57,7 @@ Partial Public Class GalaxyTrackCoreService
 								' holds it. A lock for any other reason refuses everyone,
 								' including that same user.
 								Case ShipmentStatus.Open
-									If GalaxyOrder.SalesOrder.LockedBy <> errUser.Name Then
+									If GalaxyOrder.SalesOrder.LockedBy <> station.Name Then
 										result.SetError(ErrorCode.SalesOrderLockedError, String.Format("Sales Order already locked by {0} because of {1} activity.", GalaxyOrder.SalesOrder.LockedBy, GalaxyOrder.SalesOrder.LockedReason.ToString))
 									End If
 								Case Else
@@ -204,7 +204,7 @@ AFTER_ADD_REMOVE:
 									'update extended comments as well'
 									result.Order.SalesOrder.ExtComments = SageOrder.SalesOrder.ExtComments
 									result.Order.SalesOrder.Locked = True
-									result.Order.SalesOrder.LockedBy = errUser.Name
+									result.Order.SalesOrder.LockedBy = station.Name
 									result.Order.SalesOrder.LockedReason = ShipmentStatus.Open
 									result.Order.SalesOrder.Status = SalesOrderStatus.Pending
 									result.Order.Shipment = New GalaxyShipment(GalaxyOrder.SalesOrder.SOKey, ShipmentStatus.Open)
@@ -285,7 +285,7 @@ AFTER_ADD_REMOVE:
 									'update extended comments as well'
 									result.Order.SalesOrder.ExtComments = SageOrder.SalesOrder.ExtComments
 									result.Order.SalesOrder.Locked = True
-									result.Order.SalesOrder.LockedBy = errUser.Name
+									result.Order.SalesOrder.LockedBy = station.Name
 									result.Order.SalesOrder.LockedReason = ShipmentStatus.Open
 									result.Order.SalesOrder.Status = SalesOrderStatus.Pending
 									result.Order.Shipment = New GalaxyShipment(et)
@@ -373,7 +373,7 @@ AFTER_ADD_REMOVE:
 						result.Order = New GalaxyOrder
 						result.Order.SalesOrder = New GalaxySalesOrder(SageOrder.SalesOrder)
 						result.Order.SalesOrder.Locked = True
-						result.Order.SalesOrder.LockedBy = errUser.Name
+						result.Order.SalesOrder.LockedBy = station.Name
 						result.Order.SalesOrder.LockedReason = ShipmentStatus.Open
 						result.Order.SalesOrder.Status = SalesOrderStatus.Pending
 						result.Order.Shipment = New GalaxyShipment(result.Order.SalesOrder.SOKey, ShipmentStatus.Open)
@@ -388,7 +388,7 @@ AFTER_ADD_REMOVE:
 
 
 			Else
-				result.SetError(errUser.ErrCode, errUser.ErrMsg)
+				result.SetError(station.ErrCode, station.ErrMsg)
 			End If
 		End Using
 		sw.Stop()
