@@ -69,7 +69,7 @@ Partial Public Class GalaxyTrackCoreIMSService
 
     Public Function SetBackOrdertoPickState(ByVal AuthToken As String, ByVal SOKey As Integer) As CoreResponse Implements ICoreIMSService.SetBackOrdertoPickState
         Dim sw = Stopwatch.StartNew()
-        Dim callID As String = GalaxyTrackCoreService.GetClientAddress()
+        Dim ClientAddress As String = GalaxyTrackCoreService.GetClientAddress()
         Dim Station As StationMaster = Nothing
         ' The result starts as ERR_UNKNOWN, so any path that never sets or clears it reports an
         ' unknown error.
@@ -94,7 +94,7 @@ Partial Public Class GalaxyTrackCoreIMSService
 
         sw.Stop()
         ' Logged on every path, success or failure, with the elapsed milliseconds.
-        AppLogger.LogMsg(LogLevel.DEV, String.Format(Global.Resources.StringTable.GetString(24336), SOKey, result.ErrCode, result.ErrMsg, callID, sw.ElapsedMilliseconds))
+        AppLogger.LogMsg(LogLevel.DEV, String.Format(Global.Resources.StringTable.GetString(24336), SOKey, result.ErrCode, result.ErrMsg, ClientAddress, sw.ElapsedMilliseconds))
         Return result
     End Function
 

@@ -9,7 +9,7 @@ Partial Public Class GalaxyTrackCoreIMSService
 #Region "Item Unit Measure"
     Public Function ReadItemUnitMeasuresByItemId(AuthToken As String, ItemId As String) As ItemUnitMeasureListResponse Implements ICoreIMSService.ReadItemUnitMeasuresByItemId
         Dim sw = Stopwatch.StartNew
-        Dim CallerMethod = GalaxyTrackCoreService.GetClientAddress()
+        Dim ClientAddress = GalaxyTrackCoreService.GetClientAddress()
         ' The response starts as a failure, so any path that does not clear it reports
         ' CantDoCmdMsg.
         Dim umResp As New ItemUnitMeasureListResponse(ErrorCode.Unknown, CantDoCmdMsg)
@@ -81,7 +81,7 @@ Partial Public Class GalaxyTrackCoreIMSService
 
     Public Function UpdateItemUnitMeasure(AuthToken As String, ItemUM As ItemUnitMeasure) As CoreResponse Implements ICoreIMSService.UpdateItemUnitMeasure
         Dim sw = Stopwatch.StartNew
-        Dim CallerMethod = GalaxyTrackCoreService.GetClientAddress()
+        Dim ClientAddress = GalaxyTrackCoreService.GetClientAddress()
         Dim umResp As New CoreResponse(ErrorCode.Unknown, CantDoCmdMsg)
 
         Dim upStation As StationMaster = Nothing
@@ -135,7 +135,7 @@ QtyCompare=@QtyCompare, Barcode=@Barcode where idItemUnitMeasureType=@idItemUnit
     End Function
     Public Function DeleteItemUnitMeasure(AuthToken As String, umKey As Long) As CoreResponse Implements ICoreIMSService.DeleteItemUnitMeasure
         Dim sw = Stopwatch.StartNew
-        Dim CallerMethod = GalaxyTrackCoreService.GetClientAddress()
+        Dim ClientAddress = GalaxyTrackCoreService.GetClientAddress()
         Dim umResp As New CoreResponse(ErrorCode.Unknown, CantDoCmdMsg)
 
         Dim upStation As StationMaster = Nothing
@@ -181,7 +181,7 @@ QtyCompare=@QtyCompare, Barcode=@Barcode where idItemUnitMeasureType=@idItemUnit
 #Region "Email Alert"
     Public Function SendEmailAlert(AuthToken As String, AlertObs As EmailAlertObservation) As CoreResponse Implements ICoreIMSService.SendEmailAlert
         Dim sw = Stopwatch.StartNew
-        Dim CallerMethod = GalaxyTrackCoreService.GetClientAddress()
+        Dim ClientAddress = GalaxyTrackCoreService.GetClientAddress()
         Dim upStation As StationMaster = Nothing
         Dim ErrMsg As String = String.Empty
         Dim coreResp As New CoreResponse(ErrorCode.Unknown, CantDoCmdMsg)
@@ -211,7 +211,7 @@ QtyCompare=@QtyCompare, Barcode=@Barcode where idItemUnitMeasureType=@idItemUnit
 #Region "Back Order Items Report"
     Public Function GetBackOrdersByItemId(AuthToken As String, ItemId As String) As BackOrderItemListResponse Implements ICoreIMSService.GetBackOrdersByItemId
         Dim sw = Stopwatch.StartNew
-        Dim CallerMethod = GalaxyTrackCoreService.GetClientAddress()
+        Dim ClientAddress = GalaxyTrackCoreService.GetClientAddress()
         Dim upStation As StationMaster = Nothing
         Dim boListResp As New BackOrderItemListResponse(ErrorCode.Unknown, CantDoCmdMsg)
 
@@ -247,7 +247,7 @@ QtyCompare=@QtyCompare, Barcode=@Barcode where idItemUnitMeasureType=@idItemUnit
 ' covering the station check, the configuration check and the query.
 DoneRun:
         sw.Stop()
-        AppLogger.LogMsg(LogLevel.Trace, "{0} took {1} ms to complete", CallerMethod, sw.ElapsedMilliseconds.ToString)
+        AppLogger.LogMsg(LogLevel.Trace, "{0} took {1} ms to complete", ClientAddress, sw.ElapsedMilliseconds.ToString)
         Return boListResp
     End Function
 
@@ -309,7 +309,7 @@ DoneRun:
 
     Public Function GetCurrentBackOrderItems(AuthToken As String) As BackOrderItemListResponse Implements ICoreIMSService.GetCurrentBackOrderItems
         Dim sw = Stopwatch.StartNew
-        Dim CallerMethod = GalaxyTrackCoreService.GetClientAddress()
+        Dim ClientAddress = GalaxyTrackCoreService.GetClientAddress()
         Dim upStation As StationMaster = Nothing
         Dim boListResp As New BackOrderItemListResponse(ErrorCode.Unknown, CantDoCmdMsg)
 
@@ -339,7 +339,7 @@ DoneRun:
         End Using
 DoneRun:
         sw.Stop()
-        AppLogger.LogMsg(LogLevel.Trace, $"{CallerMethod} took {sw.ElapsedMilliseconds} ms to complete")
+        AppLogger.LogMsg(LogLevel.Trace, $"{ClientAddress} took {sw.ElapsedMilliseconds} ms to complete")
         Return boListResp
     End Function
 #End Region

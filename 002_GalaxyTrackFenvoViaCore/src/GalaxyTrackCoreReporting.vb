@@ -13,7 +13,7 @@ Public Class GalaxyTrackCoreReporting
         Dim sw As Stopwatch = Stopwatch.StartNew
         ' The client address is captured before any work and logged with the elapsed time, so each
         ' timing line can be traced to a caller.
-        Dim FuncName As String = GalaxyTrackCoreService.GetClientAddress
+        Dim ClientAddress As String = GalaxyTrackCoreService.GetClientAddress
         ' The response starts in the in-progress error state. Every branch below replaces it, so a
         ' client sees that state only if this method exits early.
         Dim Response As New UserActivityListResponse(ERR_STILL_IN_PROGRESS, MSG_STILL_IN_PROGRESS)
@@ -41,7 +41,7 @@ Public Class GalaxyTrackCoreReporting
         ' Each public call logs its duration in milliseconds at Info level, whether or not the
         ' query succeeded.
         AppLogger.LogMsg(LogLevel.Info, EMSG_INFO_FUNCTION_EXEC_LEN,
-                         FuncName, SalesOrderNbr, sw.ElapsedMilliseconds.ToString)
+                         ClientAddress, SalesOrderNbr, sw.ElapsedMilliseconds.ToString)
 
         Return Response
     End Function
@@ -49,7 +49,7 @@ Public Class GalaxyTrackCoreReporting
     Public Function GetUserActivityByCustomerNumber(ByVal CustNbr As String, ByVal BeginDate As Date, ByVal EndDate As Date) As UserActivityListResponse Implements ICoreReporting.GetUserActivityByCustomerNumber
 
         Dim sw As Stopwatch = Stopwatch.StartNew
-        Dim FuncName As String = GalaxyTrackCoreService.GetClientAddress
+        Dim ClientAddress As String = GalaxyTrackCoreService.GetClientAddress
         Dim Response As New UserActivityListResponse(ERR_STILL_IN_PROGRESS, MSG_STILL_IN_PROGRESS)
 
         Using MyConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
@@ -68,14 +68,14 @@ Public Class GalaxyTrackCoreReporting
 
         sw.Stop()
         AppLogger.LogMsg(LogLevel.Info, EMSG_INFO_FUNCTION_EXEC_LEN5,
-                         FuncName, CustNbr, BeginDate, EndDate, sw.ElapsedMilliseconds.ToString)
+                         ClientAddress, CustNbr, BeginDate, EndDate, sw.ElapsedMilliseconds.ToString)
 
         Return Response
     End Function
 
     Public Function GetUserActivityByDateRange(ByVal BeginDate As Date, ByVal EndDate As Date) As UserActivityListResponse Implements ICoreReporting.GetUserActivityByDateRange
         Dim sw As Stopwatch = Stopwatch.StartNew
-        Dim FuncName As String = GalaxyTrackCoreService.GetClientAddress
+        Dim ClientAddress As String = GalaxyTrackCoreService.GetClientAddress
         Dim Response As New UserActivityListResponse(ERR_STILL_IN_PROGRESS, MSG_STILL_IN_PROGRESS)
 
         Using MyConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
@@ -94,14 +94,14 @@ Public Class GalaxyTrackCoreReporting
 
         sw.Stop()
         AppLogger.LogMsg(LogLevel.Info, EMSG_INFO_FUNCTION_EXEC_LEN4,
-                         FuncName, BeginDate, EndDate, sw.ElapsedMilliseconds.ToString)
+                         ClientAddress, BeginDate, EndDate, sw.ElapsedMilliseconds.ToString)
 
         Return Response
     End Function
 
     Public Function GetUserActivityByDataField(ByVal DataField As String, ByVal BeginDate As Date, ByVal EndDate As Date) As UserActivityListResponse Implements ICoreReporting.GetUserActivityByDataField
         Dim sw As Stopwatch = Stopwatch.StartNew
-        Dim FuncName As String = GalaxyTrackCoreService.GetClientAddress
+        Dim ClientAddress As String = GalaxyTrackCoreService.GetClientAddress
         Dim Response As New UserActivityListResponse(ERR_STILL_IN_PROGRESS, MSG_STILL_IN_PROGRESS)
 
         Using MyConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
@@ -120,14 +120,14 @@ Public Class GalaxyTrackCoreReporting
 
         sw.Stop()
         AppLogger.LogMsg(LogLevel.Info, EMSG_INFO_FUNCTION_EXEC_LEN5,
-                         FuncName, DataField, BeginDate, EndDate, sw.ElapsedMilliseconds.ToString)
+                         ClientAddress, DataField, BeginDate, EndDate, sw.ElapsedMilliseconds.ToString)
 
         Return Response
     End Function
 
     Public Function GetCurrentBackOrderItems() As BackOrderItemListResponse Implements ICoreReporting.GetCurrentBackOrderItems
         Dim sw As Stopwatch = Stopwatch.StartNew
-        Dim FuncName As String = GalaxyTrackCoreService.GetClientAddress
+        Dim ClientAddress As String = GalaxyTrackCoreService.GetClientAddress
         Dim Response As New BackOrderItemListResponse(ERR_STILL_IN_PROGRESS, MSG_STILL_IN_PROGRESS)
 
         Using MyConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
@@ -151,14 +151,14 @@ Public Class GalaxyTrackCoreReporting
 
         sw.Stop()
         AppLogger.LogMsg(LogLevel.Info, EMSG_INFO_FUNCTION_EXEC_LEN1,
-                         FuncName, sw.ElapsedMilliseconds.ToString)
+                         ClientAddress, sw.ElapsedMilliseconds.ToString)
 
         Return Response
     End Function
 
     Public Function GetCartList() As CartListResponse Implements ICoreReporting.GetCartList
         Dim sw As Stopwatch = Stopwatch.StartNew
-        Dim FuncName As String = GalaxyTrackCoreService.GetClientAddress
+        Dim ClientAddress As String = GalaxyTrackCoreService.GetClientAddress
         Dim Response As New CartListResponse(ERR_STILL_IN_PROGRESS, MSG_STILL_IN_PROGRESS)
 
         Using MyConnection As New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
@@ -179,7 +179,7 @@ Public Class GalaxyTrackCoreReporting
 
         sw.Stop()
         AppLogger.LogMsg(LogLevel.Info, EMSG_INFO_FUNCTION_EXEC_LEN1,
-                         FuncName, sw.ElapsedMilliseconds.ToString)
+                         ClientAddress, sw.ElapsedMilliseconds.ToString)
 
         Return Response
     End Function

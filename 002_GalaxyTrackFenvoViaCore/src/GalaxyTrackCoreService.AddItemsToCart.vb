@@ -23,7 +23,7 @@ Partial Public Class GalaxyTrackCoreService
             Dim sw As Stopwatch = Stopwatch.StartNew()
             ' This holds the client address. It is written into the timing log line as the method
             ' name.
-            Dim MethodName As String = GetClientAddress()
+            Dim ClientAddress As String = GetClientAddress()
             Dim Station As StationMaster = Nothing
 
             Using cn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
@@ -253,7 +253,7 @@ Partial Public Class GalaxyTrackCoreService
 
             sw.Stop()
             ' Elapsed time is logged only for successful calls.
-            If Not theCoreResponse.IsError Then AppLogger.LogMsg(LogLevel.Trace, "{0},{1},{2},{3}", DateTime.Now.ToString, "[hidden]", MethodName, sw.ElapsedMilliseconds.ToString)
+            If Not theCoreResponse.IsError Then AppLogger.LogMsg(LogLevel.Trace, "{0},{1},{2},{3}", DateTime.Now.ToString, "[hidden]", ClientAddress, sw.ElapsedMilliseconds.ToString)
             ' CurrentTime is stamped on every response that leaves through this path, whether it
             ' is a success or a failure.
             theCoreResponse.CurrentTime = DateTime.Now

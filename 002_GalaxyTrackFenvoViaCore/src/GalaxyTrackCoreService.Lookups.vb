@@ -17,7 +17,7 @@ Partial Public Class GalaxyTrackCoreService
 
     Public Function GetBillToShipToAddressesBySalesOrder(AuthToken As String, SalesOrderNo As String) As BillToShipToAddressResponse Implements ICoreService.GetBillToShipToAddressesBySalesOrder
         Dim sw As Stopwatch = Stopwatch.StartNew
-        Dim signature As String = GetClientAddress()
+        Dim ClientAddress As String = GetClientAddress()
         Dim res As New BillToShipToAddressResponse(ErrorCode.Unknown)
         Dim thisStationMaster As StationMaster = Nothing
 
@@ -44,14 +44,14 @@ Partial Public Class GalaxyTrackCoreService
         ' The token is masked before logging. Elapsed time is taken after all database work,
         ' and CurrentTime is stamped after the stopwatch stops, so it is not counted in the
         ' timing.
-        AppLogger.LogMsg(LogLevel.Info, "GetBillToShipToAddressesBySalesOrder({0}, {1}) - {2}", signature, MaskAuthToken(AuthToken), sw.ElapsedMilliseconds.ToString)
+        AppLogger.LogMsg(LogLevel.Info, "GetBillToShipToAddressesBySalesOrder({0}, {1}) - {2}", ClientAddress, MaskAuthToken(AuthToken), sw.ElapsedMilliseconds.ToString)
         res.CurrentTime = DateTime.Now
         Return res
     End Function
 
     Public Function CheckOrderHoldStatus(AuthToken As String, SOKey As Integer) As HoldStatusResponse Implements ICoreService.CheckOrderHoldStatus
         Dim sw As Stopwatch = Stopwatch.StartNew
-        Dim signature As String = GetClientAddress()
+        Dim ClientAddress As String = GetClientAddress()
         Dim res As New HoldStatusResponse(ErrorCode.Unknown)
         Dim thisStationMaster As StationMaster = Nothing
 
@@ -70,7 +70,7 @@ Partial Public Class GalaxyTrackCoreService
         End If
 
         sw.Stop()
-        AppLogger.LogMsg(LogLevel.Info, "CheckOrderHoldStatus({0}, {1}) - {2}", signature, MaskAuthToken(AuthToken), sw.ElapsedMilliseconds.ToString)
+        AppLogger.LogMsg(LogLevel.Info, "CheckOrderHoldStatus({0}, {1}) - {2}", ClientAddress, MaskAuthToken(AuthToken), sw.ElapsedMilliseconds.ToString)
         res.CurrentTime = DateTime.Now
         Return res
 
@@ -78,7 +78,7 @@ Partial Public Class GalaxyTrackCoreService
 
     Public Function LookupItemByUPC_IMS(AuthToken As String, ItemUPC As String) As ItemResponse Implements ICoreService.LookupItemByUPC_IMS
         Dim sw As Stopwatch = Stopwatch.StartNew
-        Dim signature As String = GetClientAddress()
+        Dim ClientAddress As String = GetClientAddress()
         Dim res As New ItemResponse(ErrorCode.Unknown)
         Dim thisStationMaster As StationMaster = Nothing
 
@@ -105,7 +105,7 @@ Partial Public Class GalaxyTrackCoreService
             End If
         End Using
         sw.Stop()
-        AppLogger.LogMsg(LogLevel.Info, "LookupItemByUPC_IMS({0}, {1}, {2}) - {3}", signature, MaskAuthToken(AuthToken), ItemUPC, sw.ElapsedMilliseconds.ToString)
+        AppLogger.LogMsg(LogLevel.Info, "LookupItemByUPC_IMS({0}, {1}, {2}) - {3}", ClientAddress, MaskAuthToken(AuthToken), ItemUPC, sw.ElapsedMilliseconds.ToString)
         res.CurrentTime = DateTime.Now
         Return res
 
@@ -118,7 +118,7 @@ Partial Public Class GalaxyTrackCoreService
     ''' </summary>
     Public Function LookupItemByUPC(AuthToken As String, ItemUPC As String) As ItemResponse Implements ICoreService.LookupItemByUPC
         Dim sw As Stopwatch = Stopwatch.StartNew
-        Dim signature As String = GetClientAddress()
+        Dim ClientAddress As String = GetClientAddress()
         Dim res As New ItemResponse(ErrorCode.Unknown)
         Dim thisStationMaster As StationMaster = Nothing
 
@@ -149,14 +149,14 @@ Partial Public Class GalaxyTrackCoreService
             End If
         End Using
         sw.Stop()
-        AppLogger.LogMsg(LogLevel.Info, "LookupItemByUPC({0}, {1}, {2}) - {3}", signature, MaskAuthToken(AuthToken), ItemUPC, sw.ElapsedMilliseconds.ToString)
+        AppLogger.LogMsg(LogLevel.Info, "LookupItemByUPC({0}, {1}, {2}) - {3}", ClientAddress, MaskAuthToken(AuthToken), ItemUPC, sw.ElapsedMilliseconds.ToString)
         res.CurrentTime = DateTime.Now
         Return res
     End Function
 
     Public Function CheckAvailableIMSQty(AuthToken As String, GSI As GalaxyShipmentItem) As IMSQtyResponse Implements ICoreService.CheckAvailableIMSQty
         Dim sw As Stopwatch = Stopwatch.StartNew
-        Dim signature As String = GetClientAddress()
+        Dim ClientAddress As String = GetClientAddress()
         Dim res As New IMSQtyResponse(ErrorCode.Unknown)
         Dim thisStationMaster As StationMaster = Nothing
         Dim ok As Integer = 0
@@ -194,14 +194,14 @@ Partial Public Class GalaxyTrackCoreService
             res.ErrMsg = res.ErrMsg
         End If
         sw.Stop()
-        AppLogger.LogMsg(LogLevel.Info, "CheckAvailableIMSQty({0}, {1}, {2}, {3}) - {4}", signature, MaskAuthToken(AuthToken), GSI.ItemID, GSI.PickedFromSlotLocation, sw.ElapsedMilliseconds.ToString)
+        AppLogger.LogMsg(LogLevel.Info, "CheckAvailableIMSQty({0}, {1}, {2}, {3}) - {4}", ClientAddress, MaskAuthToken(AuthToken), GSI.ItemID, GSI.PickedFromSlotLocation, sw.ElapsedMilliseconds.ToString)
         res.CurrentTime = DateTime.Now
         Return res
     End Function
 
     Public Function LookupBINLocationBySlotID(AuthToken As String, SlotID As String) As SlotLocationResponse Implements ICoreService.LookupBINLocationBySlotID
         Dim sw As Stopwatch = Stopwatch.StartNew
-        Dim signature As String = GetClientAddress()
+        Dim ClientAddress As String = GetClientAddress()
         Dim res As New SlotLocationResponse(ErrorCode.Unknown)
         Dim thisStationMaster As StationMaster = Nothing
 
@@ -227,7 +227,7 @@ Partial Public Class GalaxyTrackCoreService
         End Using
 
         sw.Stop()
-        AppLogger.LogMsg(LogLevel.Info, String.Format("LookupBINLocationBySlotID({0}, {1}, {2}) - {3}", signature, MaskAuthToken(AuthToken), SlotID, sw.ElapsedMilliseconds))
+        AppLogger.LogMsg(LogLevel.Info, String.Format("LookupBINLocationBySlotID({0}, {1}, {2}) - {3}", ClientAddress, MaskAuthToken(AuthToken), SlotID, sw.ElapsedMilliseconds))
         res.CurrentTime = DateTime.Now
         Return res
     End Function
@@ -242,7 +242,7 @@ Partial Public Class GalaxyTrackCoreService
 
     Friend Shared Function ApplyUserActivity(authToken As String, activity As UserActivity) As CoreResponse
         Dim sw As Stopwatch = Stopwatch.StartNew
-        Dim signature As String = GetClientAddress()
+        Dim ClientAddress As String = GetClientAddress()
         Dim res As New CoreResponse(ErrorCode.Unknown)
         Dim thisStationMaster As StationMaster = Nothing
 
@@ -268,7 +268,7 @@ Partial Public Class GalaxyTrackCoreService
                                 ' login is not recorded as activity.
                                 res.SetError(ErrorCode.SystemError, "This Station is in used by another user. Please ask the user to logout or use other station")
                                 sw.Stop()
-                                AppLogger.LogMsg(LogLevel.Info, String.Format("LogActivity({0}, {1}) - {2}", signature, MaskAuthToken(authToken), 2))
+                                AppLogger.LogMsg(LogLevel.Info, String.Format("LogActivity({0}, {1}) - {2}", ClientAddress, MaskAuthToken(authToken), 2))
                                 res.CurrentTime = DateTime.Now
                                 Return res
                             End If
@@ -320,7 +320,7 @@ Partial Public Class GalaxyTrackCoreService
             End If
         End Using
         sw.Stop()
-        AppLogger.LogMsg(LogLevel.Info, String.Format("LogActivity({0}, {1}) - {2}", signature, MaskAuthToken(authToken), 2))
+        AppLogger.LogMsg(LogLevel.Info, String.Format("LogActivity({0}, {1}) - {2}", ClientAddress, MaskAuthToken(authToken), 2))
         res.CurrentTime = DateTime.Now
         Return res
     End Function

@@ -24,7 +24,7 @@ Partial Public Class GalaxyTrackCoreService
 	''' <param name="SalesOrderNo">Sales order number to retrieve</param>
 	Public Function OpenSalesOrderForPicking(AuthToken As String, SalesOrderNo As String) As RenleTro.GalaxyTrack.FenvoVia.Core.GalaxyOrderResponse Implements RenleTro.GalaxyTrack.FenvoVia.Core.ICoreService.OpenSalesOrderForPicking
 		Dim sw As Stopwatch = Stopwatch.StartNew
-		Dim meth As String = GetClientAddress()
+		Dim ClientAddress As String = GetClientAddress()
 		' Starts as UnknownError, so any path that never sets or clears the error returns this
 		' failure. It is cleared only after the station check passes.
 		Dim result As RenleTro.GalaxyTrack.FenvoVia.Core.GalaxyOrderResponse = New GalaxyOrderResponse(ErrorCode.UnknownError, "Failed to retrieve sales order.")
@@ -392,8 +392,8 @@ AFTER_ADD_REMOVE:
 			End If
 		End Using
 		sw.Stop()
-		' meth holds the client address and prefixes the timing log line.
-		Logger.AppLogger.LogMsg(LogLevel.DEBUG, "{0}: result={1} elapsed={2}", New Object() {meth, result.ToString, sw.ElapsedMilliseconds.ToString})
+		' The client address prefixes the timing log line.
+		Logger.AppLogger.LogMsg(LogLevel.DEBUG, "{0}: result={1} elapsed={2}", New Object() {ClientAddress, result.ToString, sw.ElapsedMilliseconds.ToString})
 		' Stamped just before returning, using server local time.
 		result.CurrentTime = Date.Now
 		Return result

@@ -21,7 +21,7 @@ Partial Public Class GalaxyTrackCoreService
     ''' <returns></returns>
     Public Function UpdatePickOrder(AuthToken As String, Order As GalaxyOrder) As CoreResponse Implements ICoreService.UpdatePickOrder
         Dim timer As Stopwatch = Stopwatch.StartNew
-        Dim FuncName As String = GetClientAddress()
+        Dim ClientAddress As String = GetClientAddress()
         ' Starts as a critical error so any path that never reaches a successful commit reports
         ' failure. A rollback after a failed step leaves it at this value.
         Dim Results As CoreResponse = New CoreResponse(ErrorCode.CriticalError, MSG_NOERROR)
@@ -36,7 +36,7 @@ Partial Public Class GalaxyTrackCoreService
                     If TryGetStationOnConnection(conn, AuthToken, Client) Then
                         ' Listeners are notified only after the token resolves to a station, and
                         ' before any write.
-                        ClientTransactionReceivedEvent?.Invoke(Client, FuncName)
+                        ClientTransactionReceivedEvent?.Invoke(Client, ClientAddress)
                         'Set the order status, update the shipment status and keep track of the items deliever to the customer
                         Order.SalesOrder.Locked = True
                         Order.SalesOrder.LockedBy = Client.Name
@@ -104,7 +104,7 @@ Partial Public Class GalaxyTrackCoreService
             Results.SetError(ErrorCode.ApplicationError, ex.Message)
         End Try
         timer.Stop()
-        AppLogger.LogMsg(LogLevel.ApiCallComplete, "{0} Results for: {1} Process time:{2}", FuncName, AuthToken, timer.ElapsedMilliseconds.ToString)
+        AppLogger.LogMsg(LogLevel.ApiCallComplete, "{0} Results for: {1} Process time:{2}", ClientAddress, AuthToken, timer.ElapsedMilliseconds.ToString)
         Results.CurrentTime = Date.Now
         Return Results
     End Function
@@ -117,7 +117,7 @@ Partial Public Class GalaxyTrackCoreService
     ''' <returns></returns>
     Public Function CancelPickOrder(AuthToken As String, PickOrder As GalaxyOrder, GSIList As List(Of GalaxyShipmentItem), userName As String) As CoreResponse Implements ICoreService.CancelPickOrder
         Dim timer As Stopwatch = Stopwatch.StartNew
-        Dim FuncName As String = GetClientAddress()
+        Dim ClientAddress As String = GetClientAddress()
         Dim Results As CoreResponse = New CoreResponse(ErrorCode.CriticalError, MSG_NOERROR)
         Dim Client As StationMaster = Nothing ' Instantiated as nothing so the compiler shuts up
         Dim comm As SqlCommand
@@ -145,7 +145,7 @@ Partial Public Class GalaxyTrackCoreService
                             Results.SetError(Client.ErrCode, Client.ErrMsg)
                         Else
 
-                            ClientTransactionReceivedEvent?.Invoke(Client, FuncName)
+                            ClientTransactionReceivedEvent?.Invoke(Client, ClientAddress)
 
                             CancelTransaction = conn.BeginTransaction("CancelTransaction")
 
@@ -297,14 +297,14 @@ Partial Public Class GalaxyTrackCoreService
         End Using
 
         timer.Stop()
-        AppLogger.LogMsg(LogLevel.ApiCallComplete, "{0} Results for: {1} Process time:{2}", FuncName, AuthToken, timer.ElapsedMilliseconds.ToString)
+        AppLogger.LogMsg(LogLevel.ApiCallComplete, "{0} Results for: {1} Process time:{2}", ClientAddress, AuthToken, timer.ElapsedMilliseconds.ToString)
         Results.CurrentTime = Date.Now
         Return Results
     End Function
 
     Public Function BackorderPickOrder(AuthToken As String, PickOrder As GalaxyOrder) As CoreResponse Implements ICoreService.BackorderPickOrder
         Dim timer As Stopwatch = Stopwatch.StartNew
-        Dim FuncName As String = GetClientAddress()
+        Dim ClientAddress As String = GetClientAddress()
         Dim Results As CoreResponse = New CoreResponse(ErrorCode.CriticalError, MSG_NOERROR)
         Dim Client As StationMaster = Nothing ' Instantiated as nothing so the compiler shuts up
 
@@ -313,7 +313,7 @@ Partial Public Class GalaxyTrackCoreService
                 Dim connError As String = ""
                 If OpenConnection(conn, connError) Then
                     If TryGetStationOnConnection(conn, AuthToken, Client) Then
-                        ClientTransactionReceivedEvent?.Invoke(Client, FuncName)
+                        ClientTransactionReceivedEvent?.Invoke(Client, ClientAddress)
                         Dim ShipmentDeleted As Boolean = True
                         ' Skipped when ShipKey is -1.
                         If (PickOrder.Shipment.ShipKey) <> -1 Then
@@ -358,7 +358,7 @@ Partial Public Class GalaxyTrackCoreService
             Results.SetError(ErrorCode.ApplicationError, ex.Message)
         End Try
         timer.Stop()
-        AppLogger.LogMsg(LogLevel.ApiCallComplete, "{0} Results for: {1} Process time:{2}", FuncName, PickOrder, timer.ElapsedMilliseconds.ToString)
+        AppLogger.LogMsg(LogLevel.ApiCallComplete, "{0} Results for: {1} Process time:{2}", ClientAddress, PickOrder, timer.ElapsedMilliseconds.ToString)
         Results.CurrentTime = Date.Now
         Return Results
     End Function
