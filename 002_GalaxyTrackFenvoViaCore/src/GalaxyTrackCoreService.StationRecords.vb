@@ -8,17 +8,17 @@ Partial Public Class GalaxyTrackCoreService
     Implements ICoreService
 
 
-    Private Shared Function GetStationMaster(conn As SqlConnection, name As String) As StationMaster
+    Private Shared Function GetStationMaster(conn As SqlConnection, authToken As String) As StationMaster
         ' This error result is returned only when an exception is thrown before any row is read. A
-        ' missing name yields NotActivated instead.
+        ' token that matches no station yields NotActivated instead.
         Dim station As New StationMaster(ErrorCode.StationNotFound, "No station found with the Name given")
         Dim newStation As Boolean = False
         Try
             Using cmd As SqlCommand = conn.CreateCommand
                 cmd.CommandText = SQL_SEL_STATION_MASTER
-                cmd.Parameters.AddWithValue("@name", name)
+                cmd.Parameters.AddWithValue("@name", authToken)
                 Using rdr As SqlDataReader = cmd.ExecuteReader
-                    ' Only the first matching row is used. Any further rows with the same name are
+                    ' Only the first matching row is used. Any further rows with the same token are
                     ' ignored.
                     If rdr.Read Then
                         station = New StationMaster()
@@ -79,7 +79,7 @@ Partial Public Class GalaxyTrackCoreService
     ''' <summary>
     ''' Returns a Boolean boxed as Object. Any exception is logged and reported as False.
     ''' </summary>
-    Private Shared Function SetUserLoggedInStatus(conn As SqlConnection, name As String, status As Integer) As Object
+    Private Shared Function SetUserLoggedInStatus(conn As SqlConnection, authToken As String, status As Integer) As Object
         Dim success As Boolean = False
         Try
             Using cmd As SqlCommand = conn.CreateCommand
@@ -90,10 +90,10 @@ Partial Public Class GalaxyTrackCoreService
                 Else
                     cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@UserLoggedIn", status))
                 End If
-                cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@name", name, 50, False))
+                cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@name", authToken, 50, False))
                 success = (cmd.ExecuteNonQuery = 1)
 
-                ' Success needs exactly one row. When the name matches zero rows or several rows,
+                ' Success needs exactly one row. When the token matches zero rows or several rows,
                 ' the CDS update is tried with the same parameters.
                 If (success = False) Then
                     cmd.CommandText = SQL_UPD_CDS_USER_LOGGED_IN_STATUS
@@ -102,7 +102,7 @@ Partial Public Class GalaxyTrackCoreService
             End Using
         Catch ex As Exception
             success = False
-            AppLogger.LogMsg(LogLevel.Error, "Unable to set user loggedin status for station {0} to {1}.  Error = {2}", name, status.ToString(), ex.Message)
+            AppLogger.LogMsg(LogLevel.Error, "Unable to set user loggedin status for station {0} to {1}.  Error = {2}", authToken, status.ToString(), ex.Message)
         End Try
         Return success
     End Function

@@ -142,12 +142,12 @@ Partial Public Class GalaxyTrackCoreService : Implements ICoreService
     ''' <summary>
     ''' This returns silently if the connection fails or the station is missing or in error.
     ''' </summary>
-    Friend Shared Sub ReportStationDisconnect(stationKey As String)
+    Friend Shared Sub ReportStationDisconnect(authToken As String)
         Dim ip As String = GetClientAddress()
         Dim TheClient As StationMaster = Nothing
         Using conn As New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
             If OpenConnection(conn, "") Then
-                TheClient = GetStationMaster(conn, stationKey)
+                TheClient = GetStationMaster(conn, authToken)
                 If TheClient Is Nothing Then Return
                 If TheClient.IsError Then Return
                 If Not ClearImsAuthToken(conn, TheClient) Then AppLogger.LogMsg(LogLevel.Error, LocalString(45412), TheClient.ToString)
