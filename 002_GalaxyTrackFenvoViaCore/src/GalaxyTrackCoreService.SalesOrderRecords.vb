@@ -17,7 +17,7 @@ Partial Public Class GalaxyTrackCoreService
     ''' so callers must check both. False means an exception was caught, and errMsg holds its
     ''' message.
     ''' </summary>
-    Private Shared Function LoadSalesOrder(ByVal conn As SqlClient.SqlConnection, ByVal sql As String, ByRef salesOrder As GalaxySalesOrder, ByRef errMsg As String) As Boolean
+    Private Shared Function LoadSalesOrder(ByVal conn As SqlClient.SqlConnection, ByVal soKey As String, ByRef salesOrder As GalaxySalesOrder, ByRef errMsg As String) As Boolean
         LoadSalesOrder = False
         salesOrder = Nothing
         errMsg = Nothing
@@ -26,13 +26,13 @@ Partial Public Class GalaxyTrackCoreService
                 cmd.CommandText = Resources.StringTable.GetString(78772)
                 ' AddWithValue infers the parameter type from the String, so the key goes to the
                 ' server as text, not as an int.
-                cmd.Parameters.AddWithValue(Resources.StringTable.GetString(24736), sql)
+                cmd.Parameters.AddWithValue(Resources.StringTable.GetString(24736), soKey)
                 Using rdr = cmd.ExecuteReader()
                     If rdr.Read() Then
-                        ' The text passed as sql must parse as an Integer. Otherwise CInt throws
+                        ' The text passed as soKey must parse as an Integer. Otherwise CInt throws
                         ' here, the catch logs it, and the function returns False even though the
                         ' query succeeded.
-                        salesOrder = New GalaxySalesOrder(CInt(sql))
+                        salesOrder = New GalaxySalesOrder(CInt(soKey))
                         With salesOrder
                             .SOKey = GetIntegerValue(rdr(Resources.StringTable.GetString(22910)), 0)
                             .SOUpdateCounter = GetIntegerValue(rdr(Resources.StringTable.GetString(79848)), 0)
