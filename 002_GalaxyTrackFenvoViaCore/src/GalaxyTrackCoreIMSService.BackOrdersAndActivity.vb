@@ -7,18 +7,18 @@ Partial Public Class GalaxyTrackCoreIMSService
     Implements ICoreIMSService
 
     ''' <summary>
-    ''' Fills t with one BackOrderItem per row of the back-order query and returns True only if
-    ''' every row was read. t is replaced with a new list before the query runs, so on failure it
+    ''' Fills result with one BackOrderItem per row of the back-order query and returns True only if
+    ''' every row was read. result is replaced with a new list before the query runs, so on failure it
     ''' holds whatever rows were read before the exception, never the caller's earlier list. The
     ''' connection must already be open for ExecuteReader to run.
     ''' </summary>
-    Friend Shared Function LoadBackOrders(ByVal s As SqlConnection, ByRef t As List(Of BackOrderItem)) As Boolean
+    Friend Shared Function LoadBackOrders(ByVal conn As SqlConnection, ByRef result As List(Of BackOrderItem)) As Boolean
         Dim u As Boolean = False
 
-        t = New List(Of BackOrderItem)
+        result = New List(Of BackOrderItem)
 
         Try
-            Using ShipmentListCmd As SqlCommand = New SqlCommand(Global.Resources.StringTable.GetString(23550), s)
+            Using ShipmentListCmd As SqlCommand = New SqlCommand(Global.Resources.StringTable.GetString(23550), conn)
                 Using r As SqlDataReader = ShipmentListCmd.ExecuteReader()
                     While r.Read()
                         Dim itm As BackOrderItem = New BackOrderItem()
@@ -53,7 +53,7 @@ Partial Public Class GalaxyTrackCoreIMSService
                         itm.InventoryQtyOnHand = SqlConnectionManager.GetDoubleValue(r(Global.Resources.StringTable.GetString(23238)), 0.0)
                         itm.InventoryQtyAvailable = SqlConnectionManager.GetDoubleValue(r(Global.Resources.StringTable.GetString(23260)), 0.0)
 
-                        t.Add(itm)
+                        result.Add(itm)
                     End While
                 End Using
             End Using

@@ -11,7 +11,7 @@ Partial Public Class GalaxyTrackCoreIMSService
     ''' Fills lst with slot locations for one location ID, choosing the stored procedure from
     ''' ActionType. Returns True only if at least one row was read.
     ''' </summary>
-    Friend Shared Function LoadSlotLocations(s As SqlConnection, ByRef lst As List(Of SlotLocation), SentLocationID As String, ActionType As String, Optional ByRef errMsg As String = "") As Boolean
+    Friend Shared Function LoadSlotLocations(conn As SqlConnection, ByRef lst As List(Of SlotLocation), SentLocationID As String, ActionType As String, Optional ByRef errMsg As String = "") As Boolean
         Dim res As Boolean = False
         Dim sqlSB As String
         If ActionType = GlobalFunctions.ActionType_LocationDeposit Then
@@ -33,7 +33,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         ' Cleared first so that a failure before the reader opens leaves the caller with Nothing.
         lst = Nothing
         Try
-            Using sqlCmd As New SqlCommand(sqlSB, s)
+            Using sqlCmd As New SqlCommand(sqlSB, conn)
                 sqlCmd.CommandType = CommandType.StoredProcedure
                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SlotID", SentLocationID, 10, False))
                 Using dr As SqlDataReader = sqlCmd.ExecuteReader
@@ -137,7 +137,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         End Using
         Return res
     End Function
-    Private Function LoadProductItemsByGoal(s As SqlConnection, ByRef lst As List(Of ProductItem), SentItemID As String, ActionType As String, Optional ByRef errMsg As String = "") As Boolean
+    Private Function LoadProductItemsByGoal(conn As SqlConnection, ByRef lst As List(Of ProductItem), SentItemID As String, ActionType As String, Optional ByRef errMsg As String = "") As Boolean
         Dim res As Boolean = False
         Dim sqlSB As String
         ' Only the deposit action type is accepted; any other value fails here with a message
@@ -151,7 +151,7 @@ Partial Public Class GalaxyTrackCoreIMSService
 
         lst = Nothing
         Try
-            Using sqlCmd As New SqlCommand(sqlSB, s)
+            Using sqlCmd As New SqlCommand(sqlSB, conn)
                 sqlCmd.CommandType = CommandType.StoredProcedure
                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ItemID", SentItemID, 50, True))
                 Using dr As SqlDataReader = sqlCmd.ExecuteReader
@@ -180,14 +180,14 @@ Partial Public Class GalaxyTrackCoreIMSService
     ''' Reads every item and unit of measure for a pallet. Returns True whenever the query runs
     ''' without error, even with no rows.
     ''' </summary>
-    Private Function LoadAllProductItems(s As SqlConnection, ByRef lst As List(Of ProductItem), SentItemID As String, Optional ByRef errMsg As String = "") As Boolean
+    Private Function LoadAllProductItems(conn As SqlConnection, ByRef lst As List(Of ProductItem), SentItemID As String, Optional ByRef errMsg As String = "") As Boolean
         Dim res As Boolean = False
         Dim sqlSB As String
 
         sqlSB = "dbo.spItems_ItemIDForPallet20"
 
         Try
-            Using sqlCmd As New SqlCommand(sqlSB, s)
+            Using sqlCmd As New SqlCommand(sqlSB, conn)
                 sqlCmd.CommandType = CommandType.StoredProcedure
                 ' The ID sent for a multi-product lookup is passed as the pallet ID.
                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@PalletID", SentItemID, 50, True))
@@ -256,7 +256,7 @@ Partial Public Class GalaxyTrackCoreIMSService
     ''' Loads receipts for one pallet, or for open pallets when no pallet ID is given. Returns False
     ''' only when the query throws.
     ''' </summary>
-    Private Function LoadPalletReceipts(s As SqlConnection, ByRef lst As List(Of PalletReceipt), SentPalletID As String, Optional ByRef errMsg As String = "") As Boolean
+    Private Function LoadPalletReceipts(conn As SqlConnection, ByRef lst As List(Of PalletReceipt), SentPalletID As String, Optional ByRef errMsg As String = "") As Boolean
         Dim res As Boolean = False
         Dim sqlSB As String
         ' A Nothing pallet ID selects the open-pallet procedure; an empty string is not Nothing
@@ -269,7 +269,7 @@ Partial Public Class GalaxyTrackCoreIMSService
 
         lst = Nothing
         Try
-            Using sqlCmd As New SqlCommand(sqlSB, s)
+            Using sqlCmd As New SqlCommand(sqlSB, conn)
                 sqlCmd.CommandType = CommandType.StoredProcedure
                 ' The parameter is added in both cases and carries Nothing when open pallets are
                 ' requested.

@@ -108,63 +108,63 @@ Partial Public Class GalaxyTrackCoreIMSService
     End Function
 
     ''' <summary>
-    ''' Fills result with every inventory row for item t, joined to its pallet locations. On an
-    ''' exception it returns False and puts the message in errMsg2.
+    ''' Fills result with every inventory row for itemId, joined to its pallet locations. On an
+    ''' exception it returns False and puts the message in errMsg.
     ''' </summary>
-    Private Function LoadPalletInventory(s As SqlClient.SqlConnection, t As String, ByRef result As List(Of InventoryWithPalletLocation), ByRef errMsg2 As String) As Boolean
-        Dim u As Boolean = False
-        Dim v As String
+    Private Function LoadPalletInventory(cn As SqlClient.SqlConnection, itemId As String, ByRef result As List(Of InventoryWithPalletLocation), ByRef errMsg As String) As Boolean
+        Dim success As Boolean = False
+        Dim sql As String
         ' The LEFT JOIN keeps inventory rows that have no pallet location, with the pl columns
         ' null, so those fields fall back to -1, empty or DateTime.MinValue. A pallet with several
         ' location rows yields one entry per location row, repeating the same inventory row.
-        v = "SELECT i.[pk], i.[ItemID], i.[Location], i.[BINLocation], i.[PalletID], i.[Quantity], i.[RowVer], pl.[Rowid] , pl.[FromLocation] , pl.[ToLocation] , pl.[PalletID] , pl.[State] , pl.[User] , pl.[TimeStamp]	FROM [IMSInventory] as i Left JOIN IMSPalletLocation as pl ON i.palletid = pl.palletID WHERE [ItemID] = @ItemID"
+        sql = "SELECT i.[pk], i.[ItemID], i.[Location], i.[BINLocation], i.[PalletID], i.[Quantity], i.[RowVer], pl.[Rowid] , pl.[FromLocation] , pl.[ToLocation] , pl.[PalletID] , pl.[State] , pl.[User] , pl.[TimeStamp]	FROM [IMSInventory] as i Left JOIN IMSPalletLocation as pl ON i.palletid = pl.palletID WHERE [ItemID] = @ItemID"
 
         ' If the command fails before the reader opens, result stays Nothing. The caller reads
         ' Count only when True is returned.
         result = Nothing
 
         Try
-            Using w As New SqlClient.SqlCommand(v, s)
-                w.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@ItemID", t, 50, True))
-                Using x As SqlClient.SqlDataReader = w.ExecuteReader()
+            Using cmd As New SqlClient.SqlCommand(sql, cn)
+                cmd.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@ItemID", itemId, 50, True))
+                Using rdr As SqlClient.SqlDataReader = cmd.ExecuteReader()
                     result = New List(Of InventoryWithPalletLocation)
                     ' The flag is set once the reader opens, so zero matching rows still returns
                     ' True with an empty list. The caller turns that into InventoryHasNoRecords.
-                    u = True
-                    While x.Read()
+                    success = True
+                    While rdr.Read()
                         Dim inv As New Inventory
                         'PK Slot ItemID Location BINLocation PalletID Quantity RowVer
-                        inv.pk = GetIntegerValue(x("pk"), -1)
-                        inv.ItemID = GetStringValue(x("ItemID"), "", True)
-                        inv.Location = GetStringValue(x("Location"), "", True)
-                        inv.BINLocation = GetStringValue(x("BINLocation"), "", True)
-                        inv.PalletID = GetStringValue(x("PalletID"), "", True)
-                        inv.sQty = GetIntegerValue(x("Quantity"), -1)
-                        inv.RowVer = GetRowversionValue(x("RowVer"), Nothing)
+                        inv.pk = GetIntegerValue(rdr("pk"), -1)
+                        inv.ItemID = GetStringValue(rdr("ItemID"), "", True)
+                        inv.Location = GetStringValue(rdr("Location"), "", True)
+                        inv.BINLocation = GetStringValue(rdr("BINLocation"), "", True)
+                        inv.PalletID = GetStringValue(rdr("PalletID"), "", True)
+                        inv.sQty = GetIntegerValue(rdr("Quantity"), -1)
+                        inv.RowVer = GetRowversionValue(rdr("RowVer"), Nothing)
 
-                        Dim inv2 As New PalletLocation
+                        Dim palletLocation As New PalletLocation
                         'RecID FromLocation ToLocation PalletID State User Timestamp
-                        inv2.RecId = GetIntegerValue(x("Rowid"), -1)
-                        inv2.FromLocation = GetStringValue(x("FromLocation"), String.Empty, True)
-                        inv2.ToLocation = GetStringValue(x("ToLocation"), String.Empty, True)
+                        palletLocation.RecId = GetIntegerValue(rdr("Rowid"), -1)
+                        palletLocation.FromLocation = GetStringValue(rdr("FromLocation"), String.Empty, True)
+                        palletLocation.ToLocation = GetStringValue(rdr("ToLocation"), String.Empty, True)
                         ' Both tables expose PalletID, so the inventory value is copied here; it
                         ' stays filled even when no location row joined.
-                        inv2.PalletID = inv.PalletID
-                        inv2.State = GetStringValue(x("State"), "", True)
-                        inv2.User = GetStringValue(x("User"), "", True)
-                        inv2.TimeStamp = GetDateValue(x("TimeStamp"), DateTime.MinValue)
+                        palletLocation.PalletID = inv.PalletID
+                        palletLocation.State = GetStringValue(rdr("State"), "", True)
+                        palletLocation.User = GetStringValue(rdr("User"), "", True)
+                        palletLocation.TimeStamp = GetDateValue(rdr("TimeStamp"), DateTime.MinValue)
 
-                        result.Add(New InventoryWithPalletLocation(inv, inv2))
+                        result.Add(New InventoryWithPalletLocation(inv, palletLocation))
 
                     End While
                 End Using
             End Using
         Catch ex As Exception
-            u = False
-            errMsg2 = ex.Message
+            success = False
+            errMsg = ex.Message
         End Try
 
-        Return u
+        Return success
     End Function
 
 #End Region
@@ -207,9 +207,9 @@ Partial Public Class GalaxyTrackCoreIMSService
 
     ''' <summary>
     ''' Builds the activity query from RetrieveGoal. It fills result and returns False with
-    ''' errMessage2 set on an exception.
+    ''' errMessage set on an exception.
     ''' </summary>
-    Private Function LoadActivityRecords(s As SqlClient.SqlConnection, ByRef result As List(Of IMSActivityRecord), sentID As String, sentBeginDate As Date, sentEndDate As Date, RetrieveGoal As String, ByRef errMessage2 As String) As Boolean
+    Private Function LoadActivityRecords(cn As SqlClient.SqlConnection, ByRef result As List(Of IMSActivityRecord), sentID As String, sentBeginDate As Date, sentEndDate As Date, RetrieveGoal As String, ByRef errMessage As String) As Boolean
         Dim success As Boolean = False
         Dim QueryText As String = ""
 
@@ -230,7 +230,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         End If
 
         Try
-            Using comm As New SqlClient.SqlCommand(QueryText, s)
+            Using comm As New SqlClient.SqlCommand(QueryText, cn)
                 If RetrieveGoal = "TimeDate" Then
                     comm.Parameters.Clear()
                     comm.CommandText = QueryText
@@ -279,8 +279,8 @@ Partial Public Class GalaxyTrackCoreIMSService
             End Using
         Catch ex As Exception
             success = False
-            errMessage2 = ex.Message
-            ' The failure is logged here as well as returned to the caller in errMessage2.
+            errMessage = ex.Message
+            ' The failure is logged here as well as returned to the caller in errMessage.
             RenleTro.Logger.AppLogger.LogMsg(LogLevel.Error, String.Format(My.Resources.ServerErrMsg_CUSTOMQUERYRECEIVEACTIVITY, ex.Message))
         End Try
 
@@ -321,40 +321,40 @@ Partial Public Class GalaxyTrackCoreIMSService
     End Function
 
     ''' <summary>
-    ''' Inserts t as a single IMSActivity row. Exceptions are caught and their message is returned
-    ''' in u.
+    ''' Inserts record as a single IMSActivity row. Exceptions are caught and their message is
+    ''' returned in errMsg.
     ''' </summary>
-    Private Function InsertActivityRow(s As SqlClient.SqlConnection, t As IMSActivityRecord, ByRef u As String) As Boolean
-        Dim v As Boolean = False
+    Private Function InsertActivityRow(cn As SqlClient.SqlConnection, record As IMSActivityRecord, ByRef errMsg As String) As Boolean
+        Dim success As Boolean = False
 
-        Using w As New SqlClient.SqlCommand("INSERT INTO [IMSActivity]" _
+        Using cmd As New SqlClient.SqlCommand("INSERT INTO [IMSActivity]" _
                                                 & "([timestamp], [TransactionType], [Activity], [BINLoc], [PalletID], [ItemID], [Qty], [Comment], [User])" _
-                                                & " VALUES " & "(@timestamp, @trantype, @Activity, @BINLoc, @PalletID, @ItemID, @Qty, @Comment, @User)", s)
+                                                & " VALUES " & "(@timestamp, @trantype, @Activity, @BINLoc, @PalletID, @ItemID, @Qty, @Comment, @User)", cn)
 
             Try
-                w.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@timestamp", t.Timestamp, False))
-                w.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@trantype", t.TransactionType, 50, False))
-                w.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@Activity", t.Activity, 50, False))
-                w.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@BINLoc", t.BINLocation, 50, True))
-                w.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@PalletID", t.PalletID, 50, True))
-                w.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@ItemID", t.ItemID, 50, True))
+                cmd.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@timestamp", record.Timestamp, False))
+                cmd.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@trantype", record.TransactionType, 50, False))
+                cmd.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@Activity", record.Activity, 50, False))
+                cmd.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@BINLoc", record.BINLocation, 50, True))
+                cmd.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@PalletID", record.PalletID, 50, True))
+                cmd.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@ItemID", record.ItemID, 50, True))
                 ' The quantity is sent in its string form, so 12 goes as "12".
-                w.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@Qty", CStr(t.Quantity), Int32.MaxValue, True))
-                w.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@Comment", t.Comment, 500, True))
-                w.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@User", t.User, 50, False))
+                cmd.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@Qty", CStr(record.Quantity), Int32.MaxValue, True))
+                cmd.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@Comment", record.Comment, 500, True))
+                cmd.Parameters.Add(RenleTro.Data.SqlConnectionManager.AsSqlParameter("@User", record.User, 50, False))
 
                 ' Success means exactly one row was inserted. Any other count returns False
-                ' without touching u, so the caller reports CustomError with the empty message it
+                ' without touching errMsg, so the caller reports CustomError with the empty message it
                 ' passed in.
-                v = (w.ExecuteNonQuery() = 1)
+                success = (cmd.ExecuteNonQuery() = 1)
 
             Catch ex As Exception
-                v = False
-                u = ex.Message
+                success = False
+                errMsg = ex.Message
             End Try
         End Using
 
-        Return v
+        Return success
     End Function
 #End Region
 

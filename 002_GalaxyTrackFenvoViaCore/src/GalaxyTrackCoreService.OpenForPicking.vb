@@ -404,13 +404,13 @@ AFTER_ADD_REMOVE:
 	''' item per Sage line, all in the transaction "NewGalaxyOrder". Any failure rolls back the
 	''' whole set. Returns True only when everything was committed.
 	''' </summary>
-	Private Function SaveShipmentAndItems(s As SqlClient.SqlConnection, ByRef response As RenleTro.GalaxyTrack.FenvoVia.Core.GalaxyOrderResponse, SageOrder As RenleTro.GalaxyTrack.FenvoVia.Core.SageOrder) As Boolean
+	Private Function SaveShipmentAndItems(conn As SqlClient.SqlConnection, ByRef response As RenleTro.GalaxyTrack.FenvoVia.Core.GalaxyOrderResponse, SageOrder As RenleTro.GalaxyTrack.FenvoVia.Core.SageOrder) As Boolean
 		'new order is being created'
 
 		Dim ok As Boolean = False
 
-		Dim tx As SqlClient.SqlTransaction = s.BeginTransaction("NewGalaxyOrder")
-		Using cmd As SqlCommand = s.CreateCommand
+		Dim tx As SqlClient.SqlTransaction = conn.BeginTransaction("NewGalaxyOrder")
+		Using cmd As SqlCommand = conn.CreateCommand
 			cmd.Transaction = tx
 			ok = True
 

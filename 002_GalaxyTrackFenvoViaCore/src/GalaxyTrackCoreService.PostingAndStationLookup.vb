@@ -52,7 +52,7 @@ Partial Public Class GalaxyTrackCoreService
 
 
 #Disable Warning IDE0051
-    Private Function PostShipment(s As SageShipment) As Boolean
+    Private Function PostShipment(shipment As SageShipment) As Boolean
         Dim retVal As Boolean = False
 
         ' ReSharper disable StringLiteralTypo
@@ -82,14 +82,14 @@ Partial Public Class GalaxyTrackCoreService
                         ' parameters first keeps the previous statement's values from being sent
                         ' along.
                         sqlCmd.Parameters.Clear()
-                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SessionKey", s.SessionKey))
-                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@PostShipments", s.PostShipments))
-                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@InvoiceDate", s.InvoiceDate, False))
-                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@PostDate", s.PostDate, False))
-                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ShipDate", s.ShipDate, False))
-                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@GLPostingComment", s.GLPostingComment, 50, True))
-                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@DistInsufQtyNonTrackNoBin", s.DistInsufQtyNonTrackNoBin))
-                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@PickProcessType", s.PickProcessType))
+                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SessionKey", shipment.SessionKey))
+                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@PostShipments", shipment.PostShipments))
+                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@InvoiceDate", shipment.InvoiceDate, False))
+                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@PostDate", shipment.PostDate, False))
+                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ShipDate", shipment.ShipDate, False))
+                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@GLPostingComment", shipment.GLPostingComment, 50, True))
+                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@DistInsufQtyNonTrackNoBin", shipment.DistInsufQtyNonTrackNoBin))
+                        sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@PickProcessType", shipment.PickProcessType))
 
                         ' ExecuteNonQuery returns the affected row count. Anything other than
                         ' exactly 1 stops the later steps.
@@ -102,14 +102,14 @@ Partial Public Class GalaxyTrackCoreService
 
                             sqlCmd.Parameters.Clear()
 
-                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SessionKey", s.SessionKey))
-                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@RefShipmentNo", s.RefShipmentNo, 30, False))
-                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ERPCompanyID", s.ERPCompanyID, 3, False))
-                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@Warehouse", s.Warehouse, 6, False))
+                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SessionKey", shipment.SessionKey))
+                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@RefShipmentNo", shipment.RefShipmentNo, 30, False))
+                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ERPCompanyID", shipment.ERPCompanyID, 3, False))
+                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@Warehouse", shipment.Warehouse, 6, False))
                             ' Packing slip and bill of lading are always written as NULL.
                             sqlCmd.Parameters.AddWithValue("@PackingSlipNo", DBNull.Value)
                             sqlCmd.Parameters.AddWithValue("@BOL", DBNull.Value)
-                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ShipMethod", s.ShipMethod, 15, True))
+                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ShipMethod", shipment.ShipMethod, 15, True))
 
                             retVal = (sqlCmd.ExecuteNonQuery() = 1)
                         End If
@@ -120,16 +120,16 @@ Partial Public Class GalaxyTrackCoreService
 
                             ' With no shipment lines nothing is inserted here, and retVal keeps
                             ' the True from the header insert.
-                            For Each line As SageShipmentLine In s.ShipmentLines
+                            For Each line As SageShipmentLine In shipment.ShipmentLines
                                 sqlCmd.Parameters.Clear()
 
-                                sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SessionKey", s.SessionKey))
-                                sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@RefShipmentNo", s.RefShipmentNo, 30, False))
+                                sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SessionKey", shipment.SessionKey))
+                                sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@RefShipmentNo", shipment.RefShipmentNo, 30, False))
                                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@RefShipmentLine", line.RefShipmentLine, 30, False))
-                                sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ERPCompanyID", s.ERPCompanyID, 3, False))
+                                sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ERPCompanyID", shipment.ERPCompanyID, 3, False))
                                 ' The sales order number comes from the shipment, not the line, so
                                 ' every line of one shipment belongs to the same order.
-                                sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SONumber", s.SONumber, 19, False))
+                                sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SONumber", shipment.SONumber, 19, False))
                                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SOLineNumber", line.SOLineNumber))
                                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@Item", line.Item, 30, False))
                                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@Kit", line.Kit))
@@ -147,16 +147,16 @@ Partial Public Class GalaxyTrackCoreService
                             ' Only one carton row is written per shipment, built from
                             ' shipment-level fields.
                             sqlCmd.Parameters.Clear()
-                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SessionKey", s.SessionKey))
-                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@RefShipmentNo", s.RefShipmentNo, 30, False))
-                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@RefPackageNo", s.RefPackageNo, 30, False))
-                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@CartonID", s.CartonID, 15, False))
+                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@SessionKey", shipment.SessionKey))
+                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@RefShipmentNo", shipment.RefShipmentNo, 30, False))
+                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@RefPackageNo", shipment.RefPackageNo, 30, False))
+                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@CartonID", shipment.CartonID, 15, False))
                             ' TotalPackages and ShipWeight are always written as NULL.
                             sqlCmd.Parameters.AddWithValue("@TotalPackages", DBNull.Value)
-                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@FreightClassID", s.FreightClassID, 15, True))
+                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@FreightClassID", shipment.FreightClassID, 15, True))
                             sqlCmd.Parameters.AddWithValue("@ShipWeight", DBNull.Value)
-                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ShipTrackNo", s.ShipTrackNo, 30, True))
-                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ERPCompanyID", s.ERPCompanyID, 3, False))
+                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ShipTrackNo", shipment.ShipTrackNo, 30, True))
+                            sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ERPCompanyID", shipment.ERPCompanyID, 3, False))
 
                             retVal = (sqlCmd.ExecuteNonQuery() = 1)
                         End If
@@ -194,11 +194,11 @@ Partial Public Class GalaxyTrackCoreService
 #Enable Warning IDE0051
 
 #Disable Warning IDE0051
-    Private Function SyncSalesOrder(s As String) As Boolean
+    Private Function SyncSalesOrder(salesOrderNo As String) As Boolean
 
         Dim tmpLoadOrder As SageOrder = Nothing
 
-        If LoadSageOrder(s, tmpLoadOrder) Then ' Load the sage order from SQL Server
+        If LoadSageOrder(salesOrderNo, tmpLoadOrder) Then ' Load the sage order from SQL Server
             If tmpLoadOrder Is Nothing Then ' If tmpLoadOrder is nothing then LoadSageOrder didn't find the order specified by so key.
                 Return False
             End If
@@ -211,7 +211,7 @@ Partial Public Class GalaxyTrackCoreService
 
         Using dbcore As System.Data.SqlClient.SqlConnection = New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
-            If LoadGalaxyOrder(dbcore, s, coreOrder) Then
+            If LoadGalaxyOrder(dbcore, salesOrderNo, coreOrder) Then
 
                 ' An order that is not in the tracking database has nothing to reconcile, and this
                 ' counts as success.
@@ -286,38 +286,38 @@ Partial Public Class GalaxyTrackCoreService
 #Disable Warning IDE0051
     ''' <summary>
     ''' On commit failure the message is set to DatabaseError and a rollback is tried. A rollback
-    ''' failure is only logged. The return value mirrors t.IsError.
+    ''' failure is only logged. The return value mirrors response.IsError.
     ''' </summary>
-    Private Function CommitOrRollback(s As SqlClient.SqlTransaction, t As CoreMessage) As Boolean
+    Private Function CommitOrRollback(transaction As SqlClient.SqlTransaction, response As CoreMessage) As Boolean
         Try
-            s.Commit()
-            t.ClearError()
+            transaction.Commit()
+            response.ClearError()
         Catch ex As Exception
-            t.SetError(ErrorCode.DatabaseError, "An error occurred when attempting to commit a database operation.")
+            response.SetError(ErrorCode.DatabaseError, "An error occurred when attempting to commit a database operation.")
             AppLogger.LogMsg(LogLevel.ERR_GEN, "Unable to commit transaction.  Attempting rollback.  Exception: {0}.", ex.Message)
             Try
-                s.Rollback()
+                transaction.Rollback()
             Catch ex2 As Exception
                 AppLogger.LogMsg(LogLevel.ERR_GEN, "Unable to rollback transaction.  Exception: {0}", ex2.Message)
             End Try
         End Try
 
-        Return Not t.IsError
+        Return Not response.IsError
     End Function
 #Enable Warning IDE0051
 
 
     ''' <summary>
-    ''' The connection is created and disposed here. t is overwritten by the lookup, and the preset
+    ''' The connection is created and disposed here. station is overwritten by the lookup, and the preset
     ''' error only matters if nothing replaces it.
     ''' </summary>
-    Private Function TryGetStation(s As String, ByRef t As StationMaster) As Boolean
+    Private Function TryGetStation(authToken As String, ByRef station As StationMaster) As Boolean
 
-        t = New StationMaster(ErrorCode.FatalError, "An unknown error occurred verifying station information.")
+        station = New StationMaster(ErrorCode.FatalError, "An unknown error occurred verifying station information.")
 
         Using dbCore As SqlClient.SqlConnection = New SqlClient.SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString())
 
-            Return TryGetStationOnConnection(dbCore, s, t)
+            Return TryGetStationOnConnection(dbCore, authToken, station)
 
         End Using
 
@@ -327,14 +327,14 @@ Partial Public Class GalaxyTrackCoreService
     ''' An already open connection is used as is and left open. A closed one is opened here, and a
     ''' failed open is reported as DatabaseError without a query.
     ''' </summary>
-    Friend Shared Function TryGetStationOnConnection(s As SqlClient.SqlConnection, t As String, ByRef u As StationMaster) As Boolean
+    Friend Shared Function TryGetStationOnConnection(conn As SqlClient.SqlConnection, authToken As String, ByRef station As StationMaster) As Boolean
 
-        u = New StationMaster(ErrorCode.FatalError, "An unknown error occurred verifying station information.")
+        station = New StationMaster(ErrorCode.FatalError, "An unknown error occurred verifying station information.")
 
-        If s.State <> ConnectionState.Open Then
-            If OpenConnection(s, "") Then
+        If conn.State <> ConnectionState.Open Then
+            If OpenConnection(conn, "") Then
             Else
-                u.SetError(ErrorCode.DatabaseError, "Database connection is closed and cannot be reopened.")
+                station.SetError(ErrorCode.DatabaseError, "Database connection is closed and cannot be reopened.")
                 Return False
 
             End If
@@ -343,8 +343,8 @@ Partial Public Class GalaxyTrackCoreService
 
         ' The preset error object is replaced by the lookup result, so the return value depends
         ' only on that result.
-        u = GetStationMaster(s, t)
-        Return Not u.IsError
+        station = GetStationMaster(conn, authToken)
+        Return Not station.IsError
 
     End Function
 
@@ -352,16 +352,16 @@ Partial Public Class GalaxyTrackCoreService
     ''' The result starts as an error and is cleared only when a matching row is read. Query
     ''' exceptions are logged and returned as DatabaseError rather than thrown.
     ''' </summary>
-    Friend Shared Function ReadStation(s As SqlClient.SqlConnection, t As String) As StationMaster
+    Friend Shared Function ReadStation(conn As SqlClient.SqlConnection, machineName As String) As StationMaster
         Dim uStationMaster As StationMaster = New StationMaster(ErrorCode.Unknown, "An unknown error occurred verifying station information.")
 
         Try
-            Using dbCmd As SqlClient.SqlCommand = s.CreateCommand
+            Using dbCmd As SqlClient.SqlCommand = conn.CreateCommand
 
                 ' NOLOCK reads without shared locks, so uncommitted registration changes can be
                 ' seen.
                 dbCmd.CommandText = "SELECT * FROM StationMaster (NOLOCK) WHERE Name = @MachineName"
-                dbCmd.Parameters.AddWithValue("@MachineName", t)
+                dbCmd.Parameters.AddWithValue("@MachineName", machineName)
 
                 Using sqlDR As SqlClient.SqlDataReader = dbCmd.ExecuteReader
 

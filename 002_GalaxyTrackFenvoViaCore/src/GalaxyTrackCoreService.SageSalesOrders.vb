@@ -11,49 +11,49 @@ Partial Public Class GalaxyTrackCoreService
 #Region "SageSalesOrders"
 
     ''' <summary>
-    ''' Reads every row from the GetSageSalesOrders query into t. Returns True only when all rows
-    ''' were read. On any exception it logs and returns False, and t keeps whatever orders were
+    ''' Reads every row from the GetSageSalesOrders query into salesOrders. Returns True only when all rows
+    ''' were read. On any exception it logs and returns False, and salesOrders keeps whatever orders were
     ''' added before the failure, so callers must check the result before using the list.
     ''' </summary>
-    Private Shared Function LoadAllSalesOrders(s As SqlConnection, ByRef t As List(Of SageSalesOrder)) As Boolean
+    Private Shared Function LoadAllSalesOrders(conn As SqlConnection, ByRef salesOrders As List(Of SageSalesOrder)) As Boolean
         LoadAllSalesOrders = False
-        ' t is replaced before the Try so that callers never get Nothing, even when creating the
+        ' salesOrders is replaced before the Try so that callers never get Nothing, even when creating the
         ' command fails.
-        t = New List(Of SageSalesOrder)
+        salesOrders = New List(Of SageSalesOrder)
 
         Try
-            ' The caller owns s, which must already be open because ExecuteReader throws on a
+            ' The caller owns conn, which must already be open because ExecuteReader throws on a
             ' closed connection. Only the command and reader are disposed here.
-            Using sqlcmd As SqlCommand = s.CreateCommand
+            Using sqlcmd As SqlCommand = conn.CreateCommand
                 sqlcmd.CommandText = My.Resources.GetSageSalesOrders
                 Using nr = sqlcmd.ExecuteReader
                     While nr.Read
-                        Dim y As New SageSalesOrder
-                        y.SOKey = GetIntegerValue(nr("SOKey"), 0)
-                        y.TranDate = GetDateValue(nr("TranDate"), DateTime.MinValue)
-                        y.TranNo = GetStringValue(nr("TranNo"), Nothing, True)
-                        y.TranCmnt = GetStringValue(nr("TranCmnt"), Nothing, True)
-                        y.dfltShipPriority = GetIntegerValue(nr("dfltShipPriority"), 0)
-                        y.dfltShipToAddrKey = GetIntegerValue(nr("dfltShipToAddrKey"), 0)
-                        y.dfltShipDate = GetDateValue(nr("dfltShipDate"), DateTime.MinValue)
-                        y.ShipMethodId = GetStringValue(nr("ShipMethodId"), Nothing, True)
-                        y.UpdateCounter = GetIntegerValue(nr("UpdateCounter"), 0)
-                        y.UpdateDate = GetDateValue(nr("UpdateDate"), DateTime.MinValue)
-                        y.UpdateUserID = GetStringValue(nr("UpdateUserID"), Nothing, True)
-                        y.CustKey = GetIntegerValue(nr("CustKey"), 0)
-                        y.CustName = GetStringValue(nr("CustName"), Nothing, True)
-                        y.CustID = GetStringValue(nr("CustID"), Nothing, True)
-                        y.CustPONo = GetStringValue(nr("CustPONo"), Nothing, True)
+                        Dim salesOrder As New SageSalesOrder
+                        salesOrder.SOKey = GetIntegerValue(nr("SOKey"), 0)
+                        salesOrder.TranDate = GetDateValue(nr("TranDate"), DateTime.MinValue)
+                        salesOrder.TranNo = GetStringValue(nr("TranNo"), Nothing, True)
+                        salesOrder.TranCmnt = GetStringValue(nr("TranCmnt"), Nothing, True)
+                        salesOrder.dfltShipPriority = GetIntegerValue(nr("dfltShipPriority"), 0)
+                        salesOrder.dfltShipToAddrKey = GetIntegerValue(nr("dfltShipToAddrKey"), 0)
+                        salesOrder.dfltShipDate = GetDateValue(nr("dfltShipDate"), DateTime.MinValue)
+                        salesOrder.ShipMethodId = GetStringValue(nr("ShipMethodId"), Nothing, True)
+                        salesOrder.UpdateCounter = GetIntegerValue(nr("UpdateCounter"), 0)
+                        salesOrder.UpdateDate = GetDateValue(nr("UpdateDate"), DateTime.MinValue)
+                        salesOrder.UpdateUserID = GetStringValue(nr("UpdateUserID"), Nothing, True)
+                        salesOrder.CustKey = GetIntegerValue(nr("CustKey"), 0)
+                        salesOrder.CustName = GetStringValue(nr("CustName"), Nothing, True)
+                        salesOrder.CustID = GetStringValue(nr("CustID"), Nothing, True)
+                        salesOrder.CustPONo = GetStringValue(nr("CustPONo"), Nothing, True)
                         ' The OrderMethod column is stored in UserFld4. Its fallback is "" where
                         ' every other text column passes Nothing.
-                        y.UserFld4 = GetStringValue(nr("OrderMethod"), "", True)
-                        y.TotalLines = GetIntegerValue(nr("TotalLines"), 0)
-                        y.TotalQty = GetDoubleValue(nr("TotalQty"), 0)
+                        salesOrder.UserFld4 = GetStringValue(nr("OrderMethod"), "", True)
+                        salesOrder.TotalLines = GetIntegerValue(nr("TotalLines"), 0)
+                        salesOrder.TotalQty = GetDoubleValue(nr("TotalQty"), 0)
 
                         ' A new address object is built for each row, so no two orders share the
                         ' same bill-to or ship-to instance.
-                        y.BillToAddress = New SageAddress
-                        With y.BillToAddress
+                        salesOrder.BillToAddress = New SageAddress
+                        With salesOrder.BillToAddress
                             .AddrName = GetStringValue(nr("BTAddrName"), Nothing, True)
                             .AddrLine1 = GetStringValue(nr("BTLine1"), Nothing, True)
                             .AddrLine2 = GetStringValue(nr("BTLine2"), Nothing, True)
@@ -67,8 +67,8 @@ Partial Public Class GalaxyTrackCoreService
                             .IsResidential = GetBooleanValue(nr("BTIsResidential"), False)
                         End With
 
-                        y.ShipToAddress = New SageAddress
-                        With y.ShipToAddress
+                        salesOrder.ShipToAddress = New SageAddress
+                        With salesOrder.ShipToAddress
                             .AddrName = GetStringValue(nr("STAddrName"), Nothing, True)
                             .AddrLine1 = GetStringValue(nr("STLine1"), Nothing, True)
                             .AddrLine2 = GetStringValue(nr("STLine2"), Nothing, True)
@@ -82,7 +82,7 @@ Partial Public Class GalaxyTrackCoreService
                             .IsResidential = GetBooleanValue(nr("STIsResidential"), False)
                         End With
 
-                        t.Add(y)
+                        salesOrders.Add(salesOrder)
                     End While
                 End Using
             End Using
@@ -99,53 +99,53 @@ Partial Public Class GalaxyTrackCoreService
     ''' <summary>
     ''' The headers of LoadAllSalesOrders whose default ship priority is the one given.
     ''' </summary>
-    Private Shared Function GetSalesOrderHeadersByShipPriority(s As SqlConnection, Priority As Integer, ByRef t As List(Of SageSalesOrder)) As Boolean
-        If Not LoadAllSalesOrders(s, t) Then Return False
-        t.RemoveAll(Function(o) o.dfltShipPriority <> Priority)
+    Private Shared Function GetSalesOrderHeadersByShipPriority(conn As SqlConnection, Priority As Integer, ByRef salesOrders As List(Of SageSalesOrder)) As Boolean
+        If Not LoadAllSalesOrders(conn, salesOrders) Then Return False
+        salesOrders.RemoveAll(Function(o) o.dfltShipPriority <> Priority)
         Return True
     End Function
 
     ''' <summary>
-    ''' Same field mapping as LoadAllSalesOrders, limited to the change-processing batch t. Both SQL
-    ''' resources must return the same column names. A missing column makes the reader's name
+    ''' Same field mapping as LoadAllSalesOrders, limited to the change-processing batch chgProcId.
+    ''' Both SQL resources must return the same column names. A missing column makes the reader's name
     ''' indexer throw, which is caught here and turns the whole load into False.
     ''' </summary>
-    Private Shared Function GetSageSalesOrders(s As SqlConnection, t As Integer, ByRef u As List(Of SageSalesOrder)) As Boolean
+    Private Shared Function GetSageSalesOrders(conn As SqlConnection, chgProcId As Integer, ByRef salesOrders As List(Of SageSalesOrder)) As Boolean
         GetSageSalesOrders = False
-        ' u is always a fresh list, never Nothing, even when the call fails.
-        u = New List(Of SageSalesOrder)
+        ' salesOrders is always a fresh list, never Nothing, even when the call fails.
+        salesOrders = New List(Of SageSalesOrder)
 
         Try
-            Using sqlcmd As SqlCommand = s.CreateCommand
+            Using sqlcmd As SqlCommand = conn.CreateCommand
                 sqlcmd.CommandText = My.Resources.GetSageSalesOrdersForChangeProcessing
                 ' The batch id is sent as a parameter rather than built into the SQL text.
-                sqlcmd.Parameters.Add(AsSqlParameter("@ChgProcID", t))
+                sqlcmd.Parameters.Add(AsSqlParameter("@ChgProcID", chgProcId))
                 Using nr = sqlcmd.ExecuteReader
                     While nr.Read
-                        Dim y As New SageSalesOrder
-                        y.SOKey = GetIntegerValue(nr("SOKey"), 0)
-                        y.TranDate = GetDateValue(nr("TranDate"), DateTime.MinValue)
-                        y.TranNo = GetStringValue(nr("TranNo"), Nothing, True)
-                        y.TranCmnt = GetStringValue(nr("TranCmnt"), Nothing, True)
-                        y.dfltShipPriority = GetIntegerValue(nr("dfltShipPriority"), 0)
-                        y.dfltShipToAddrKey = GetIntegerValue(nr("dfltShipToAddrKey"), 0)
-                        y.dfltShipDate = GetDateValue(nr("dfltShipDate"), DateTime.MinValue)
-                        y.ShipMethodId = GetStringValue(nr("ShipMethodId"), Nothing, True)
-                        y.UpdateCounter = GetIntegerValue(nr("UpdateCounter"), 0)
-                        y.UpdateDate = GetDateValue(nr("UpdateDate"), DateTime.MinValue)
-                        y.UpdateUserID = GetStringValue(nr("UpdateUserID"), Nothing, True)
-                        y.CustKey = GetIntegerValue(nr("CustKey"), 0)
-                        y.CustName = GetStringValue(nr("CustName"), Nothing, True)
-                        y.CustID = GetStringValue(nr("CustID"), Nothing, True)
-                        y.CustPONo = GetStringValue(nr("CustPONo"), Nothing, True)
+                        Dim salesOrder As New SageSalesOrder
+                        salesOrder.SOKey = GetIntegerValue(nr("SOKey"), 0)
+                        salesOrder.TranDate = GetDateValue(nr("TranDate"), DateTime.MinValue)
+                        salesOrder.TranNo = GetStringValue(nr("TranNo"), Nothing, True)
+                        salesOrder.TranCmnt = GetStringValue(nr("TranCmnt"), Nothing, True)
+                        salesOrder.dfltShipPriority = GetIntegerValue(nr("dfltShipPriority"), 0)
+                        salesOrder.dfltShipToAddrKey = GetIntegerValue(nr("dfltShipToAddrKey"), 0)
+                        salesOrder.dfltShipDate = GetDateValue(nr("dfltShipDate"), DateTime.MinValue)
+                        salesOrder.ShipMethodId = GetStringValue(nr("ShipMethodId"), Nothing, True)
+                        salesOrder.UpdateCounter = GetIntegerValue(nr("UpdateCounter"), 0)
+                        salesOrder.UpdateDate = GetDateValue(nr("UpdateDate"), DateTime.MinValue)
+                        salesOrder.UpdateUserID = GetStringValue(nr("UpdateUserID"), Nothing, True)
+                        salesOrder.CustKey = GetIntegerValue(nr("CustKey"), 0)
+                        salesOrder.CustName = GetStringValue(nr("CustName"), Nothing, True)
+                        salesOrder.CustID = GetStringValue(nr("CustID"), Nothing, True)
+                        salesOrder.CustPONo = GetStringValue(nr("CustPONo"), Nothing, True)
                         ' Keep this mapping and the fallback values in step with
                         ' LoadAllSalesOrders, so orders look the same whichever path loaded them.
-                        y.UserFld4 = GetStringValue(nr("OrderMethod"), "", True)
-                        y.TotalLines = GetIntegerValue(nr("TotalLines"), 0)
-                        y.TotalQty = GetDoubleValue(nr("TotalQty"), 0)
+                        salesOrder.UserFld4 = GetStringValue(nr("OrderMethod"), "", True)
+                        salesOrder.TotalLines = GetIntegerValue(nr("TotalLines"), 0)
+                        salesOrder.TotalQty = GetDoubleValue(nr("TotalQty"), 0)
 
-                        y.BillToAddress = New SageAddress
-                        With y.BillToAddress
+                        salesOrder.BillToAddress = New SageAddress
+                        With salesOrder.BillToAddress
                             .AddrName = GetStringValue(nr("BTAddrName"), Nothing, True)
                             .AddrLine1 = GetStringValue(nr("BTLine1"), Nothing, True)
                             .AddrLine2 = GetStringValue(nr("BTLine2"), Nothing, True)
@@ -159,8 +159,8 @@ Partial Public Class GalaxyTrackCoreService
                             .IsResidential = GetBooleanValue(nr("BTIsResidential"), False)
                         End With
 
-                        y.ShipToAddress = New SageAddress
-                        With y.ShipToAddress
+                        salesOrder.ShipToAddress = New SageAddress
+                        With salesOrder.ShipToAddress
                             .AddrName = GetStringValue(nr("STAddrName"), Nothing, True)
                             .AddrLine1 = GetStringValue(nr("STLine1"), Nothing, True)
                             .AddrLine2 = GetStringValue(nr("STLine2"), Nothing, True)
@@ -174,7 +174,7 @@ Partial Public Class GalaxyTrackCoreService
                             .IsResidential = GetBooleanValue(nr("STIsResidential"), False)
                         End With
 
-                        u.Add(y)
+                        salesOrders.Add(salesOrder)
                     End While
                 End Using
             End Using
@@ -182,7 +182,7 @@ Partial Public Class GalaxyTrackCoreService
             GetSageSalesOrders = True
         Catch ex As Exception
             GetSageSalesOrders = False
-            ' As in LoadAllSalesOrders, u may hold a partial set of orders when this returns
+            ' As in LoadAllSalesOrders, salesOrders may hold a partial set of orders when this returns
             ' False.
             AppLogger.LogMsg(LogLevel.Errors, Constants.MsgUnknownErrorOccurred, ex)
         End Try

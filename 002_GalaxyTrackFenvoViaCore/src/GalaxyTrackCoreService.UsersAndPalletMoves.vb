@@ -6,16 +6,16 @@ Imports RenleTro.Logger
 Partial Public Class GalaxyTrackCoreService
 
     ''' <summary>
-    ''' Replaces t with a new list, then fills it with every user row. Returns True only when the
+    ''' Replaces users with a new list, then fills it with every user row. Returns True only when the
     ''' whole reader has been consumed.
     ''' </summary>
-    Private Shared Function LoadUsers(s As SqlConnection, ByRef t As List(Of UserRecord)) As Boolean
+    Private Shared Function LoadUsers(conn As SqlConnection, ByRef users As List(Of UserRecord)) As Boolean
 
         LoadUsers = False
-        t = New List(Of UserRecord)
+        users = New List(Of UserRecord)
 
         Try
-            Using cmd As SqlCommand = New SqlCommand(CoreSqlResource.GetAllUsers, s)
+            Using cmd As SqlCommand = New SqlCommand(CoreSqlResource.GetAllUsers, conn)
                 Using sdr As SqlDataReader = cmd.ExecuteReader
                     Do While sdr.Read
 
@@ -26,11 +26,11 @@ Partial Public Class GalaxyTrackCoreService
                         record.Active = SqlConnectionManager.GetBooleanValue(sdr(CoreSqlResource.Field_Active), False)
                         record.AdminLevel = SqlConnectionManager.GetIntegerValue(sdr(CoreSqlResource.Field_AdminLevel), 0)
 
-                        t.Add(record)
+                        users.Add(record)
 
                     Loop
 
-                    ' Set only after the loop ends. An exception mid-read returns False, while t
+                    ' Set only after the loop ends. An exception mid-read returns False, while users
                     ' still holds the rows read up to that point.
                     LoadUsers = True
                 End Using
@@ -47,7 +47,7 @@ Partial Public Class GalaxyTrackCoreService
     ''' is written. The empty flag picks between the two audit statements. The affected row count is
     ''' not inspected, so any statement that completes without an exception counts as success.
     ''' </summary>
-    Private Shared Function SubmitPalletMove(sc As String, t As IMS.PalletLocation, empty As Boolean) As CoreResponse
+    Private Shared Function SubmitPalletMove(authToken As String, palletLocation As IMS.PalletLocation, empty As Boolean) As CoreResponse
 
         Dim timer As Stopwatch = Stopwatch.StartNew()
 
@@ -63,11 +63,11 @@ Partial Public Class GalaxyTrackCoreService
             sql = CoreSqlResource.CreateAuditTrackingManualConversion
         End If
 
-        Using c = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
+        Using conn = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
 
             ' The response starts as an Unknown error and is cleared only here. On failure, the
             ' error code and message are copied from sm and the insert below is skipped.
-            If TryGetStationOnConnection(c, sc, sm) = True Then
+            If TryGetStationOnConnection(conn, authToken, sm) = True Then
                 response.ClearError()
             Else
                 response.SetError(sm.ErrCode, sm.ErrMsg)
@@ -76,16 +76,16 @@ Partial Public Class GalaxyTrackCoreService
             If response.IsError = False Then
 
                 Try
-                    Using cmd = New SqlCommand(sql, c)
+                    Using cmd = New SqlCommand(sql, conn)
 
                         ' The sizes 50 and 20 passed here are the lengths given for each text
                         ' parameter. Keep them in step with the columns the SQL text writes.
-                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_Pallet, t.PalletID, 50, True))
-                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_FromLocation, t.FromLocation, 50, True))
-                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_ToLocation, t.ToLocation, 50, True))
-                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_State, t.State, 20, True))
-                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_User, t.User, 50, True))
-                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_TimeStamp, t.TimeStamp, True))
+                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_Pallet, palletLocation.PalletID, 50, True))
+                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_FromLocation, palletLocation.FromLocation, 50, True))
+                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_ToLocation, palletLocation.ToLocation, 50, True))
+                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_State, palletLocation.State, 20, True))
+                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_User, palletLocation.User, 50, True))
+                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_TimeStamp, palletLocation.TimeStamp, True))
                         cmd.ExecuteNonQuery()
                     End Using
 
@@ -108,16 +108,16 @@ Partial Public Class GalaxyTrackCoreService
     ''' command already carries. After the call, the command holds this statement and these
     ''' parameters.
     ''' </summary>
-    Private Shared Function ExecutePalletMove(cmd As SqlCommand, t As IMS.PalletLocation, empty As Boolean) As CoreResponse
+    Private Shared Function ExecutePalletMove(cmd As SqlCommand, palletLocation As IMS.PalletLocation, empty As Boolean) As CoreResponse
 
         Dim response = New CoreResponse(ErrorCode.Unknown, ErrMsg_Generic)
 
-        Dim s = String.Empty
+        Dim sql = String.Empty
 
         If empty = True Then
-            s = CoreSqlResource.InsertPalletMoveFromEmptyLocation
+            sql = CoreSqlResource.InsertPalletMoveFromEmptyLocation
         Else
-            s = CoreSqlResource.InsertPalletMove
+            sql = CoreSqlResource.InsertPalletMove
         End If
 
         Try
@@ -125,13 +125,13 @@ Partial Public Class GalaxyTrackCoreService
             ' The command is shared between calls, so parameters left from an earlier statement
             ' must go first. Otherwise the same names would be added twice.
             cmd.Parameters.Clear()
-            cmd.CommandText = s
-            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_Pallet, t.PalletID, 50, True))
-            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_FromLocation, t.FromLocation, 50, True))
-            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_ToLocation, t.ToLocation, 50, True))
-            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_State, t.State, 20, True))
-            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_User, t.User, 50, True))
-            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_TimeStamp, t.TimeStamp, True))
+            cmd.CommandText = sql
+            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_Pallet, palletLocation.PalletID, 50, True))
+            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_FromLocation, palletLocation.FromLocation, 50, True))
+            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_ToLocation, palletLocation.ToLocation, 50, True))
+            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_State, palletLocation.State, 20, True))
+            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_User, palletLocation.User, 50, True))
+            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_TimeStamp, palletLocation.TimeStamp, True))
 
             ' Success means exactly one row was affected. Zero rows, or more than one, gives
             ' SqlError with the generic SQL message.
@@ -153,7 +153,7 @@ Partial Public Class GalaxyTrackCoreService
     ''' Checks the station, then always runs GetManualConversionLocation on a connection of its own.
     ''' The statement runs only when the station check succeeds, and its row count is not inspected.
     ''' </summary>
-    Private Shared Function SubmitPalletMoveTimed(s As String, t As IMS.PalletLocation) As CoreResponse
+    Private Shared Function SubmitPalletMoveTimed(authToken As String, palletLocation As IMS.PalletLocation) As CoreResponse
 
         Dim timer As Stopwatch = Stopwatch.StartNew()
 
@@ -165,10 +165,10 @@ Partial Public Class GalaxyTrackCoreService
 
         sql = CoreSqlResource.GetManualConversionLocation
 
-        Using c = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
+        Using conn = New SqlConnection(GlobalFunctions.GetGalaxyTrackConnectionString)
 
             ' On failure, the error code and message are taken from sm and no statement is run.
-            If TryGetStationOnConnection(c, s, sm) = True Then
+            If TryGetStationOnConnection(conn, authToken, sm) = True Then
                 response.ClearError()
             Else
                 response.SetError(sm.ErrCode, sm.ErrMsg)
@@ -177,14 +177,14 @@ Partial Public Class GalaxyTrackCoreService
             If response.IsError = False Then
 
                 Try
-                    Using cmd = New SqlCommand(sql, c)
+                    Using cmd = New SqlCommand(sql, conn)
 
-                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_Pallet, t.PalletID, 50, False))
-                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_FromLocation, t.FromLocation, 50, True))
-                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_ToLocation, t.ToLocation, 50, True))
-                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_State, t.State, 20, True))
-                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_User, t.User, 50, True))
-                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_TimeStamp, t.TimeStamp, True))
+                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_Pallet, palletLocation.PalletID, 50, False))
+                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_FromLocation, palletLocation.FromLocation, 50, True))
+                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_ToLocation, palletLocation.ToLocation, 50, True))
+                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_State, palletLocation.State, 20, True))
+                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_User, palletLocation.User, 50, True))
+                        cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_TimeStamp, palletLocation.TimeStamp, True))
                         cmd.ExecuteNonQuery()
                     End Using
 
@@ -208,30 +208,30 @@ Partial Public Class GalaxyTrackCoreService
     ''' Same steps as ExecutePalletMove, but always runs GetManualConversionLocation and requires
     ''' exactly one affected row.
     ''' </summary>
-    Private Shared Function RunPalletMove(cmd As SqlCommand, t As IMS.PalletLocation) As CoreResponse
+    Private Shared Function RunPalletMove(cmd As SqlCommand, palletLocation As IMS.PalletLocation) As CoreResponse
 
         Dim timer As Stopwatch = Stopwatch.StartNew()
 
         Dim response = New CoreResponse(ErrorCode.Unknown, ErrMsg_Generic)
-        Dim s = CoreSqlResource.GetManualConversionLocation
+        Dim sql = CoreSqlResource.GetManualConversionLocation
 
         Try
 
             cmd.Parameters.Clear()
-            cmd.CommandText = s
-            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_Pallet, t.PalletID, 50, False))
-            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_FromLocation, t.FromLocation, 50, True))
-            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_ToLocation, t.ToLocation, 50, True))
-            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_State, t.State, 20, True))
-            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_User, t.User, 50, True))
-            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_TimeStamp, t.TimeStamp, True))
+            cmd.CommandText = sql
+            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_Pallet, palletLocation.PalletID, 50, False))
+            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_FromLocation, palletLocation.FromLocation, 50, True))
+            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_ToLocation, palletLocation.ToLocation, 50, True))
+            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_State, palletLocation.State, 20, True))
+            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_User, palletLocation.User, 50, True))
+            cmd.Parameters.Add(SqlConnectionManager.AsSqlParameter(CoreSqlResource.ParamName_TimeStamp, palletLocation.TimeStamp, True))
 
             If cmd.ExecuteNonQuery = 1 Then
                 response.ClearError()
             Else
                 ' Pallet and location are appended with no separator. For example, pallet "P1"
                 ' from "A01" ends the message with "P1A01".
-                response.SetError(ErrorCode.SqlError, CoreSqlResource.PalletMoveFailedMsg & t.PalletID & t.FromLocation)
+                response.SetError(ErrorCode.SqlError, CoreSqlResource.PalletMoveFailedMsg & palletLocation.PalletID & palletLocation.FromLocation)
             End If
         Catch ex As Exception
             response.SetError(ErrorCode.SqlError, ex.Message)
@@ -244,17 +244,17 @@ Partial Public Class GalaxyTrackCoreService
     End Function
 
     ''' <summary>
-    ''' Copies the pallet's location into t. With several rows, the last one wins. With no rows, t
-    ''' keeps the caller's value and no error is set.
+    ''' Copies the pallet's location into palletLocation. With several rows, the last one wins. With
+    ''' no rows, palletLocation keeps the caller's value and no error is set.
     ''' </summary>
-    Private Shared Function FindPalletLocation(c As SqlConnection, ByRef t As IMS.PalletLocation, p As String) As CoreResponse
+    Private Shared Function FindPalletLocation(conn As SqlConnection, ByRef palletLocation As IMS.PalletLocation, palletId As String) As CoreResponse
 
         Dim response As New CoreResponse
 
         Try
-            Using cmd = New SqlCommand(CoreSqlResource.GetLocationByPallet, c)
+            Using cmd = New SqlCommand(CoreSqlResource.GetLocationByPallet, conn)
 
-                cmd.Parameters.AddWithValue(CoreSqlResource.ParamName_Pallet, p)
+                cmd.Parameters.AddWithValue(CoreSqlResource.ParamName_Pallet, palletId)
                 Using sdr = cmd.ExecuteReader
 
                     Do While sdr.Read
@@ -267,10 +267,10 @@ Partial Public Class GalaxyTrackCoreService
                         l.TimeStamp = SqlConnectionManager.GetDateValue(sdr(CoreSqlResource.Field_TimeStamp), DateTime.MinValue)
 
                         If l IsNot Nothing Then
-                            t = l
+                            palletLocation = l
                         Else
-                            t = Nothing
-                            response.SetError(ErrorCode.SqlDataError, CoreSqlResource.PalletNotFoundMsg & p)
+                            palletLocation = Nothing
+                            response.SetError(ErrorCode.SqlDataError, CoreSqlResource.PalletNotFoundMsg & palletId)
                         End If
                     Loop
 
@@ -288,11 +288,11 @@ Partial Public Class GalaxyTrackCoreService
     End Function
 
     ''' <summary>
-    ''' Loads the most recent location for pallet p through the caller's command. When several rows
-    ''' come back, the last one read wins. Callers must check t for Nothing as well as the response,
+    ''' Loads the most recent location for pallet palletId through the caller's command. When several rows
+    ''' come back, the last one read wins. Callers must check palletLocation for Nothing as well as the response,
     ''' because finding no rows is not an error.
     ''' </summary>
-    Private Shared Function FindLatestPalletLocation(cmd As SqlCommand, ByRef t As IMS.PalletLocation, p As String) As CoreResponse
+    Private Shared Function FindLatestPalletLocation(cmd As SqlCommand, ByRef palletLocation As IMS.PalletLocation, palletId As String) As CoreResponse
 
         Dim response As New CoreResponse
 
@@ -301,11 +301,11 @@ Partial Public Class GalaxyTrackCoreService
             cmd.CommandText = CoreSqlResource.GetLatestLocationByPallet
             ' Typed as NVarChar with no size, unlike the AddWithValue call in FindPalletLocation,
             ' where the type comes from p.
-            cmd.Parameters.Add(New SqlParameter(CoreSqlResource.ParamName_Pallet, SqlDbType.NVarChar)).Value = p
+            cmd.Parameters.Add(New SqlParameter(CoreSqlResource.ParamName_Pallet, SqlDbType.NVarChar)).Value = palletId
 
             Using sdr = cmd.ExecuteReader
 
-                ' Tells "no rows" apart from "rows read", so t is set to Nothing only when the
+                ' Tells "no rows" apart from "rows read", so palletLocation is set to Nothing only when the
                 ' query returned nothing.
                 Dim bFoundRecord As Boolean = False
 
@@ -321,20 +321,20 @@ Partial Public Class GalaxyTrackCoreService
                     l.User = SqlConnectionManager.GetStringValue(sdr(CoreSqlResource.Field_User), Nothing, True)
                     l.TimeStamp = SqlConnectionManager.GetDateValue(sdr(CoreSqlResource.Field_TimeStamp), DateTime.MinValue)
 
-                    t = l
+                    palletLocation = l
 
                 Loop
 
                 If Not bFoundRecord Then
-                    t = Nothing
+                    palletLocation = Nothing
                 End If
 
             End Using
 
         Catch ex As Exception
-            ' After an exception, t is set to Nothing so the caller never sees a partly filled
+            ' After an exception, palletLocation is set to Nothing so the caller never sees a partly filled
             ' location.
-            t = Nothing
+            palletLocation = Nothing
             response.SetError(ErrorCode.SqlDataError, ex.Message)
             AppLogger.LogMsg(LogLevel.Exception, String.Format(CoreSqlResource.GetLocationErrorFormat, ex.Message))
         End Try
@@ -344,16 +344,16 @@ Partial Public Class GalaxyTrackCoreService
     End Function
 
     ''' <summary>
-    ''' Same contract as LoadUsers. t is always a new list, True comes only after every row is read,
+    ''' Same contract as LoadUsers. records is always a new list, True comes only after every row is read,
     ''' and a failure leaves False with whatever rows were already added.
     ''' </summary>
-    Private Shared Function GetAllCustomerEmail(s As SqlConnection, ByRef t As List(Of CustomerEmailRecord)) As Boolean
+    Private Shared Function GetAllCustomerEmail(conn As SqlConnection, ByRef records As List(Of CustomerEmailRecord)) As Boolean
 
         GetAllCustomerEmail = False
-        t = New List(Of CustomerEmailRecord)
+        records = New List(Of CustomerEmailRecord)
 
         Try
-            Using cmd As SqlCommand = New SqlCommand(CoreSqlResource.GetCustomerEmailList, s)
+            Using cmd As SqlCommand = New SqlCommand(CoreSqlResource.GetCustomerEmailList, conn)
                 Using sdr As SqlDataReader = cmd.ExecuteReader
                     Do While sdr.Read
 
@@ -368,7 +368,7 @@ Partial Public Class GalaxyTrackCoreService
                         record.CreatedDate = SqlConnectionManager.GetDateValue(sdr(CoreSqlResource.Field_CreatedDate), DateTime.MinValue)
                         record.ModifiedDate = SqlConnectionManager.GetDateValue(sdr(CoreSqlResource.Field_ModifiedDate), DateTime.MinValue)
 
-                        t.Add(record)
+                        records.Add(record)
 
                     Loop
 

@@ -14,13 +14,13 @@ Public Class GalaxyTrackCoreUIService
     End Sub
 #Region "Shared Events Handlers"
 
-    Private Shared Sub OnStationChanged(ByVal s As StationEventType, ByVal t As StationInfo)
+    Private Shared Sub OnStationChanged(ByVal eventType As StationEventType, ByVal station As StationInfo)
         'Build a list of subscribed clients that are defunct
         Dim DefunctClients As New List(Of ICoreUIServiceEvents)
         SyncLock SubscribedClients
             For Each subscribedClient In SubscribedClients
                 Try
-                    subscribedClient.StationChanged(s, t)
+                    subscribedClient.StationChanged(eventType, station)
                 Catch ex1 As CommunicationException
                     'If it is ant communication related exception, remove client from the subscribed clients 
                     DefunctClients.Add(subscribedClient)
