@@ -4,7 +4,7 @@ Imports GalaxyTrack.FenvoVia.Core
 Imports RenleTro.Threading
 
 ''' <summary>
-''' The connection managers of 003 (L1 CoreClientControl, L2 IMS.IMSCoreClientControl, L3
+''' The connection managers of 003 (CoreClientControl, IMS.IMSCoreClientControl,
 ''' CoreReportingClientControl) against the hosted service. Sign-in meets the licence check, which
 ''' refuses; the wrappers run from behind it with a station row that already holds a token.
 ''' </summary>
@@ -33,7 +33,7 @@ Public Class ClientManagerTests
     End Function
 
     <Fact>
-    Public Sub L1_WorkerReportsTheLicenceRefusalThenSendsStatusAndLogsOffBehindIt()
+    Public Sub StationManagerReportsTheLicenceRefusalThenSendsStatusAndLogsOffBehindIt()
         ' The station is found by its serial as sent (Base64); it has no licence, so sign-in refuses.
         Fx.Exec("GalaxyTrack", "INSERT INTO StationMaster (Name, AuthToken) VALUES (@n, 'cm-tok-l1w')", "@n", Base64("CM-L1-SERIAL"))
         Dim manager As New CoreClientControl()
@@ -71,7 +71,7 @@ Public Class ClientManagerTests
     End Sub
 
     <Fact>
-    Public Sub L1_WrappersCarryTheStationTokenAndRetryOnlyOnNotAuthorized()
+    Public Sub StationManagerWrappersCarryTheStationTokenAndRetryOnlyOnNotAuthorized()
         Fx.Exec("GalaxyTrack", "INSERT INTO StationMaster (Name, AuthToken) VALUES ('CM-L1-WRAP', 'cm-tok-l1')")
         Fx.Exec("GalaxyTrack", "INSERT INTO Users (UserName) VALUES ('CM-L1-Operator')")
         Dim manager As New CoreClientControl()
@@ -93,7 +93,7 @@ Public Class ClientManagerTests
     End Sub
 
     <Fact>
-    Public Sub L2_WorkerReportsTheLicenceRefusalThenSendsStatusAndLogsOffBehindIt()
+    Public Sub IMSManagerReportsTheLicenceRefusalThenSendsStatusAndLogsOffBehindIt()
         Fx.Exec("GalaxyTrack", "INSERT INTO StationMaster (Name, IMSAuthToken) VALUES (@n, 'cm-tok-l2w')", "@n", Base64("CM-L2-SERIAL"))
         Dim manager As New IMS.IMSCoreClientControl()
         Dim seen As New BlockingCollection(Of Object)
@@ -126,7 +126,7 @@ Public Class ClientManagerTests
     End Sub
 
     <Fact>
-    Public Sub L2_WrappersCarryTheStationTokenAndRetryOnlyOnNotAuthorized()
+    Public Sub IMSManagerWrappersCarryTheStationTokenAndRetryOnlyOnNotAuthorized()
         Fx.Exec("GalaxyTrack", "INSERT INTO StationMaster (Name, IMSAuthToken) VALUES ('CM-L2-WRAP', 'cm-tok-l2')")
         Dim manager As New IMS.IMSCoreClientControl()
         manager.Restart("netTcp_CoreIMS", "CM-L2-WRAP")
@@ -147,7 +147,7 @@ Public Class ClientManagerTests
     End Sub
 
     <Fact>
-    Public Sub L3_ReportCallsGoToTheEndpointGivenToRestart()
+    Public Sub ReportCallsGoToTheEndpointGivenToRestart()
         Fx.Exec("GalaxyTrack", "INSERT INTO UserActivity (ActivityTime, ActType, StationName, SalesOrder, Data) VALUES (@t, 'Pick', 'CM-L3-STN', 'CM-SO-L3', 'cm-l3')", "@t", #6/2/2031 9:00:00 AM#)
         Dim reports As New CoreReportingClientControl("no-such-endpoint")
         Dim carts As CartListResponse = Nothing

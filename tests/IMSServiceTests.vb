@@ -1,7 +1,7 @@
 Imports RenleTro.GalaxyTrack.FenvoVia.Core.IMS
 
 ''' <summary>
-''' The warehouse inventory jobs of ICoreIMSService (I1..I9) through 003's IMSCoreClient and the
+''' The warehouse inventory jobs of ICoreIMSService through 003's IMSCoreClient and the
 ''' hosted IMS service, on rows each test makes in the SQL Server stand-in. Sign-in refuses by
 ''' design, so each test's station row already holds its IMS auth token, as a signed-in station's
 ''' would. Keys starting I13 are these tests'.
@@ -29,7 +29,7 @@ Public Class IMSServiceTests
     End Function
 
     <Fact>
-    Public Sub I1_SignedInStationReportsStatusListsUsersAndLogsOff()
+    Public Sub SignedInStationReportsStatusListsUsersAndLogsOff()
         Dim token = SignedInStation("I13-I1")
         Fx.Exec("GalaxyTrack", "INSERT INTO Users (UserName) VALUES ('I13-Operator')")
         Using ims As New IMSCoreClient(Endpoint)
@@ -42,7 +42,7 @@ Public Class IMSServiceTests
     End Sub
 
     <Fact>
-    Public Sub I2_SlotLocationsAreInsertedRetrievedUpdatedAndDeleted()
+    Public Sub SlotLocationsAreInsertedRetrievedUpdatedAndDeleted()
         Dim token = SignedInStation("I13-I2")
         Dim slot As New SlotLocation("I13S1", "R1", "S1", "L1", "Pick", "I13SEC", New List(Of String) From {"I13-ITEM-A", "I13-ITEM-B"})
         Fx.Exec("GalaxyTrack", "INSERT INTO LocationsCapacity (LocID) VALUES ('I13S1')")
@@ -80,7 +80,7 @@ Public Class IMSServiceTests
     End Sub
 
     <Fact>
-    Public Sub I3_ItemsItemMastersAndUnitsOfMeasureAreCreatedReadUpdatedAndDeleted()
+    Public Sub ItemsItemMastersAndUnitsOfMeasureAreCreatedReadUpdatedAndDeleted()
         Dim token = SignedInStation("I13-I3")
         Using ims As New IMSCoreClient(Endpoint)
             Assert.False(ims.CreateItemMaster(token, New ItemMaster("I13-ITEM-M", "Widget", "Vendor A")).IsError)
@@ -119,7 +119,7 @@ Public Class IMSServiceTests
     End Sub
 
     <Fact>
-    Public Sub I4_PalletReceiptsAreInsertedRetrievedUpdatedAndDeleted()
+    Public Sub PalletReceiptsAreInsertedRetrievedUpdatedAndDeleted()
         Dim token = SignedInStation("I13-I4")
         Dim receipt As New PalletReceipt("I13-PAL-4", "PO-I13", "Vendor A", 0, "ann", #5/6/2031 8:00:00 AM#)
         Fx.Exec("GalaxyTrack", "INSERT INTO PalletReceiptDetail (PalletID) VALUES ('I13-PAL-4')")
@@ -143,7 +143,7 @@ Public Class IMSServiceTests
     End Sub
 
     <Fact>
-    Public Sub I5_PalletLocationsAndHistoryAreInsertedRetrievedUpdatedAndDeleted()
+    Public Sub PalletLocationsAndHistoryAreInsertedRetrievedUpdatedAndDeleted()
         Dim token = SignedInStation("I13-I5")
         Dim move As New PalletLocation("I13-PAL-5", "DOCK", "I13-A1", "Stored", "ann", #5/7/2031 9:00:00 AM#, Nothing)
         Using ims As New IMSCoreClient(Endpoint)
@@ -174,7 +174,7 @@ Public Class IMSServiceTests
     End Sub
 
     <Fact>
-    Public Sub I6_InventoryIsInsertedRetrievedUpdatedAndDeleted()
+    Public Sub InventoryIsInsertedRetrievedUpdatedAndDeleted()
         Dim token = SignedInStation("I13-I6")
         Fx.Exec("GalaxyTrack", "INSERT INTO IMSInventory (ItemID, Location, BINLocation, PalletID, Quantity) VALUES ('I13-ITEM-6', 'Bulk', 'I13-B6', 'I13-PAL-6', 40)")
         Fx.Exec("GalaxyTrack", "INSERT INTO IMSPalletLocation (PalletID, FromLocation, ToLocation, State, [User]) VALUES ('I13-PAL-6', 'DOCK', 'I13-B6', 'Stored', 'ann')")
@@ -205,7 +205,7 @@ Public Class IMSServiceTests
     End Sub
 
     <Fact>
-    Public Sub I7_IMSActivityIsInsertedRetrievedAndLogged()
+    Public Sub IMSActivityIsInsertedRetrievedAndLogged()
         Dim token = SignedInStation("I13-I7")
         Dim act As New IMSActivityRecord With {.Timestamp = #7/8/2031 10:00:00 AM#, .TransactionType = "Move", .Activity = "Deposit",
             .BINLocation = "I13-B7", .PalletID = "I13-PAL-7", .ItemID = "I13-ITEM-7", .Quantity = 12, .Comment = "ok", .User = "I13-user7"}
@@ -231,7 +231,7 @@ Public Class IMSServiceTests
     End Sub
 
     <Fact>
-    Public Sub I9_BackOrdersByItemWorkAndTheHiddenSqlJobsStop()
+    Public Sub BackOrdersByItemWorkAndTheHiddenSqlJobsStop()
         Dim token = SignedInStation("I13-I9")
         Fx.Exec("GalaxyTrack", "INSERT INTO OoSalesOrder (SOKey, TranNo, BackOrdered, BackOrderedDate, Status, CustName, CustID) VALUES (139001, 'I13SO9', 1, @d, 3, 'I13 Customer', 'I13CUST')", "@d", #8/1/2031#)
         Fx.Exec("GalaxyTrack", "INSERT INTO OoSalesOrderDetail (SOLineItemKey, SOKey, ItemID, QtyOrdered, QtyShipped) VALUES (1390011, 139001, 'I13-ITEM-9', 10, 4)")

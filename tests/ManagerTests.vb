@@ -49,7 +49,7 @@ Public Class ManagerTests
         End Try
     End Sub
 
-    ''' <summary>S4, and I8: the IMS service's SendEmailAlert records the alerts that the EmailManager sends.</summary>
+    ''' <summary>The IMS service's SendEmailAlert records the alerts that the EmailManager sends.</summary>
     <Fact>
     Public Sub EmailAlertsAreSentAndTheirOutcomeRecorded()
         Dim port = New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)

@@ -56,7 +56,7 @@ Public Class StationServiceTests
     End Function
 
     <Fact>
-    Public Sub C1_StationGetsUsersSendsStatusAndLogsOff()
+    Public Sub StationGetsUsersSendsStatusAndLogsOff()
         Dim token = SignedInStation("C1-STATION")
         Gt("INSERT INTO Users (UserName, UserPin) VALUES ('C1 Operator', '1234')")
         Using station As New CoreClient("netTcp_Core")
@@ -72,7 +72,7 @@ Public Class StationServiceTests
     End Sub
 
     <Fact>
-    Public Sub C2_PickingRunsToTheHiddenOrderStatements()
+    Public Sub PickingRunsToTheHiddenOrderStatements()
         Dim token = SignedInStation("C2-STATION")
         SageOrder(14201, "C2-PICK")
         Using station As New CoreClient("netTcp_Core")
@@ -123,7 +123,7 @@ Public Class StationServiceTests
     End Sub
 
     <Fact>
-    Public Sub C3_CartIsLookedUpAssignedListedRemovedAndFilled()
+    Public Sub CartIsLookedUpAssignedListedRemovedAndFilled()
         Dim token = SignedInStation("C3-STATION")
         Gt("INSERT INTO OoCart (CartID, Status) VALUES ('C3-A', 0)")
         Gt("INSERT INTO OoCart (CartID, ShipKey, Status) VALUES ('C3-B', 14301, 3)")
@@ -158,7 +158,7 @@ Public Class StationServiceTests
     End Sub
 
     <Fact>
-    Public Sub C4_StockAndSlotAreReadAndItemLookupStopsAtItsHiddenQuery()
+    Public Sub StockAndSlotAreReadAndItemLookupStopsAtItsHiddenQuery()
         Dim token = SignedInStation("C4-STATION")
         Gt("INSERT INTO IMSInventory (ItemID, Location, BINLocation, Quantity) VALUES ('C4-ITEM', 'Reserve', 'C4-SLOT', 7)")
         Gt("INSERT INTO SlotLocations (SlotID, [Section], [Row], [Slot], [Level], SlotType) VALUES ('C4-SLOT', 'S1', 'R2', 'T3', 'L4', 'PICK')")
@@ -176,7 +176,7 @@ Public Class StationServiceTests
     End Sub
 
     <Fact>
-    Public Sub C5_PackingRunsToTheHiddenShipmentStatements()
+    Public Sub PackingRunsToTheHiddenShipmentStatements()
         Dim token = SignedInStation("C5-STATION")
         SageOrder(14501, "C5-PACK")
         Dim shipKey = Shipment(14501)
@@ -197,7 +197,7 @@ Public Class StationServiceTests
     End Sub
 
     <Fact>
-    Public Sub C6_AddressesComeFromSageAndHoldFromKern()
+    Public Sub AddressesComeFromSageAndHoldFromKern()
         Dim token = SignedInStation("C6-STATION")
         Sage("INSERT INTO tsoSalesOrder (SOKey, TranNo, BillToAddrKey, DfltShipToAddrKey) VALUES (14601, '0000014601', 14611, 14612)")
         Sage("INSERT INTO SageAddress (AddrKey, AddrName, City) VALUES (14611, 'Bill Co', 'Billtown')")
@@ -216,7 +216,7 @@ Public Class StationServiceTests
     End Sub
 
     <Fact>
-    Public Sub C7_ActivityIsLoggedWithTheStationName()
+    Public Sub ActivityIsLoggedWithTheStationName()
         Dim token = SignedInStation("C7-STATION")
         Using station As New CoreClient("netTcp_Core")
             Dim act As New UserActivity(UserActivity.ActivityType.PickOpenSO, 71, "C7-SO", "C7-CUST")
