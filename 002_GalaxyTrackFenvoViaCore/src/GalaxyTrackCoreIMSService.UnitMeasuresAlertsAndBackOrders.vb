@@ -238,7 +238,6 @@ QtyCompare=@QtyCompare, Barcode=@Barcode where idItemUnitMeasureType=@idItemUnit
                 End If
                 boListResp.ClearError()
             Else
-                boListResp.SetError(upStation.ErrCode, upStation.ErrMsg)
                 GoTo DoneRun
 
             End If
@@ -332,7 +331,6 @@ DoneRun:
                 End If
                 boListResp.ClearError()
             Else
-                boListResp.SetError(upStation.ErrCode, upStation.ErrMsg)
                 GoTo DoneRun
 
             End If
