@@ -268,6 +268,7 @@ Public Class IMSServiceTests
             Assert.Equal(ErrorCode.ErrNotFound, ims.ReadItemMaster(token, "I13-NO-ITEM").ErrCode)
             Assert.Equal(ErrorCode.ErrNotFound, ims.DeleteItemInventoryRecord(token, 9139139).ErrCode)
             Assert.Equal(ErrorCode.NoDataFound, ims.RetrieveRowVerData(token, "9139139").ErrCode)
+            Assert.Equal(ErrorCode.InventoryHasNoRecords, ims.RetrieveIMSActivityRecord(token, "I13-NO-ITEM", Date.MinValue, Date.MinValue, "ItemID").ErrCode)
         End Using
     End Sub
 

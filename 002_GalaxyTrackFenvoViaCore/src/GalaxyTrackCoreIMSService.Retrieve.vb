@@ -143,7 +143,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         ' Only the deposit action type is accepted; any other value fails here with a message
         ' naming it.
         If ActionType = GlobalFunctions.ActionType_LocationDeposit Then
-            sqlSB = "dbo.spLowOrderPick_SlotLocationsForDeposit20"
+            sqlSB = My.Resources.GetItemMaster
         Else
             errMsg = $"You are using Action Type ({ActionType}) incorrectly"
             Return False
@@ -152,7 +152,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         lst = Nothing
         Try
             Using sqlCmd As New SqlCommand(sqlSB, conn)
-                sqlCmd.CommandType = CommandType.StoredProcedure
+                sqlCmd.CommandType = CommandType.Text
                 sqlCmd.Parameters.Add(SqlConnectionManager.AsSqlParameter("@ItemID", SentItemID, 50, True))
                 Using dr As SqlDataReader = sqlCmd.ExecuteReader
                     lst = New List(Of ProductItem)

@@ -218,7 +218,7 @@ Partial Public Class GalaxyTrackCoreIMSService
         If RetrieveGoal = "TimeDate" Then
             QueryText = "Select [RowID], [timestamp], [TransactionType], [Activity], [BinLoc], [PalletID], [ItemID], [Qty], [Comment], [User] FROM [IMSActivity] WHERE [TimeStamp] >= @begDate AND [TimeStamp] <= @endDate ORDER BY Slot"
         ElseIf RetrieveGoal = "Slot" Then
-            QueryText = "Select [RowID], [timestamp], [TransactionType], [Activity], [BinLoc], [PalletID], [ItemID], [Qty], [Comment], [User] FROM [IMSActivity] WHERE [BINLocation] = @slotId ORDER BY Slot"
+            QueryText = "Select [RowID], [timestamp], [TransactionType], [Activity], [BinLoc], [PalletID], [ItemID], [Qty], [Comment], [User] FROM [IMSActivity] WHERE [BinLoc] = @slotId ORDER BY Slot"
         ElseIf RetrieveGoal = "Pallet" Then
             QueryText = "Select [RowID], [timestamp], [TransactionType], [Activity], [BinLoc], [PalletID], [ItemID], [Qty], [Comment], [User] FROM [IMSActivity] WHERE [PalletID] = @slotId ORDER BY Slot"
         ElseIf RetrieveGoal = "ItemID" Then
@@ -273,8 +273,8 @@ Partial Public Class GalaxyTrackCoreIMSService
                         IMSActRec.Comment = GetStringValue(r("Comment"), "", True)
                         IMSActRec.User = GetStringValue(r("User"), "", True)
                         result.Add(IMSActRec)
-                        success = True
                     End While
+                    success = True
                 End Using
             End Using
         Catch ex As Exception

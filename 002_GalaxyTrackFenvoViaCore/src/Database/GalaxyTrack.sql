@@ -366,14 +366,12 @@ CREATE TABLE dbo.IMSInventory (
 )
 GO
 
--- BINLocation, which the activity search by slot reads, is the BinLoc that the inserts write.
 CREATE TABLE dbo.IMSActivity (
     RowID INT IDENTITY(1,1) PRIMARY KEY,
     [timestamp] DATETIME NOT NULL,
     TransactionType VARCHAR(50),
     Activity VARCHAR(50),
     BinLoc VARCHAR(50),
-    BINLocation AS (BinLoc),
     Slot VARCHAR(10),
     PalletID VARCHAR(50),
     ItemID VARCHAR(50),
@@ -528,12 +526,10 @@ GO
 
 -- Procedures: IMS slot, item and pallet lookups ------------------------------------------------
 
--- With @ItemID: the item master row (product lookup for a deposit). Otherwise the slots whose
--- SlotID or Section is @SlotID, one row per slot.
-CREATE PROCEDURE dbo.spLowOrderPick_SlotLocationsForDeposit20 @SlotID VARCHAR(10) = NULL, @ItemID VARCHAR(50) = NULL
+-- The slots whose SlotID or Section is @SlotID, one row per slot.
+CREATE PROCEDURE dbo.spLowOrderPick_SlotLocationsForDeposit20 @SlotID VARCHAR(10)
 AS
-IF @ItemID IS NOT NULL SELECT ItemID, Description, Source FROM dbo.ItemMaster WHERE ItemID = @ItemID;
-IF @ItemID IS NULL SELECT SlotID, [Section] AS SectionID, [Row] AS RowID, [Slot] AS SubRowID, [Level] AS LevelID, SlotType FROM dbo.SlotLocations WHERE SlotID = @SlotID OR [Section] = @SlotID;
+SELECT SlotID, [Section] AS SectionID, [Row] AS RowID, [Slot] AS SubRowID, [Level] AS LevelID, SlotType FROM dbo.SlotLocations WHERE SlotID = @SlotID OR [Section] = @SlotID;
 GO
 
 -- Pick slots: one row per item reserved to a slot.
