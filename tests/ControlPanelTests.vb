@@ -31,12 +31,18 @@ Public Class ControlPanelTests
     ''' </summary>
     Private Shared Function Ui(Of T)(action As Func(Of T)) As T
         Dim result As T
+        Dim failure As Exception = Nothing
         Dim th As New Threading.Thread(Sub()
                                            Threading.Thread.Sleep(250)
-                                           result = action()
+                                           Try
+                                               result = action()
+                                           Catch ex As Exception
+                                               failure = ex
+                                           End Try
                                        End Sub)
         th.Start()
         th.Join()
+        If failure IsNot Nothing Then Throw failure
         Return result
     End Function
 
@@ -193,6 +199,20 @@ Public Class ControlPanelTests
     Public Sub CustomerEmailsAreAddedEditedAndDeletedForASageCustomer()
         Fx.Exec("Sage500", "INSERT INTO AR_Customer (CustID, CustName) VALUES ('CP-CUST', 'Email Customer')")
         Dim cust = Ui(Function() DB.GetActiveSageCustomerList()).Single(Function(c) c.CustID = "CP-CUST")
+        ' The edit window's lookup shows the picked customer's ID, which is what it saves, and fills in
+        ' the name; cleared, it blanks the name.
+        Dim shown = Ui(Function()
+                           Using form As New GalaxyTrack.FenvoVia.CoreUI.frmEditEmailCustomer(Nothing, New List(Of String))
+                               form.Show()
+                               Dim lookup = DirectCast(form.Controls.Find("lueCustomerID", True).Single(), System.Windows.Forms.ComboBox)
+                               Dim name = form.Controls.Find("txtCustomerName", True).Single()
+                               lookup.SelectedIndex = lookup.Items.Cast(Of SageCustomer)().ToList().FindIndex(Function(c) c.CustID = "CP-CUST")
+                               Dim picked = {lookup.Text, name.Text}
+                               lookup.SelectedIndex = -1
+                               Return picked.Concat({name.Text}).ToArray()
+                           End Using
+                       End Function)
+        Assert.Equal({"CP-CUST", "Email Customer", ""}, shown)
         Dim rec As New CustomerEmailRecord("reply@example.com", "Shipped", "Body") With {.CustID = cust.CustID, .CustName = cust.CustName, .EmailAddresses = "a@example.com"}
         Assert.True(Ui(Function() DB.AddCustomerEmail(rec)))
         rec.EmailAddresses = "b@example.com;c@example.com"

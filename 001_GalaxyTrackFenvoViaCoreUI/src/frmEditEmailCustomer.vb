@@ -132,7 +132,8 @@ Public Class frmEditEmailCustomer
     End Sub
 
     Private Sub lueCustomerID_EditValueChanged(sender As Object, e As EventArgs) Handles lueCustomerID.EditValueChanged
-        ' The lookup's data source rows must be SageCustomer objects for this cast.
-        Me.txtCustomerName.Text = CType(lueCustomerID.GetSelectedDataRow, SageCustomer).CustName
+        ' The lookup's data source rows must be SageCustomer objects for this cast. With no row
+        ' chosen, the name is blanked.
+        Me.txtCustomerName.Text = CType(lueCustomerID.GetSelectedDataRow, SageCustomer)?.CustName
     End Sub
 End Class

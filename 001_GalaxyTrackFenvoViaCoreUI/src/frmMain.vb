@@ -199,8 +199,10 @@ Partial Public Class frmMain
 
         Using frmOptns As New frmOptions
             frmOptns.ShowDialog()
-            ' This rebuilds the logger and replaces loginCtrl and mCCClientCtrl, so changed
-            ' options take effect.
+            ' KillApp stops the old client and monitor and takes their handlers off; InitApp then
+            ' rebuilds the logger and replaces loginCtrl and mCCClientCtrl, so changed options take
+            ' effect.
+            KillApp()
             InitApp()
         End Using
     End Sub
@@ -280,8 +282,6 @@ Partial Public Class frmMain
         UpdateDBStateStatus(tsslGalaxyTrackDBStatus, GalaxyTrackDBDisplayName, ServiceStatus.ServiceState.Unknown)
         UpdateDBStateStatus(tsslSage500DBStatus, Sage500DBDisplayName, ServiceStatus.ServiceState.Unknown)
 
-        ' A monitor left from an earlier InitApp (after Options) stops before it is replaced.
-        ThreadManager.ShutdownThreads(3000, loginCtrl)
         ' New TimeSpan(0, 10, 0) is 10 minutes, given as hours, minutes and seconds.
         loginCtrl = New LoginControl(New TimeSpan(0, 10, 0))
         loginCtrl.Start()
@@ -460,7 +460,7 @@ Partial Public Class frmMain
 
     Private Function FindRowIndx(ByVal station As String) As Integer
         For I = 0 To dgvStationStatus.Rows.Count - 1
-            If dgvStationStatus.Rows(I).Cells(StatusNameCol).Value.ToString.Trim = station.Trim Then
+            If dgvStationStatus.Rows(I).Cells(StatusNameCol).Value?.ToString.Trim = station.Trim Then
                 Return I
             End If
         Next
@@ -472,9 +472,8 @@ Partial Public Class frmMain
         For Each v As DataGridViewRow In dgvStationStatus.Rows
             ' Callers pass a station's UniqueID, but the match is against the Name cell, so a
             ' lookup only finds a row when UniqueID equals the Name written there. The compare is
-            ' exact and case-sensitive, and ToString is called on every name cell, so every row
-            ' needs a name value.
-            If (v.Cells(StatusNameCol).Value.ToString = station) Then Return v
+            ' exact and case-sensitive; a row without a name counts as a blank name.
+            If (v.Cells(StatusNameCol).Value?.ToString = station) Then Return v
         Next
 
         Return Nothing
@@ -608,7 +607,7 @@ Partial Public Class frmMain
         If e.ColumnIndex = 2 Then
             Dim IpAddr As String = dgvStationStatus.CurrentCell.Value.ToString
             If Regex.IsMatch(IpAddr, "^" & IPAddressPattern & "$") Then
-                Process.Start("https://", IpAddr + "")
+                Process.Start("https://" & IpAddr)
             End If
         End If
     End Sub
