@@ -74,7 +74,8 @@ Public Class IMSServiceTests
 
             Dim deleted = ims.DeleteLocData(token, "I13S1")
             Assert.False(deleted.IsError, deleted.ErrMsg)
-            Assert.Equal(ErrorCode.CustomError, ims.RetrieveLocData(token, "I13S1", "Location_Deposit").ErrCode)
+            ' The deleted slot is answered as having no records.
+            Assert.Equal(ErrorCode.InventoryHasNoRecords, ims.RetrieveLocData(token, "I13S1", "Location_Deposit").ErrCode)
             Assert.Equal(0, Count("SELECT COUNT(*) FROM LocationsCapacity WHERE LocID = 'I13S1'"))
         End Using
     End Sub
@@ -269,6 +270,8 @@ Public Class IMSServiceTests
             Assert.Equal(ErrorCode.ErrNotFound, ims.DeleteItemInventoryRecord(token, 9139139).ErrCode)
             Assert.Equal(ErrorCode.NoDataFound, ims.RetrieveRowVerData(token, "9139139").ErrCode)
             Assert.Equal(ErrorCode.InventoryHasNoRecords, ims.RetrieveIMSActivityRecord(token, "I13-NO-ITEM", Date.MinValue, Date.MinValue, "ItemID").ErrCode)
+            Assert.Equal(ErrorCode.Database_No_Items_Returned, ims.RetrievePalletLocData(token, "I13-NO-PAL", "PalletID").ErrCode)
+            Assert.Equal(ErrorCode.Database_No_Items_Returned, ims.RetrieveItemData(token, "I13-NO-ITEM", "Location_Deposit").ErrCode)
         End Using
     End Sub
 

@@ -9,7 +9,7 @@ Partial Public Class GalaxyTrackCoreIMSService
 #Region "Retrieve Slot Locations for a given Location ID"
     ''' <summary>
     ''' Fills lst with slot locations for one location ID, choosing the stored procedure from
-    ''' ActionType. Returns True only if at least one row was read.
+    ''' ActionType. Returns True when the query runs, even with no rows.
     ''' </summary>
     Friend Shared Function LoadSlotLocations(conn As SqlConnection, ByRef lst As List(Of SlotLocation), SentLocationID As String, ActionType As String, Optional ByRef errMsg As String = "") As Boolean
         Dim res As Boolean = False
@@ -82,10 +82,8 @@ Partial Public Class GalaxyTrackCoreIMSService
                                 locs.Add(entry.SlotID, entry)
                             End If
                         End If
-                        ' res only turns True once a row is read, so an empty result returns False
-                        ' with errMsg still empty.
-                        res = True
                     End While 'DataReader
+                    res = True
                     ' Entries come out ordered by SlotID as kept by the SortedList, not in the
                     ' order the procedure returned them. If reading fails part way, this line is
                     ' skipped and lst stays an empty list.
@@ -123,9 +121,8 @@ Partial Public Class GalaxyTrackCoreIMSService
                 Else
                     blnFound = LoadAllProductItems(sqlConn, res.ProductItemList, SentItemID, errMsg)
                 End If
-                ' False covers both a failed query and, for the goal lookup, a query with no rows,
-                ' since that loader only returns True after reading a row. The Count check below
-                ' can therefore only fail for an empty list from LoadAllProductItems.
+                ' False means the query failed (or, for the goal lookup, an unknown action type);
+                ' a query with no rows returns True with an empty list.
                 If Not blnFound Then
                     res.SetError(ErrorCode.Database_Data_Not_Found, errMsg)
                     Return res
@@ -166,8 +163,8 @@ Partial Public Class GalaxyTrackCoreIMSService
                          }
                         End If
                         lst.Add(entry)
-                        res = True
                     End While 'DataReader
+                    res = True
                 End Using 'SqlDataReader
             End Using 'SqlCommand
         Catch sqlEx As Exception

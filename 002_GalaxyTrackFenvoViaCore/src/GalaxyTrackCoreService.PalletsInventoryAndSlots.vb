@@ -45,10 +45,9 @@ Partial Public Class GalaxyTrackCoreIMSService
                         ' Rows are added to the caller's list, which is not created here, so Data
                         ' must already be non-null.
                         Data.Add(cu)
-                        ' True only once a row has been read, so zero rows returns False with
-                        ' ErrorMsg unchanged, just as an unknown field does.
-                        result = True
                     End While
+                    ' Zero rows still return True, with nothing added to Data.
+                    result = True
                 End Using
             End Using
         Catch ex As Exception
