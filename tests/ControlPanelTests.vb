@@ -28,6 +28,7 @@ Public Class ControlPanelTests
     ''' databases locked); and a moment after the previous call, because Mono's net.tcp listener
     ''' starts waiting for the next connection about 100 ms after accepting one and can miss a
     ''' connection that arrives just then (it checks its queue before it registers its wait).
+    ''' An exception in the call is thrown again on the test's thread.
     ''' </summary>
     Private Shared Function Ui(Of T)(action As Func(Of T)) As T
         Dim result As T
